@@ -201,6 +201,9 @@ L1:
         On Error GoTo L0
         ReDim fnStereoWidthDelay(UBound(srcSamples))
         Buffer.BlockCopy(srcSamples, 0, fnStereoWidthDelay, 0, Buffer.ByteLength(srcSamples))
+        ' Indexing the function's own name would read as a call, so the work indexes this local
+        ' array, which holds the same copy as the result.
+        Dim dstDelay() As Short = fnStereoWidthDelay
         ' Exactly 0.5 returns the plain copy and also skips RMS matching.
         If dblStrength = 0.5 Then
             Exit Function
@@ -264,8 +267,8 @@ L1:
                     ihl2 = -ihl1
                     ihl = 2 * (srcSamples(i) \ 3)
                     ihr = 2 * (srcSamples(i + 1) \ 3)
-                    fnStereoWidthDelay(i) = ihl + (ihl1 \ 3)
-                    fnStereoWidthDelay(i + 1) = ihr + (ihl2 \ 3)
+                    dstDelay(i) = ihl + (ihl1 \ 3)
+                    dstDelay(i + 1) = ihr + (ihl2 \ 3)
                 Next
             End If
             Dim dblTimeDelta As Double = 1 / (intSampleRate * packSize)
@@ -297,15 +300,15 @@ L1:
             Next
             dblCurrentTime = 0
             For i = 0 To UBound(fnStereoWidthDelay) - 1 Step 2
-                ihl = fnStereoWidthDelay(i) \ 2
-                ihr = fnStereoWidthDelay(i + 1) \ 2
+                ihl = dstDelay(i) \ 2
+                ihr = dstDelay(i + 1) \ 2
 
 
                 ihe = -(ihr \ 6)
                 ihn = -(ihl \ 6)
 
-                fnStereoWidthDelay(i) = ihl + ihe 'set first pass
-                fnStereoWidthDelay(i + 1) = ihr + ihn
+                dstDelay(i) = ihl + ihe 'set first pass
+                dstDelay(i + 1) = ihr + ihn
 
                 dblMusicWave = (2 * Math.Cos(dblBeatFrequencyDerivative1 * dblCurrentTime) + Math.Cos(dblBeatFrequencyDerivative2 * dblCurrentTime) + Math.Cos(dblBeatFrequencyDerivative3 * dblCurrentTime)) / 4
                 ' At t = 0 the wave equals 1 and the scanned minimum is at most 0, so the divisor
@@ -319,17 +322,17 @@ L1:
                 dblWeightSecondary = 1 - (dblMusicWave)
                 dblCurrentTime = dblCurrentTime + dblTimeDelta
 
-                fnStereoWidthDelay(i) = fnStereoWidthDelay(i) * dblWeightPrimary
-                fnStereoWidthDelay(i + 1) = fnStereoWidthDelay(i + 1) * dblWeightSecondary
-                ihl = fnStereoWidthDelay(i) \ 2
-                ihr = fnStereoWidthDelay(i + 1) \ 2
+                dstDelay(i) = dstDelay(i) * dblWeightPrimary
+                dstDelay(i + 1) = dstDelay(i + 1) * dblWeightSecondary
+                ihl = dstDelay(i) \ 2
+                ihr = dstDelay(i + 1) \ 2
                 ihe = -(ihr \ 3)
                 ihn = -(ihl \ 3)
 
-                fnStereoWidthDelay(i) = ihl + ihe 'set first pass
-                fnStereoWidthDelay(i + 1) = ihr + ihn
-                fnStereoWidthDelay(i) = dblToLeft * srcSamples(i) + dblToRight * fnStereoWidthDelay(i)
-                fnStereoWidthDelay(i + 1) = dblToLeft * srcSamples(i + 1) + dblToRight * fnStereoWidthDelay(i + 1)
+                dstDelay(i) = ihl + ihe 'set first pass
+                dstDelay(i + 1) = ihr + ihn
+                dstDelay(i) = dblToLeft * srcSamples(i) + dblToRight * dstDelay(i)
+                dstDelay(i + 1) = dblToLeft * srcSamples(i + 1) + dblToRight * dstDelay(i + 1)
             Next
         Else 'fill in the blanks on the area.
             ' Strength 0 gives full wet. The wet signal is L\3 + R\3, which is 2/3 of the channel
@@ -340,10 +343,10 @@ L1:
             For i = 0 To UBound(fnStereoWidthDelay) - 1 Step 2
                 ihl = srcSamples(i) \ 3
                 ihr = srcSamples(i + 1) \ 3
-                fnStereoWidthDelay(i) = ihl + ihr
-                fnStereoWidthDelay(i + 1) = fnStereoWidthDelay(i)
-                fnStereoWidthDelay(i) = dblToLeft * srcSamples(i) + dblToRight * fnStereoWidthDelay(i)
-                fnStereoWidthDelay(i + 1) = dblToLeft * srcSamples(i + 1) + dblToRight * fnStereoWidthDelay(i + 1)
+                dstDelay(i) = ihl + ihr
+                dstDelay(i + 1) = dstDelay(i)
+                dstDelay(i) = dblToLeft * srcSamples(i) + dblToRight * dstDelay(i)
+                dstDelay(i + 1) = dblToLeft * srcSamples(i + 1) + dblToRight * dstDelay(i + 1)
             Next
         End If
         If bMatchRms Then
@@ -355,10 +358,11 @@ L1:
             Dim vR() As Short = fnVolumeChange(fnStereoWidthDelay, udtLxR.c_RightOnly, dblRightrms, False, False, True, MaxSensibleRmsDb)
 
             For i = 0 To UBound(fnStereoWidthDelay) - 1 Step 2 'go through both channels
-                fnStereoWidthDelay(i) = vL(i)
-                fnStereoWidthDelay(i + 1) = vR(i + 1)
+                dstDelay(i) = vL(i)
+                dstDelay(i + 1) = vR(i + 1)
             Next
         End If
+        fnStereoWidthDelay = dstDelay
         Exit Function
 L0:
         On Error Resume Next
