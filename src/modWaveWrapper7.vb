@@ -721,6 +721,8 @@ PROC_ERR:
                         If udtAudioInfo.j_NonZeroRmsRight > udtAudioInfo.k_NonZeroRmsBoth Then
                             udtAudioInfo.k_NonZeroRmsBoth = udtAudioInfo.j_NonZeroRmsRight
                         End If
+                        udtAudioInfo.l_MaxAmplitudeLeft = sngLoudestAmplitudeLeft
+                        udtAudioInfo.m_MaxAmplitudeRight = sngLoudestAmplitudeRight
                         udtAudioInfo.n_MaxAmplitudeBoth = udtAudioInfo.l_MaxAmplitudeLeft
                         If udtAudioInfo.m_MaxAmplitudeRight > udtAudioInfo.n_MaxAmplitudeBoth Then
                             udtAudioInfo.n_MaxAmplitudeBoth = udtAudioInfo.m_MaxAmplitudeRight
@@ -728,7 +730,7 @@ PROC_ERR:
                         ' Shorten the arrays to their actual used space instead of the less accurate, original guess:
                         ReDim Preserve RmsValuesLeft(intPipCtrLeft)
                         ' ReDim Preserve to intPipCtrLeft leaves exactly one element per block
-                        ' read, which fnBpmGet and fnNoiseThreshold then receive.
+                        ' read, which fnVolBpmGet and fnNoiseThreshold then receive.
                         ReDim Preserve RmsValuesRight(intPipCtrLeft)
                         ReDim Preserve HighestAmpsLeft(intPipCtrLeft)
                         ReDim Preserve HighestAmpsRight(intPipCtrLeft)
@@ -737,7 +739,7 @@ PROC_ERR:
                         Dim dblTotalSecondsRight As Double = udtAudioInfo.g_Seconds
                         ' A single BPM value is computed from both channels and stored in all
                         ' three BPM fields.
-                        udtAudioInfo.q_AverageBpmBoth = fnBpmGet(RmsValuesLeft, RmsValuesRight, dblTotalSecondsLeft, dblTotalSecondsRight)
+                        udtAudioInfo.q_AverageBpmBoth = fnVolBpmGet(RmsValuesLeft, RmsValuesRight, dblTotalSecondsLeft, dblTotalSecondsRight)
                         udtAudioInfo.o_AverageBpmLeft = udtAudioInfo.q_AverageBpmBoth
                         udtAudioInfo.p_AverageBpmRight = udtAudioInfo.q_AverageBpmBoth
 
