@@ -254,22 +254,22 @@ Partial Public NotInheritable Class frmMain
 
         ' check to make sure the source path is legit
         SrcFolder = Trim(SrcFolder)
-        ' The backslash is added before the length test, so "C:" passes as "C:\" and an empty path
+        ' The separator is added before the length test, so "C:" passes as "C:\" and an empty path
         ' fails.
-        If Strings.Right(SrcFolder, 1) <> "\" Then SrcFolder = SrcFolder & "\"
+        If Strings.Right(SrcFolder, 1) <> IO.Path.DirectorySeparatorChar Then SrcFolder = SrcFolder & IO.Path.DirectorySeparatorChar
         If Len(SrcFolder) < 3 Then Exit Sub
 
         ' get the name of the last folder of the source path, to be added to the destination path
         Dim folderFirst As String = StrReverse(SrcFolder)
-        If InStr(2, folderFirst, "\") > 1 Then
-            folderFirst = Strings.Left(folderFirst, InStr(2, folderFirst, "\") - 1)
+        If InStr(2, folderFirst, IO.Path.DirectorySeparatorChar) > 1 Then
+            folderFirst = Strings.Left(folderFirst, InStr(2, folderFirst, IO.Path.DirectorySeparatorChar) - 1)
             folderFirst = StrReverse(folderFirst)
         Else
             folderFirst = ""
         End If
 
         DstFolder = Trim(DstFolder)
-        If Strings.Right(DstFolder, 1) <> "\" Then DstFolder = DstFolder & "\"
+        If Strings.Right(DstFolder, 1) <> IO.Path.DirectorySeparatorChar Then DstFolder = DstFolder & IO.Path.DirectorySeparatorChar
         If Len(DstFolder) < 3 Then Exit Sub
         ' E.g. "D:\Out" with source "C:\Audio\Mix" gives "D:\Out\Mix\".
         DstFolder = DstFolder & folderFirst

@@ -36,16 +36,16 @@ Partial Public NotInheritable Class frmMain
             '
             folPathRoot = folPathOpen
             folPathRoot = Trim(folPathRoot)
-            If Strings.Right(folPathRoot, 1) <> "\" Then
-                folPathRoot = folPathRoot & "\"
+            If Strings.Right(folPathRoot, 1) <> IO.Path.DirectorySeparatorChar Then
+                folPathRoot = folPathRoot & IO.Path.DirectorySeparatorChar
             End If
             ' The last folder name of the source root becomes a subfolder of the save folder. For
             ' "C:\Music\Albums\" the reversed text is "\smublA\cisuM\:C", the second backslash
             ' sits at 8, and the 7 characters before it reverse to "Albums\".
             strPathExts = StrReverse(folPathRoot)
             'shave of the ending root
-            If InStr(2, strPathExts, "\") > 1 Then
-                strPathExts = Strings.Left(strPathExts, InStr(2, strPathExts, "\") - 1)
+            If InStr(2, strPathExts, IO.Path.DirectorySeparatorChar) > 1 Then
+                strPathExts = Strings.Left(strPathExts, InStr(2, strPathExts, IO.Path.DirectorySeparatorChar) - 1)
                 strPathExts = StrReverse(strPathExts)
             Else
                 strPathExts = ""
@@ -54,13 +54,13 @@ Partial Public NotInheritable Class frmMain
             ' "root_C_drive\". A last folder name of two characters or fewer, such as "D:\X\"
             ' giving "X\", is renamed the same way.
             If Len(strPathExts) <= 3 Then
-                strPathExts = "root_" & Strings.Left(folPathRoot, 1) & "_drive" & "\"
+                strPathExts = "root_" & Strings.Left(folPathRoot, 1) & "_drive" & IO.Path.DirectorySeparatorChar
             End If
             '
             folPathDest = folPathSave
             folPathDest = Trim(folPathDest)
-            If Strings.Right(folPathDest, 1) <> "\" Then
-                folPathDest = folPathDest & "\"
+            If Strings.Right(folPathDest, 1) <> IO.Path.DirectorySeparatorChar Then
+                folPathDest = folPathDest & IO.Path.DirectorySeparatorChar
             End If
             folPathDest = folPathDest & strPathExts
             '
@@ -135,6 +135,16 @@ Partial Public NotInheritable Class frmMain
                 ReDim Preserve folPathFiles(intFileWav)
                 ReDim Preserve folPathTailFiles(intFileWav)
                 prgFolderProcess.Value = prgFolderProcess.Minimum
+
+                'BUILDING THE DESTINATION FOLDER TREE BEFORE ANY FILE IS WRITTEN INTO IT'
+                '
+                ' Each listed source folder is made again under the parent of its destination
+                ' path, where FolderCopy adds the folder's own name back.
+                If intFolder >= 0 Then
+                    For intFile = 0 To UBound(folPathDirs)
+                        FolderCopy(folPathDirs(intFile), IO.Path.GetDirectoryName(Strings.Left(folPathTailDirs(intFile), Len(folPathTailDirs(intFile)) - 1)), False)
+                    Next intFile
+                End If
 
                 'ACTIVATING USER INTERFACE FOR ENTIRE DIRECTORY (IF APPLICABLE)'
                 '
@@ -354,7 +364,19 @@ BREAKOUT:
     End Sub
 
     Private Sub interfacesEnabled(ByVal IsEnabled As Boolean)
-
+        ' Locks what picks files, folders, mode, effect, channel and output while a run goes on.
+        ' cmdCancel is never touched, so a run can always be stopped. setControls refines the
+        ' save buttons again after the run.
+        cmdOpenFile.Enabled = IsEnabled
+        cmdSaveFileAs.Enabled = IsEnabled
+        cmdOpenFolder.Enabled = IsEnabled
+        cmdSaveFolder.Enabled = IsEnabled
+        fraFileMode.Enabled = IsEnabled
+        fraInterfaceSelect.Enabled = IsEnabled
+        ' Width and reverb keep the channel choice locked, as their own handlers set it.
+        fraChannelSelect.Enabled = IsEnabled AndAlso Not (radInterfaceWidth.Checked Or radInterfaceReverb.Checked)
+        fraDstBitdepth.Enabled = IsEnabled
+        fraDstChannels.Enabled = IsEnabled
     End Sub
 
     Private Sub doProcess(ByVal SoundFxType As udtEffect, ByVal SoundFxParameter As Double)

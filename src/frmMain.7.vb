@@ -349,8 +349,8 @@ Partial Public NotInheritable Class frmMain
     End Sub
 
     ''' <summary>
-    ''' This returns folders and files as full paths. Folders always end in "\", so a caller can
-    ''' tell them apart by the last character.
+    ''' This returns folders and files as full paths. Folders always end in the directory separator
+    ''' ("\" on Windows, "/" under Mono), so a caller can tell them apart by the last character.
     ''' </summary>
     Private Function buildDirectoryList(ByVal strRoot As String, Optional ByVal booIncludeFiles As Boolean = True, _
                                         Optional ByVal strFilter As String = "*.*", Optional ByVal IncludeSubfolders As Boolean = True, _
@@ -402,18 +402,18 @@ Partial Public NotInheritable Class frmMain
             intItems = -1 'just because we're going to increment
             For Each strCurrent In myList
                 intItems += 1
-                buildDirectoryList(intItems) = strCurrent
+                buildDirectoryList.SetValue(strCurrent, intItems)
                 ' Any entry that is not an existing file is treated as a folder and gets a
-                ' trailing "\" if it lacks one.
+                ' trailing directory separator if it lacks one.
                 If IO.File.Exists(strCurrent) = False Then
-                    If Strings.Right(strCurrent, 1) <> "\" Then buildDirectoryList(intItems) = strCurrent & "\"
+                    If Strings.Right(strCurrent, 1) <> IO.Path.DirectorySeparatorChar Then buildDirectoryList.SetValue(strCurrent & IO.Path.DirectorySeparatorChar, intItems)
                 End If
             Next
         Else
             ' When nothing was found, a single element holding strRoot is returned instead of an
             ' empty array.
             ReDim buildDirectoryList(0)
-            buildDirectoryList(0) = strRoot
+            buildDirectoryList.SetValue(strRoot, 0)
         End If
     End Function
 

@@ -114,24 +114,24 @@ Partial Public NotInheritable Class frmMain
         frmAnalysis.Refresh()
         If (fraIfaceAmp.Visible = True) Then
 
-            ' Values up to 1 go through fxGain and larger ones through fxLinearTrim. With min 0.5
-            ' and max 2, min uses fxGain while med (1.25) and max use fxLinearTrim.
+            ' Values up to 1 go through c_Decreaser and larger ones through b_Booster. With min
+            ' 0.5 and max 2, min uses c_Decreaser while med (1.25) and max use b_Booster.
             If (a_processingParamMax <= 1) Then
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxGain, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             Else
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxLinearTrim, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             End If
 
             If (a_processingParamMed <= 1) Then
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxGain, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             Else
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxLinearTrim, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             End If
 
             If (a_processingParamMin <= 1) Then
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxGain, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             Else
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxLinearTrim, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             End If
         End If
 
@@ -139,50 +139,50 @@ Partial Public NotInheritable Class frmMain
             ' For this effect and the dither, reverb and warmth effects, the min version is a
             ' plain copy of the source and med is a 50/50 mix of max and min, so only one effect
             ' render is needed.
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxLimiter, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.j_Clipper, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
 
             fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
         End If
 
         If (fraIfaceDither.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxDither, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.m_Dither, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
 
             fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
         End If
 
         If (fraIfaceReverb.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxWaveEqualiser, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.l_Reverb, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
             fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
         End If
         ' Limit and RMS render all three strengths directly, with no mixing.
         If (fraIfaceLimit.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxGain, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA) 'leave mixing processing in...this is a simple algo. 
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxGain, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxGain, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA) 'leave mixing processing in...this is a simple algo. 
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
         End If
         If (fraIfaceNoise.Visible = True) Then
             ' Both ends are rendered with the effect, but med is still a 50/50 mix rather than its
             ' own render.
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxNoiseGate, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxNoiseGate, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.f_Noisegate, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.f_Noisegate, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
         End If
         If (fraIfaceRMS.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxRmsLevel, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxRmsLevel, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxRmsLevel, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
         End If
         If (fraIfaceWarmth.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxWarmth, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.k_TapeSim, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
             fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
         End If
         If (fraIfaceWidth.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxWidth, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.fxWidth, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.i_Widener, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.i_Widener, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
             fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
         End If
 
@@ -397,7 +397,7 @@ skiperror:
         a_Instr = ""
         a_nowDaysecs = 0
         'get the seconds part
-        a_Indaysecs = (Val(Mid(a_Indaysecs, 7, 4))) * 31557600 - 31557600 + (Val(Mid(a_Indaysecs, 1, 2))) * 2629800 - 2629800 + (Val(Mid(a_Indaysecs, 4, 2))) * 24 * 60 * 60 - (24 * 60 * 60) + Val(Mid(a_Indaysecs, 12, 2)) * 60 * 60 - (60 * 60) + Val(Mid(a_Indaysecs, 15, 2)) * 60 - 60 + Val(Mid(a_Indaysecs, 18, 2))
+        a_Indaysecs = (Val(Mid(a_Initime, 7, 4))) * 31557600 - 31557600 + (Val(Mid(a_Initime, 1, 2))) * 2629800 - 2629800 + (Val(Mid(a_Initime, 4, 2))) * 24 * 60 * 60 - (24 * 60 * 60) + Val(Mid(a_Initime, 12, 2)) * 60 * 60 - (60 * 60) + Val(Mid(a_Initime, 15, 2)) * 60 - 60 + Val(Mid(a_Initime, 18, 2))
 
         'primary emergency brake...
         Do While (wgMixer.AudioStatusIsPlaying(-1) = False)

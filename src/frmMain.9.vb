@@ -77,13 +77,13 @@ Partial Public NotInheritable Class frmMain
         ' width it actually shaded, e.g. 20.2 s rather than 20.
         prevLenSeconds = 20.0#
         ' A track shorter than 20 s is previewed whole, so a 12 s file gives 12.
-        If prevLenSeconds > g_Seconds Then prevLenSeconds = g_Seconds
+        If prevLenSeconds > SourceScanInfo.g_Seconds Then prevLenSeconds = SourceScanInfo.g_Seconds
         ' The centre is a fraction counted from 1, so it is never exactly 0. On 0..100, value 49
         ' gives 50/101, about 0.495, and value 0 gives 1/101.
         prevPosCentrePcent = (scrPreviewLocation.Value - scrPreviewLocation.Minimum + 1) / (scrPreviewLocation.Maximum - scrPreviewLocation.Minimum + 1)
 
         ' The width is a fraction of the track. 20 s of 80 s is 0.25.
-        If prevLenSeconds <= g_Seconds Then doGraphHighlight(prevPosCentrePcent, prevLenSeconds / g_Seconds)
+        If prevLenSeconds <= SourceScanInfo.g_Seconds Then doGraphHighlight(prevPosCentrePcent, prevLenSeconds / SourceScanInfo.g_Seconds)
 
         Call setInterface() 'don't call updateParamScroll()
     End Sub
@@ -100,8 +100,8 @@ Partial Public NotInheritable Class frmMain
         ' An empty or inverted range falls back to the whole track.
         If PcentTo <= PcentFrom Then PcentFrom = 0R : PcentTo = 1.0#
         ' Fractions become seconds of g_Seconds. 0.375 of an 80 s track is 30 s.
-        labChPrevFrom.Text = decimalFormat(CStr(Round(PcentFrom * g_Seconds, 4)), 4)
-        labChPrevTo.Text = decimalFormat(CStr(Round(PcentTo * g_Seconds, 4)), 4)
+        labChPrevFrom.Text = decimalFormat(CStr(Round(PcentFrom * SourceScanInfo.g_Seconds, 4)), 4)
+        labChPrevTo.Text = decimalFormat(CStr(Round(PcentTo * SourceScanInfo.g_Seconds, 4)), 4)
     End Sub
 
     ''' <summary>
@@ -137,7 +137,7 @@ Partial Public NotInheritable Class frmMain
         Dim BmpImageRamR As Bitmap
 
         ' The left picture is skipped when i_NonZeroRmsLeft is zero or less.
-        If i_NonZeroRmsLeft > 0 Then
+        If SourceScanInfo.i_NonZeroRmsLeft > 0 Then
 
             BmpImageRamL = SourceImagePlotLeft.fnGfx_PictureBoxToBmpRam(picSrcChL, picSrcChL.Width, picSrcChL.Height)
             trapTop = 0
@@ -166,7 +166,7 @@ Partial Public NotInheritable Class frmMain
             ' shaded columns.
             widthPixels = rightKeepUnderMax - leftKeepOverZero + 1
             ' 101 columns of 400 on an 80 s track gives 20.2 s.
-            prevLenSeconds = widthPixels / BmpImageRamL.Width * g_Seconds
+            prevLenSeconds = widthPixels / BmpImageRamL.Width * SourceScanInfo.g_Seconds
             ' Dividing by Width - 1 maps the last column to exactly 1.0. Column 150 of 400 is
             ' 150/399, about 0.376, or about 30.08 s on 80 s.
             percentWidthGoesAcross = leftKeepOverZero / (BmpImageRamL.Width - 1)
@@ -177,7 +177,7 @@ Partial Public NotInheritable Class frmMain
 
         ' Same steps for the right channel. When both are drawn, the right channel's numbers are
         ' the ones left in prevLenSeconds and the labels.
-        If j_NonZeroRmsRight > 0 Then
+        If SourceScanInfo.j_NonZeroRmsRight > 0 Then
 
             BmpImageRamR = SourceImagePlotRight.fnGfx_PictureBoxToBmpRam(picSrcChR, picSrcChR.Width, picSrcChR.Height)
             trapTop = 0
@@ -196,7 +196,7 @@ Partial Public NotInheritable Class frmMain
             Call SourceImagePlotRight.fnGfx_BmpRamTransparent(BmpImageRamR, leftKeepOverZero, trapTop, rightKeepUnderMax, trapBottom, 0.666R, True)
             Call SourceImagePlotRight.fnGfx_BmpRamToPictureBox(BmpImageRamR, picSrcChR)
             widthPixels = rightKeepUnderMax - leftKeepOverZero + 1
-            prevLenSeconds = widthPixels / BmpImageRamR.Width * g_Seconds
+            prevLenSeconds = widthPixels / BmpImageRamR.Width * SourceScanInfo.g_Seconds
             percentWidthGoesAcross = leftKeepOverZero / (BmpImageRamR.Width - 1)
             percentWidthCountedAcross = rightKeepUnderMax / (BmpImageRamR.Width - 1)
             Call updatePrevLocLabel(percentWidthGoesAcross, percentWidthCountedAcross)
@@ -205,7 +205,7 @@ Partial Public NotInheritable Class frmMain
 
         ' With no channel drawn, PcentTo of zero takes the early branch in updatePrevLocLabel and
         ' both labels show zero.
-        If i_NonZeroRmsLeft <= 0 AndAlso j_NonZeroRmsRight <= 0 Then
+        If SourceScanInfo.i_NonZeroRmsLeft <= 0 AndAlso SourceScanInfo.j_NonZeroRmsRight <= 0 Then
             Call updatePrevLocLabel(0R, 0R)
         End If
 
@@ -224,7 +224,10 @@ Partial Public NotInheritable Class frmMain
         Dim currentPrevPlayStatus As Boolean = userIsPreviewing
         Dim oldSliderValue As Integer = trkParam.Value
         Call setPrevLocCentre()
-        trkParam.Value = oldSliderValue
+        ' InitializeComponent sets the scroll bar while trkParam still holds the designer's 666
+        ' of 0..1000, and setInterface has since narrowed the range; Mono's TrackBar then refuses
+        ' the old value, so it is put back only when it still fits.
+        If oldSliderValue >= trkParam.Minimum AndAlso oldSliderValue <= trkParam.Maximum Then trkParam.Value = oldSliderValue
         userIsPreviewing = currentPrevPlayStatus
     End Sub
 
