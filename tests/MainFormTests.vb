@@ -1,0 +1,218 @@
+Imports System.Linq
+Imports System.Reflection
+
+' frmMain's tests share the static level tables and one X display with the other tests.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' Tests of frmMain as its handlers drive it: open, measure, pick an effect and output, preview,
+' process one file or a folder. Each test shows its own form under Xvfb; a timer closes every
+' modal window the code opens (the demo notice on load, the messages after a run). Dialogs are
+' skipped by handing the members what a dialog would answer.
+Public Class MainFormTests
+    Implements IDisposable
+
+    Private Const Rate As Integer = 22050
+    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "dms_main_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly form As frmMain
+    Private WithEvents closer As New Timer With {.Interval = 100}
+    Private shown As Integer
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        closer.Start()
+        form = New frmMain
+        form.Show() ' frmMain_Load: the demo notice, the player, the defaults
+        ' Each repaint of the bar inside the scans' DoEvents costs Mono ~13 ms (1.5 s a file).
+        form.prgFileProcess.Visible = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Close()
+        closer.Dispose()
+        Directory.Delete(folder, True)
+    End Sub
+
+    ' Under Mono a MessageBox is a modal Form (MessageBox+MessageBoxForm); closing it answers Cancel.
+    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToArray()
+            f.Close()
+            shown += 1
+        Next
+    End Sub
+
+    Private Function fnField(ByVal name As String) As Object
+        Return GetType(frmMain).GetField(name, Flags).GetValue(form)
+    End Function
+
+    Private Function fnRun(ByVal name As String, ParamArray args() As Object) As Object
+        Return GetType(frmMain).GetMethod(name, Flags).Invoke(form, args)
+    End Function
+
+    ' What cmdOpenFile_Click does with the dialog's answer: AssignOpenFile (its label change runs
+    ' doDetection), then a save name beside the source.
+    Private Sub fnOpen(ByVal name As String, Optional ByVal depth As Short = 16, Optional ByVal channels As Short = 2)
+        Dim src As String = Path.Combine(folder, name)
+        Call New clsWaveFileBuffer7().fnBuff_BufferPut(WaveWrapperTests.fnProgramme(), src, depth, channels, Rate)
+        fnRun("AssignOpenFile", src)
+        fnRun("AssignSaveFileAs", src)
+    End Sub
+
+    Private Shared Function fnPeak(ByVal s() As Short, ByVal toSec As Double) As Double
+        Return s.Take(CInt(toSec * Rate) * 2).Max(Function(x) Math.Abs(CInt(x))) / 32768.0
+    End Function
+
+    <Fact>
+    Public Sub OpeningAWavFillsTheDetailsAndSetsTheSliderRange()
+        form.radInterfaceLimiter.Checked = True
+        Assert.Equal(0, form.trkParam.Minimum)
+        fnOpen("song.wav")
+        Assert.Equal("16 bits", form.labDetBitdepth.Text)
+        Assert.Equal("Stereo", form.labDetChannels.Text)
+        Assert.Equal("22050 hz", form.labDetRate.Text)
+        Assert.Equal("0:00:03.0000", form.labDetLength.Text)
+        Assert.Matches("^Left: -11\.\d\d dB = 27\.\d\d %$", form.labDetRmsLeft.Text)
+        Assert.Matches("^Right: -15\.\d\d dB = 17\.\d\d %$", form.labDetRmsRight.Text)
+        ' The limiter's floor is now the louder side's RMS, 0.27: 100 steps from 38.
+        Assert.InRange(form.trkParam.Minimum, 36, 40)
+        Assert.Equal(100, form.trkParam.Maximum - form.trkParam.Minimum)
+        ' Saving over the source is refused: a stamped name beside it is proposed.
+        Assert.StartsWith(Path.Combine(folder, "song_"), CType(fnField("arrayPathSave"), String())(0))
+    End Sub
+
+    <Theory>
+    <InlineData("radInterfaceLimiter", "fraIfaceLimit", 0.273, 0.999)>
+    <InlineData("radInterfaceAmp", "fraIfaceAmp", 0.001, 1.0)>
+    <InlineData("radInterfaceRMS", "fraIfaceRMS", 0.001, 1.0)>
+    <InlineData("radInterfaceExpander", "fraIfaceNoise", 0.001, 0.0056)>
+    <InlineData("radInterfaceTapeSim", "fraIfaceWarmth", 0.001, 0.999)>
+    <InlineData("radInterfaceWidth", "fraIfaceWidth", 0.001, 0.999)>
+    <InlineData("radInterfaceReverb", "fraIfaceReverb", 0.001, 0.999)>
+    <InlineData("radInterfaceClipper", "fraIfaceClipper", 0.001, 0.999)>
+    <InlineData("radInterfaceDither", "fraIfaceDither", 0.001, 0.999)>
+    Public Sub EachInterfaceShowsItsFrameAndRange(ByVal radio As String, ByVal frame As String, ByVal min As Double, ByVal max As Double)
+        fnOpen("song.wav")
+        CType(form.Controls.Find(radio, True)(0), RadioButton).Checked = True
+        For Each name As String In {"Limit", "Amp", "RMS", "Noise", "Warmth", "Width", "Reverb", "Clipper", "Dither"}
+            Assert.Equal("fraIface" & name = frame, form.Controls.Find("fraIface" & name, True)(0).Visible)
+        Next
+        ' Limiter floor: the louder RMS; gate ceiling: twice the louder noise RMS; amp and RMS end
+        ' at 1, as the demo allows no level above -96 dB (MaxSensibleRmsDb).
+        Assert.Equal(min, CDbl(fnField("DestinationParameterMin")), 3)
+        Assert.Equal(max, CDbl(fnField("DestinationParameterMax")), 3)
+        Assert.Equal(100, form.trkParam.Maximum - form.trkParam.Minimum)
+    End Sub
+
+    ' The source is 24-bit mono, so "as the source" differs from the default 16-bit stereo.
+    <Theory>
+    <InlineData("radOutBit08dither", "radOutCh2", 4, 2)>
+    <InlineData("radOutBit08", "radOutCh1", 8, 1)>
+    <InlineData("radOutBit16", "radOutChSrc", 16, 1)>
+    <InlineData("radOutBit24", "radOutCh2", 24, 2)>
+    <InlineData("radOutBit32", "radOutCh1", 32, 1)>
+    <InlineData("radOutBitSrc", "radOutChSrc", 24, 1)>
+    Public Sub OutputDepthAndChannelsFollowTheRadios(ByVal depthRadio As String, ByVal channelRadio As String, ByVal depth As Short, ByVal channels As Short)
+        fnOpen("mono24.wav", 24, 1)
+        CType(form.Controls.Find(depthRadio, True)(0), RadioButton).Checked = True
+        CType(form.Controls.Find(channelRadio, True)(0), RadioButton).Checked = True
+        fnRun("setDstBitdepth")
+        fnRun("setDstChannels")
+        Assert.Equal(depth, CShort(fnField("DestinationBitdepth")))
+        Assert.Equal(channels, CShort(fnField("DestinationChannels")))
+    End Sub
+
+    ' The clipper's range is 0.001..0.999 on 0..100; below the floor the parameter is held at it.
+    <Theory>
+    <InlineData(50, 0.499, "49.90%", "-6.04dB")>
+    <InlineData(0, 0.001, "0.10%", "-60.00dB")>
+    Public Sub SliderPositionGivesTheParameterAndItsLabels(ByVal position As Integer, ByVal parameter As Double, ByVal pcent As String, ByVal db As String)
+        form.radInterfaceClipper.Checked = True
+        form.trkParam.Value = position
+        fnRun("trkParam_Scroll", form.trkParam, EventArgs.Empty)
+        Assert.Equal(parameter, CDbl(fnField("DestinationParameter")), 3)
+        Assert.Equal(pcent, form.labEffParamPcent.Text)
+        Assert.Equal(db, form.labEffParamDb.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ProcessingOneFileWritesTheChosenFormatWithTheEffect()
+        fnOpen("song.wav")
+        Dim dst As String = Path.Combine(folder, "out.wav")
+        fnRun("AssignSaveFileAs", dst)
+        form.radInterfaceLimiter.Checked = True
+        form.radOutBit24.Checked = True
+        form.radOutCh1.Checked = True
+        form.trkParam.Value = form.trkParam.Minimum ' the ceiling at the source's RMS, 0.27
+        fnRun("trkParam_Scroll", form.trkParam, EventArgs.Empty)
+        form.cmdProcess.PerformClick()
+        Dim info As modWaveFile7.udtWaveFileInformation
+        Dim s() As Short = WaveWrapperTests.fnReadWav(dst, info)
+        Assert.Equal(CShort(24), info.cSignificantBitsPerSample)
+        Assert.Equal(CShort(1), info.aNumberOfChannels)
+        Assert.InRange(info.eLengthInSeconds, 2.99, 3.01)
+        Assert.InRange(fnPeak(s, 2), 0.2, 0.29) ' the mono mix peaks at 0.43 unlimited
+    End Sub
+
+    <Fact>
+    Public Sub BatchMirrorsTheTreeUnderTheDestinationAndLeavesTheSourceAlone()
+        Dim src As String = Path.Combine(folder, "Source")
+        Dim dst As String = Path.Combine(folder, "Out")
+        Directory.CreateDirectory(Path.Combine(src, "Sub"))
+        Directory.CreateDirectory(Path.Combine(src, "Docs"))
+        Directory.CreateDirectory(dst)
+        Dim names() As String = {"a.wav", Path.Combine("Sub", "b.wav"), Path.Combine("Docs", "notes.txt")}
+        WaveWrapperTests.fnWriteWav(Path.Combine(src, names(0)), WaveWrapperTests.fnProgramme())
+        WaveWrapperTests.fnWriteWav(Path.Combine(src, names(1)), WaveWrapperTests.fnProgramme())
+        File.WriteAllText(Path.Combine(src, names(2)), "liner notes")
+        Dim before As Byte()() = names.Select(Function(n) File.ReadAllBytes(Path.Combine(src, n))).ToArray()
+
+        form.radFileBatch.Checked = True
+        form.chkBatchSubs.Checked = True
+        form.radInterfaceLimiter.Checked = True
+        form.radOutBit08.Checked = True
+        GetType(frmMain).GetField("folPathOpen", Flags).SetValue(form, src)
+        GetType(frmMain).GetField("folPathSave", Flags).SetValue(form, dst)
+        fnRun("cmdProcess_Click", form.cmdProcess, EventArgs.Empty)
+
+        For i As Integer = 0 To 2
+            Assert.Equal(before(i), File.ReadAllBytes(Path.Combine(src, names(i))))
+        Next
+        Assert.Equal(3, Directory.GetFiles(src, "*", SearchOption.AllDirectories).Length)
+        For Each wav As String In names.Take(2)
+            Dim info As modWaveFile7.udtWaveFileInformation
+            WaveWrapperTests.fnReadWav(Path.Combine(dst, "Source", wav), info)
+            Assert.Equal(CShort(8), info.cSignificantBitsPerSample)
+            Assert.Equal(CShort(2), info.aNumberOfChannels)
+            Assert.InRange(info.eLengthInSeconds, 2.99, 3.01)
+        Next
+        Assert.Equal("liner notes", File.ReadAllText(Path.Combine(dst, "Source", names(2))))
+        Assert.Equal(2, shown) ' the demo notice and "done": no folder-copy failure
+    End Sub
+
+    <Fact>
+    Public Sub PreviewBuildsFourClipsAndTheMixFollowsTheSlider()
+        fnOpen("song.wav")
+        form.radInterfaceLimiter.Checked = True ' Type II preset: 83% of the slider
+        form.cmdPreviewPlay.PerformClick() ' buildGenerics, then buildPreviews and initPreviews
+        Dim clips As Short()() = {"tmpWavSrcSegment", "tmpWavDst1", "tmpWavDst2", "tmpWavDst3"}.Select(Function(n) WaveWrapperTests.fnReadWav(CStr(fnField(n)), Nothing)).ToArray()
+        Assert.All(clips, Sub(c) Assert.InRange(c.Length, 2 * Rate * 2, 3 * Rate * 2))
+        Assert.InRange(fnPeak(clips(1), 2), 0.2, 0.29) ' min: limited at the source's RMS
+        Assert.InRange(fnPeak(clips(3), 2), 0.55, 0.62) ' max: limited at 0.999
+
+        Dim player As WaveGenix.AudioPlayer = CType(fnField("wgMixer"), WaveGenix.AudioPlayer)
+        Dim tracks() As Integer = {"Bypass", "EffMin", "EffMed", "EffMax"}.Select(Function(n) CInt(fnField("wgMixTrackIndex" & n))).ToArray()
+        Dim volumes As Func(Of Double()) = Function() tracks.Select(Function(t) Math.Round(player.AudioSettingsVolumeGet(t), 2)).ToArray()
+        Assert.True(player.AudioStatusIsPlaying(-1))
+        Assert.Equal({0, 1, 2, 3}, tracks)
+        Assert.Equal({0.0, 0.0, 0.34, 0.66}, volumes())
+        ' The user drags the gimble's slider to the bottom and lets go.
+        form.trkVerticalB.Value = form.trkVerticalB.Minimum
+        fnRun("trkVerticalB_Scroll", form.trkVerticalB, EventArgs.Empty)
+        fnRun("trkVerticalB_MouseUp", form.trkVerticalB, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        Assert.Equal(form.trkParam.Minimum, form.trkParam.Value)
+        Assert.Equal({0.0, 1.0, 0.0, 0.0}, volumes())
+        form.chkBypass.Checked = True
+        Assert.Equal({1.0, 0.0, 0.0, 0.0}, volumes())
+    End Sub
+
+End Class
