@@ -1,6 +1,3 @@
-Imports System.Linq
-Imports System.Reflection
-
 ' frmMain's tests share the static level tables and one X display with the other tests.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
