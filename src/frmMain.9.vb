@@ -310,6 +310,9 @@ Partial Public NotInheritable Class frmMain
         If dblNewTrackbarValue > 1 Then dblNewTrackbarValue = 1
 
         Dim newValue As Integer
+        ' trkParam_ValueChanged stays out while the sliders are set here, so the slider that raised
+        ' the change is not set back from trkParam.
+        trackbarsAreUpdating = True
 
         ' The slider that raised the change is matched by Name and left alone, so its value is not
         ' rewritten mid-drag. Each slider needs a distinct Name.
@@ -353,6 +356,7 @@ Partial Public NotInheritable Class frmMain
             If trkVerticalB.Value <> newValue Then trkVerticalB.Value = newValue
         End If
 
+        trackbarsAreUpdating = False
         ' This runs once, after every slider has been brought into step.
         Call updateParamScroll()
     End Sub
