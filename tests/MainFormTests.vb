@@ -14,6 +14,7 @@ Public Class MainFormTests
     Private ReadOnly form As frmMain
     Private WithEvents closer As New Timer With {.Interval = 100}
     Private shown As Integer
+    Private cancelDuringRun, wrappersCancelled As Boolean
 
     Public Sub New()
         Directory.CreateDirectory(folder)
@@ -32,6 +33,11 @@ Public Class MainFormTests
 
     ' Under Mono a MessageBox is a modal Form (MessageBox+MessageBoxForm); closing it answers Cancel.
     Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
+        ' While a run goes on cmdProcess is hidden and the user can reach cmdCancel beneath it.
+        If cancelDuringRun AndAlso Not form.cmdProcess.Visible Then
+            form.cmdCancel.PerformClick()
+            wrappersCancelled = modWaveWrapper7.fnWrap_IsCancelled_Get()
+        End If
         For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToArray()
             f.Close()
             shown += 1
@@ -210,6 +216,53 @@ Public Class MainFormTests
         Assert.Equal({0.0, 1.0, 0.0, 0.0}, volumes())
         form.chkBypass.Checked = True
         Assert.Equal({1.0, 0.0, 0.0, 0.0}, volumes())
+    End Sub
+
+    <Fact>
+    Public Sub TypePresetMovesTheSliderAndBringsTheGimbleParameterAndLabelIntoStep()
+        form.radInterfaceClipper.Checked = True
+        form.cmdGimbleType1.PerformClick()
+        Dim gimbleAtTypeI As Integer = form.trkVerticalB.Value
+        form.cmdGimbleType2.PerformClick()
+        Assert.Equal(83, form.trkParam.Value)
+        Assert.NotEqual(gimbleAtTypeI, form.trkVerticalB.Value)
+        Dim parameter As Double = CDbl(fnField("DestinationParameter"))
+        Assert.InRange(parameter, 0.82, 0.84)
+        Assert.Equal(FormatNumber(100 * parameter, 2) & "%", form.labEffParamPcent.Text)
+    End Sub
+
+    <Fact>
+    Public Sub CancelStopsABatchBeforeAnyFurtherOutput()
+        Dim src As String = Path.Combine(folder, "Source")
+        Dim dst As String = Path.Combine(folder, "Out")
+        Directory.CreateDirectory(dst)
+        Directory.CreateDirectory(src)
+        For Each name As String In {"a.wav", "b.wav"}
+            WaveWrapperTests.fnWriteWav(Path.Combine(src, name), WaveWrapperTests.fnProgramme())
+        Next
+        File.WriteAllText(Path.Combine(src, "notes.txt"), "liner notes")
+        form.radFileBatch.Checked = True
+        form.radInterfaceReverb.Checked = True
+        GetType(frmMain).GetField("folPathOpen", Flags).SetValue(form, src)
+        GetType(frmMain).GetField("folPathSave", Flags).SetValue(form, dst)
+        cancelDuringRun = True
+        fnRun("cmdProcess_Click", form.cmdProcess, EventArgs.Empty)
+        Assert.True(CBool(fnField("userCancel")))
+        Assert.True(wrappersCancelled)
+        Assert.Empty(Directory.GetFiles(dst, "*", SearchOption.AllDirectories))
+        Assert.Equal(3, Directory.GetFiles(src).Length)
+    End Sub
+
+    ' The right button shows a control's help in the tool tip; the left button shows nothing.
+    <Fact>
+    Public Sub HelpShowsOnTheRightButtonOnly()
+        Dim tip As ToolTip = CType(fnField("toolTipMain"), ToolTip)
+        Dim tipWindow As Control = CType(GetType(ToolTip).GetField("tooltip_window", Flags).GetValue(tip), Control)
+        fnRun("labDetBitdepth_MouseDown", form.labDetBitdepth, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        Assert.DoesNotContain("bit depth", tipWindow.Text)
+        fnRun("labDetBitdepth_MouseDown", form.labDetBitdepth, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+        Assert.Contains("Source bit depth", tipWindow.Text)
+        Assert.True(tipWindow.Visible)
     End Sub
 
 End Class
