@@ -1,16 +1,18 @@
 Partial Module modWaveEffects7
 
     ''' <summary>
-    ''' Channels an effect works on. The letter prefix is the member's number, from a = 0.
+    ''' Channels an effect works on, numbered as the form's channel choice: -1 left, 0 both,
+    ''' 1 right. Both is 0, so an unset udtLxR means both sides (fnWrap_StereoWidth relies on it).
     ''' </summary>
     Public Enum udtLxR
-        a_LeftOnly
+        a_LeftOnly = -1
         b_BothSides
         c_RightOnly
     End Enum
 
     ''' <summary>
-    ''' One channel of an interleaved stereo buffer; left is 0, as fnWrap_Reverb relies on.
+    ''' One channel of an interleaved stereo buffer; left is 0. fnWrap_Reverb hands these values
+    ''' on as udtLxR, where 0 means both sides and 1 the right only.
     ''' </summary>
     Public Enum udtChannelSelect
         a_Only_Channel_Left

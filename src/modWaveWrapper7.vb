@@ -1842,9 +1842,8 @@ PROC_ERR:
         svhVolRmsPrevious = fnWrap_FileInfo(FileSource, sngBitDepth, sngChannels, intSampleRate, intSamplesPerChannel, strPlayTime)
         '
         If Channel = 0 Then
-            ' Unlike the other wrappers, Channel 0 selects the left channel here and a negative
-            ' Channel passes -1. The selection is a modWaveEffects7 udtChannelSelect value, not
-            ' udtLxR.
+            ' Channel 0 passes 0 and a negative Channel -1: handed on as udtLxR, these are both
+            ' sides and the left only, and udtChannelSelect's right (1) is udtLxR's right only.
             udtChannelSelected = udtChannelSelect.a_Only_Channel_Left
         ElseIf Channel < 0 Then
             udtChannelSelected = -1

@@ -156,6 +156,23 @@ Public Class MainFormTests
         Assert.InRange(fnPeak(s, 2), 0.2, 0.29) ' the mono mix peaks at 0.43 unlimited
     End Sub
 
+    ' The reverb works on both channels (the form forces Both for it): most samples of each side
+    ' of the output differ from the source.
+    <Fact>
+    Public Sub ReverbChangesBothChannels()
+        fnOpen("song.wav")
+        Dim dst As String = Path.Combine(folder, "out.wav")
+        fnRun("AssignSaveFileAs", dst)
+        form.radInterfaceReverb.Checked = True
+        form.cmdProcess.PerformClick()
+        Dim src() As Short = WaveWrapperTests.fnProgramme()
+        Dim s() As Short = WaveWrapperTests.fnReadWav(dst, Nothing)
+        For side As Integer = 0 To 1
+            Dim changed As Integer = Enumerable.Range(0, s.Length \ 2).Count(Function(i) s(2 * i + side) <> src(2 * i + side))
+            Assert.InRange(changed, s.Length \ 4, s.Length \ 2)
+        Next
+    End Sub
+
     <Fact>
     Public Sub BatchMirrorsTheTreeUnderTheDestinationAndLeavesTheSourceAlone()
         Dim src As String = Path.Combine(folder, "Source")
