@@ -6,19 +6,15 @@
 Module modWaveAnalysis7
 
     ''' <summary>
-    ''' The noise floor's RMS from the per-block RMS values of one channel: the level that a tenth
-    ''' of the sounding blocks stay at or below. Silent blocks (0) are left out; all silent gives 0.
+    ''' The noise floor's RMS from the per-block RMS values of one channel: the RMS of the quietest
+    ''' sounding block. Silent blocks (0) are left out; all silent gives 0.
     ''' </summary>
     Public Function fnNoiseThreshold(ByRef RmsValues() As Double) As Double
         On Error GoTo Err_Handler
-        Dim Sounding As New List(Of Double)
-        For Each Rms As Double In RmsValues
-            If Rms > 0 Then Sounding.Add(Rms)
-        Next
         fnNoiseThreshold = 0
-        If Sounding.Count = 0 Then Exit Function
-        Sounding.Sort()
-        fnNoiseThreshold = Sounding((Sounding.Count - 1) \ 10)
+        For Each Rms As Double In RmsValues
+            If Rms > 0 And (fnNoiseThreshold = 0 Or Rms < fnNoiseThreshold) Then fnNoiseThreshold = Rms
+        Next
         Exit Function
 Err_Handler:
         On Error Resume Next

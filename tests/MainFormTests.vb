@@ -54,12 +54,24 @@ Public Class MainFormTests
 
     ' What cmdOpenFile_Click does with the dialog's answer: AssignOpenFile (its label change runs
     ' doDetection), then a save name beside the source.
-    Private Sub fnOpen(ByVal name As String, Optional ByVal depth As Short = 16, Optional ByVal channels As Short = 2)
+    Private Sub fnOpen(ByVal name As String, Optional ByVal depth As Short = 16, Optional ByVal channels As Short = 2, Optional ByVal samples() As Short = Nothing)
         Dim src As String = Path.Combine(folder, name)
-        Call New clsWaveFileBuffer7().fnBuff_BufferPut(WaveWrapperTests.fnProgramme(), src, depth, channels, Rate)
+        If samples Is Nothing Then samples = WaveWrapperTests.fnProgramme()
+        Call New clsWaveFileBuffer7().fnBuff_BufferPut(samples, src, depth, channels, Rate)
         fnRun("AssignOpenFile", src)
         fnRun("AssignSaveFileAs", src)
     End Sub
+
+    ' Left a 440 Hz sine of peak 0.5, right a 660 Hz sine of peak 0.25, both under a gain of time.
+    Private Shared Function fnSines(ByVal seconds As Integer, ByVal gain As Func(Of Double, Double)) As Short()
+        Dim s(seconds * Rate * 2 - 1) As Short
+        For i As Integer = 0 To seconds * Rate - 1
+            Dim t As Double = i / Rate
+            s(i * 2) = CShort(32767 * gain(t) * 0.5 * Math.Sin(2 * Math.PI * 440 * t))
+            s(i * 2 + 1) = CShort(32767 * gain(t) * 0.25 * Math.Sin(2 * Math.PI * 660 * t))
+        Next
+        Return s
+    End Function
 
     Private Shared Function fnPeak(ByVal s() As Short, ByVal toSec As Double) As Double
         Return s.Take(CInt(toSec * Rate) * 2).Max(Function(x) Math.Abs(CInt(x))) / 32768.0
@@ -171,6 +183,31 @@ Public Class MainFormTests
             Dim changed As Integer = Enumerable.Range(0, s.Length \ 2).Count(Function(i) s(2 * i + side) <> src(2 * i + side))
             Assert.InRange(changed, s.Length \ 4, s.Length \ 2)
         Next
+    End Sub
+
+    ' The gate's range ends at twice the noise floor, the quietest sounding block; choosing it
+    ' applies Type II (83%). A floor between loud passages is gated (wholly where no 1 s chunk
+    ' overlaps the loud ones, away from the demo's marker tone); a swell with no silence, whose
+    ' quietest blocks (0.11 RMS) lie well below its tenth percentile (0.18), keeps sounding.
+    <Fact>
+    Public Sub NoiseGateQuietensTheFloorAndLeavesASwellSounding()
+        Dim dst As String = Path.Combine(folder, "out.wav")
+        fnOpen("floor.wav", samples:=fnSines(5, Function(t) If(t >= 1 And t < 4, 0.01, 1)))
+        fnRun("AssignSaveFileAs", dst)
+        form.radInterfaceExpander.Checked = True
+        form.cmdProcess.PerformClick()
+        Dim s() As Short = WaveWrapperTests.fnReadWav(dst, Nothing)
+        Assert.Equal(0.0, WaveWrapperTests.fnRms(s, 0, 1.5, 2.5) + WaveWrapperTests.fnRms(s, 1, 1.5, 2.5))
+        Assert.InRange(WaveWrapperTests.fnRms(s, 0, 0, 1), 0.3, 0.4)
+        Assert.InRange(WaveWrapperTests.fnRms(s, 1, 4, 5), 0.15, 0.2)
+
+        fnOpen("swell.wav", samples:=fnSines(5, Function(t) 0.2 + 0.8 * Math.Sqrt(Math.Abs(Math.Sin(Math.PI * t / 2.5)))))
+        fnRun("AssignSaveFileAs", dst)
+        form.cmdGimbleType2.PerformClick() ' the gate is still chosen: its preset again
+        form.cmdProcess.PerformClick()
+        s = WaveWrapperTests.fnReadWav(dst, Nothing)
+        Assert.InRange(WaveWrapperTests.fnRms(s, 0, 0, 5), 0.15, 0.4)
+        Assert.InRange(WaveWrapperTests.fnRms(s, 1, 0, 5), 0.07, 0.2)
     End Sub
 
     <Fact>
