@@ -62,6 +62,14 @@ Public Class MainFormTests
         fnRun("AssignSaveFileAs", src)
     End Sub
 
+    ' What cmdProcess_Click does with the chosen settings, saving to out.wav; the output's samples.
+    Private Function fnProcess(Optional ByRef info As modWaveFile7.udtWaveFileInformation = Nothing) As Short()
+        Dim dst As String = Path.Combine(folder, "out.wav")
+        fnRun("AssignSaveFileAs", dst)
+        form.cmdProcess.PerformClick()
+        Return WaveWrapperTests.fnReadWav(dst, info)
+    End Function
+
     ' Left a 440 Hz sine of peak 0.5, right a 660 Hz sine of peak 0.25, both under a gain of time.
     Private Shared Function fnSines(ByVal seconds As Integer, ByVal gain As Func(Of Double, Double)) As Short()
         Dim s(seconds * Rate * 2 - 1) As Short
@@ -152,16 +160,13 @@ Public Class MainFormTests
     <Fact>
     Public Sub ProcessingOneFileWritesTheChosenFormatWithTheEffect()
         fnOpen("song.wav")
-        Dim dst As String = Path.Combine(folder, "out.wav")
-        fnRun("AssignSaveFileAs", dst)
         form.radInterfaceLimiter.Checked = True
         form.radOutBit24.Checked = True
         form.radOutCh1.Checked = True
         form.trkParam.Value = form.trkParam.Minimum ' the ceiling at the source's RMS, 0.27
         fnRun("trkParam_Scroll", form.trkParam, EventArgs.Empty)
-        form.cmdProcess.PerformClick()
         Dim info As modWaveFile7.udtWaveFileInformation
-        Dim s() As Short = WaveWrapperTests.fnReadWav(dst, info)
+        Dim s() As Short = fnProcess(info)
         Assert.Equal(CShort(24), info.cSignificantBitsPerSample)
         Assert.Equal(CShort(1), info.aNumberOfChannels)
         Assert.InRange(info.eLengthInSeconds, 2.99, 3.01)
@@ -173,12 +178,9 @@ Public Class MainFormTests
     <Fact>
     Public Sub ReverbChangesBothChannels()
         fnOpen("song.wav")
-        Dim dst As String = Path.Combine(folder, "out.wav")
-        fnRun("AssignSaveFileAs", dst)
         form.radInterfaceReverb.Checked = True
-        form.cmdProcess.PerformClick()
+        Dim s() As Short = fnProcess()
         Dim src() As Short = WaveWrapperTests.fnProgramme()
-        Dim s() As Short = WaveWrapperTests.fnReadWav(dst, Nothing)
         For side As Integer = 0 To 1
             Dim changed As Integer = Enumerable.Range(0, s.Length \ 2).Count(Function(i) s(2 * i + side) <> src(2 * i + side))
             Assert.InRange(changed, s.Length \ 4, s.Length \ 2)
@@ -191,21 +193,16 @@ Public Class MainFormTests
     ' quietest blocks (0.11 RMS) lie well below its tenth percentile (0.18), keeps sounding.
     <Fact>
     Public Sub NoiseGateQuietensTheFloorAndLeavesASwellSounding()
-        Dim dst As String = Path.Combine(folder, "out.wav")
         fnOpen("floor.wav", samples:=fnSines(5, Function(t) If(t >= 1 And t < 4, 0.01, 1)))
-        fnRun("AssignSaveFileAs", dst)
         form.radInterfaceExpander.Checked = True
-        form.cmdProcess.PerformClick()
-        Dim s() As Short = WaveWrapperTests.fnReadWav(dst, Nothing)
+        Dim s() As Short = fnProcess()
         Assert.Equal(0.0, WaveWrapperTests.fnRms(s, 0, 1.5, 2.5) + WaveWrapperTests.fnRms(s, 1, 1.5, 2.5))
         Assert.InRange(WaveWrapperTests.fnRms(s, 0, 0, 1), 0.3, 0.4)
         Assert.InRange(WaveWrapperTests.fnRms(s, 1, 4, 5), 0.15, 0.2)
 
         fnOpen("swell.wav", samples:=fnSines(5, Function(t) 0.2 + 0.8 * Math.Sqrt(Math.Abs(Math.Sin(Math.PI * t / 2.5)))))
-        fnRun("AssignSaveFileAs", dst)
         form.cmdGimbleType2.PerformClick() ' the gate is still chosen: its preset again
-        form.cmdProcess.PerformClick()
-        s = WaveWrapperTests.fnReadWav(dst, Nothing)
+        s = fnProcess()
         Assert.InRange(WaveWrapperTests.fnRms(s, 0, 0, 5), 0.15, 0.4)
         Assert.InRange(WaveWrapperTests.fnRms(s, 1, 0, 5), 0.07, 0.2)
     End Sub
