@@ -224,11 +224,9 @@ Partial Public NotInheritable Class frmMain
 
         If stringPath <> "" Then
             Dim tempPathNew As String = stringPath
-            ' The check looks for the source path anywhere in the new path, so a destination
-            ' inside the source folder is refused. While no source folder is set, the old path is
-            ' empty and InStr returns 1, so every choice is refused until a source folder is
-            ' picked.
-            If tempPathNew = tempPathOld OrElse InStr(tempPathNew, tempPathOld) > 0 Then ' check to see if the save path is pointing to the folder that is currently open, or to a sub-folder of it...
+            ' The source folder itself and any folder inside it are refused; a sibling such as
+            ' "Mix2" beside "Mix" is not. While no source folder is set, every choice is taken.
+            If tempPathOld <> "" AndAlso (tempPathNew = tempPathOld OrElse InStr(tempPathNew, tempPathOld & IO.Path.DirectorySeparatorChar) = 1) Then ' check to see if the save path is pointing to the folder that is currently open, or to a sub-folder of it...
                 MsgBox(fnStereoFromMono("pV{3UHk,2-O?HI%35H2-ORHV{%\H{,%*FIO,H{[I?kO>H{%Hk2-?Hka35H>I3H2k>*OFH>k%F%*3-tH3Hk?OOV,HA2O22kH?%V{H>%O(3HO7HWjI%??k,O2UHjI%2->Hk2kV{H>k(3?Hk~HO{H?k*%FH2OFHk*~%??OU5%H{%H?ka35H?%V7HpV{3UHjI%??k,O2UHO%>-3Hk,2-O?H>k%F%,kU?HR*?-O%(k2UH2-ORHV{%\H?{,%*FIO,H{%H2OHR{U5kH?[{%H2kV{%1Hp2O22kHI3HjI%?-3,H?%HRF%,kU?HO{HjI%{U5k{{3Hk2[-ORH2k>*OFHIO%{3I%{?k>HkV7"), MsgBoxStyle.Exclamation, fnStereoFromMono("ppp2O22kH2k>*Ov"))
             Else
                 folPathSave = tempPathNew ' everything's cool, so let's save the new save path

@@ -87,16 +87,16 @@ Partial Public NotInheritable Class frmMain
         setDstChannels()
         setChannelToModify()
 
-        ' A path is assigned only when empty, so the names persist across rebuilds. The name with
-        ' ".wav" appended is the one every later step reads and writes.
+        ' A path is assigned only when empty, so the names persist across rebuilds. The names are
+        ' only made up here; no empty file is left behind for them.
         If (SourceScanInfo.u_TemppathMax = "") Then
-            SourceScanInfo.u_TemppathMax = Path.GetTempFileName & ".wav"
+            SourceScanInfo.u_TemppathMax = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
         End If
         If (SourceScanInfo.v_TemppathMed = "") Then
-            SourceScanInfo.v_TemppathMed = Path.GetTempFileName & ".wav"
+            SourceScanInfo.v_TemppathMed = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
         End If
         If (SourceScanInfo.w_TemppathMin = "") Then
-            SourceScanInfo.w_TemppathMin = Path.GetTempFileName & ".wav"
+            SourceScanInfo.w_TemppathMin = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
 
         End If
 
@@ -200,6 +200,7 @@ Partial Public NotInheritable Class frmMain
         Exit Sub
 skiperror:
         genericsAreReady = False
+        frmAnalysis.Close()
     End Sub
 
     Private Sub killGenerics()
@@ -293,7 +294,8 @@ skiperror:
 
         updateEffParam()
 
-        previewIsReady = True
+        ' Ready only when all four tracks were made, so a failed build is retried on the next Play.
+        previewIsReady = a_Success
     End Sub
 
     Private Sub buildPreviews()
@@ -327,11 +329,11 @@ skiperror:
 
         Dim a_positionInSeconds As Double
 
-        tmpWavSrcSegment = Path.GetTempFileName & ".wav"
-        tmpWavDst1 = Path.GetTempFileName & ".wav"
-        tmpWavDst2 = Path.GetTempFileName & ".wav"
-        tmpWavDst3 = Path.GetTempFileName & ".wav"
-        Dim tmpWavStereoSegment As String = Path.GetTempFileName & ".wav"
+        tmpWavSrcSegment = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
+        tmpWavDst1 = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
+        tmpWavDst2 = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
+        tmpWavDst3 = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
+        Dim tmpWavStereoSegment As String = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
 
         Dim a_chanX As Boolean
         Dim a_chanY As Boolean
@@ -399,8 +401,8 @@ skiperror:
         'get the seconds part
         a_Indaysecs = (Val(Mid(a_Initime, 7, 4))) * 31557600 - 31557600 + (Val(Mid(a_Initime, 1, 2))) * 2629800 - 2629800 + (Val(Mid(a_Initime, 4, 2))) * 24 * 60 * 60 - (24 * 60 * 60) + Val(Mid(a_Initime, 12, 2)) * 60 * 60 - (60 * 60) + Val(Mid(a_Initime, 15, 2)) * 60 - 60 + Val(Mid(a_Initime, 18, 2))
 
-        'primary emergency brake...
-        Do While (wgMixer.AudioStatusIsPlaying(-1) = False)
+        'primary emergency brake... (only a preview that was made can start playing)
+        Do While radFileSingle.Checked AndAlso previewIsReady AndAlso (wgMixer.AudioStatusIsPlaying(-1) = False)
             a_Instr = DateString & "," & TimeString
             ' DateString & "," & TimeString reads "MM-dd-yyyy,HH:mm:ss", so the year starts at 7,
             ' month at 1, day at 4, hour at 12, minute at 15 and second at 18. A year counts as

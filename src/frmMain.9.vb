@@ -67,9 +67,9 @@ Partial Public NotInheritable Class frmMain
         ' The position fraction is held to 0..1.
         If scrValPcent < 0 Then scrValPcent = 0
         If scrValPcent > 1 Then scrValPcent = 1
-        ' Round uses banker's rounding, so 0.5 on 0..100 gives Round(50.5) = 50. Setting Value
-        ' raises ValueChanged when it differs, which runs setPrevLocCentre.
-        scrPreviewLocation.Value = scrPreviewLocation.Minimum + CInt(Round(scrValPcent * (scrPreviewLocation.Maximum - scrPreviewLocation.Minimum + 1), 0))
+        ' 0.5 on 0..100 gives 50 and 1 gives the Maximum. Setting Value raises ValueChanged when it
+        ' differs, which runs setPrevLocCentre.
+        scrPreviewLocation.Value = scrPreviewLocation.Minimum + CInt(Round(scrValPcent * (scrPreviewLocation.Maximum - scrPreviewLocation.Minimum), 0))
     End Sub
 
     Private Sub setPrevLocCentre()

@@ -5,8 +5,7 @@ Public Function fnSoundPlay(ByVal FilePath As String) As Boolean
     
     'Check to be sure this is a wave file...
     Dim DefaultExtension As String = Trim(Right(FilePath, 4))
-    ' Only a lowercase ".wav" ending passes, because this test runs before the path is lowercased.
-    If DefaultExtension <> ".wav" Then GoTo Err_Handler
+    If LCase(DefaultExtension) <> ".wav" Then GoTo Err_Handler
 
     'Make sure the letters are all lower case...
     Dim NewFilePath As String = LCase(FilePath)

@@ -269,6 +269,24 @@ Public Class MainFormTests
         Assert.Equal({1.0, 0.0, 0.0, 0.0}, volumes())
     End Sub
 
+    ' A preview that could not be made is made on the next Play; Play waits on no preview that
+    ' cannot start (the emergency brake gives up only after 15 s).
+    <Fact>
+    Public Sub PlayRetriesAFailedPreviewAndWaitsOnNone()
+        fnOpen("song.wav")
+        Dim src As String = Path.Combine(folder, "song.wav")
+        Dim clock As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        File.Move(src, src & ".away") ' the source is gone for a moment
+        form.cmdPreviewPlay.PerformClick()
+        File.Move(src & ".away", src)
+        form.cmdPreviewPlay.PerformClick()
+        Assert.True(CType(fnField("wgMixer"), WaveGenix.AudioPlayer).AudioStatusIsPlaying(-1))
+        form.radFileBatch.Checked = True ' no preview in batch mode
+        form.cmdPreviewStop.PerformClick()
+        form.cmdPreviewPlay.PerformClick()
+        Assert.InRange(clock.ElapsedMilliseconds, 0, 10000)
+    End Sub
+
     <Fact>
     Public Sub TypePresetMovesTheSliderAndBringsTheGimbleParameterAndLabelIntoStep()
         form.radInterfaceClipper.Checked = True

@@ -233,4 +233,12 @@ Public Class WaveWrapperTests
         Assert.False(modWaveWrapper7.fnWrap_IsMaxSoundPressure(True))
     End Sub
 
+    ' The file is handed to the shell (stubs/explorer.exe on PATH), whatever the case of ".wav".
+    <Fact>
+    Public Sub PlayHandsAWaveOfAnyCaseToTheShell()
+        fnWriteWav(fnPath("SONG.WAV"), fnProgramme())
+        Assert.True(modWavePlay7.fnSoundPlay(fnPath("SONG.WAV")))
+        Assert.False(modWavePlay7.fnSoundPlay(fnPath("notes.txt")))
+    End Sub
+
 End Class
