@@ -233,8 +233,8 @@ ErrorHandler:
         If intBufferBytes < 96 Then GoTo ErrorHandler
         infoOpen.hFilePath = PathOpen
         infoSave.hFilePath = PathSave
-        For intReadFrom As Int32 = intStart To intLimit - intBufferBytes + 1 Step intBufferBytes
-            bytX = modWaveFile7.fnGetFileToRam(infoOpen, intReadFrom, intReadFrom + intBufferBytes - 1, True)
+        For intReadFrom As Int32 = intStart To intLimit Step intBufferBytes
+            bytX = modWaveFile7.fnGetFileToRam(infoOpen, intReadFrom, Math.Min(intReadFrom + intBufferBytes - 1, intLimit), True)
             ' The first chunk copies the source format and starts the new file. The chunk at the
             ' loop bound is passed with the second flag set.
             If intReadFrom = intStart Then

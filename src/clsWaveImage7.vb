@@ -92,6 +92,7 @@ Public Class clsWaveImage7
         DestinationPictureBox.Image = destImageBitmap
         DestinationPictureBox.Refresh()
         destGraphics.Dispose() : destGraphics = Nothing
+        sourceImageBitmap.Dispose()
         Exit Sub
 ErrorHandler:
         On Error Resume Next 'IGNORE ERRORS
@@ -148,6 +149,7 @@ ErrorHandler:
         'CLEAN UP
         fnGfx_BmpFileToBmpRam = dstBitmap
         dstGraphics.Dispose() : dstGraphics = Nothing
+        srcBitmap.Dispose()
         Exit Function
 ErrorHandler:
         On Error Resume Next 'IGNORE ERRORS
@@ -504,6 +506,7 @@ ErrorHandler:
             Next
         End If
         'IMPOSE ONE IMAGE ONTO ANOTHER VIA NEW IMAGE FILE
+        graphicalDraw.Dispose()
         graphicalDraw = Graphics.FromImage(bmpFile)
         ' The back is drawn first so the translucent front blends over it.
         graphicalDraw.DrawImage(SourceImageBitmapBack, 0, 0, bmpFile.Width, bmpFile.Height)
@@ -886,7 +889,9 @@ ErrorHandler:
             ' divides by the current size, so the output still comes out at DestinationWidth ×
             ' DestinationHeight.
             bmpFinal1 = fnGfx_BmpRamResize(bmpImage, 0.5, 0.5) 'DOWNSAMPLE
+            bmpImage.Dispose()
             bmpImage = fnGfx_BmpRamResize(bmpFinal1, 2, 2) 'UPSAMPLE
+            bmpFinal1.Dispose()
         End If
         ' Rotate180FlipX is a vertical flip, which moves the baseline to the top.
         If (FlipImage) Then 'USED FOR SHOWING INVERSE NORMAL WAVEFORMS
@@ -895,6 +900,7 @@ ErrorHandler:
 
         'PREPARE FINAL PRODUCT
         bmpFinal = fnGfx_BmpRamResize(bmpImage, DestinationWidth / bmpImage.Width, DestinationHeight / bmpImage.Height)
+        bmpImage.Dispose()
         fnGfx_BmpRamPlot = bmpFinal
         Exit Function
 
@@ -1163,6 +1169,7 @@ ErrorHandler:
         End If
         ePars.Param(0) = ePar
         dstBitmap.Save(ImageFilePath, getCode, ePars)
+        If (flagResize = True) Then dstBitmap.Dispose()
 ErrorHandler:
         On Error Resume Next 'IGNORE ERRORS
     End Sub

@@ -21,7 +21,7 @@ Module modArray
     Public Function fnNum_ArrayClone(ByRef SourceData() As Double) As Double()
         On Error GoTo Err_Clean
         Dim DataOut(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataOut(UBound(SourceData))
             ' BlockCopy counts bytes, not elements, so the length comes from ByteLength (8 bytes
             ' per Double).
@@ -33,7 +33,7 @@ Module modArray
 Err_Clean:
         On Error Resume Next
         Dim DataBack(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataBack(UBound(SourceData))
             BlockCopy(SourceData, 0, DataBack, 0, ByteLength(SourceData))
         End If
@@ -153,7 +153,7 @@ Err_Clean:
 Err_Clean:
         On Error Resume Next
         Dim DataBack(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataBack(UBound(SourceData))
             BlockCopy(SourceData, 0, DataBack, 0, ByteLength(SourceData))
         End If
@@ -208,7 +208,7 @@ Err_Clean:
 Err_Clean:
         On Error Resume Next
         Dim DataBack(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataBack(UBound(SourceData))
             BlockCopy(SourceData, 0, DataBack, 0, ByteLength(SourceData))
         End If
@@ -310,7 +310,8 @@ Err_Clean:
                         End If
                     Next X1
                     'Populate the Y candle data into an array of Double
-                    If UBound(Candles) >= 2 Then
+                    If UBound(Candles) = 0 Then : fnNum_ArrayShrink = New Double() {Candles(0).d_yAverage} : Exit Function : End If
+                    If UBound(Candles) >= 1 Then
                         ReDim Wicks(UBound(Candles))
                         X2 = 0
                         ' An inner candle whose average is above both neighbours is a peak and
@@ -390,7 +391,7 @@ Err_Clean:
 Err_Clean:
         On Error Resume Next
         Dim DataBack(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataBack(UBound(SourceData))
             BlockCopy(SourceData, 0, DataBack, 0, ByteLength(SourceData))
         End If
@@ -536,7 +537,7 @@ Err_Clean:
         MsgBox("Error in interpolation function!")
         On Error Resume Next
         Dim DataBack(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataBack(UBound(SourceData))
             BlockCopy(SourceData, 0, DataBack, 0, ByteLength(SourceData))
         End If
@@ -600,7 +601,7 @@ Err_Clean:
 Err_Clean:
         On Error Resume Next
         Dim DataBack(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataBack(UBound(SourceData))
             BlockCopy(SourceData, 0, DataBack, 0, ByteLength(SourceData))
         End If
@@ -647,7 +648,7 @@ Err_Clean:
 Err_Clean:
         On Error Resume Next
         Dim DataBack(0) As Double
-        If (UBound(SourceData) > 0) Then
+        If (UBound(SourceData) >= 0) Then
             ReDim DataBack(UBound(SourceData))
             BlockCopy(SourceData, 0, DataBack, 0, ByteLength(SourceData))
         End If
@@ -811,9 +812,9 @@ Cleanup:
             ' Randomize seeds from the system timer, so each call gives a different order.
             Randomize()
             For X = 0 To UBound(SourceData)
-                ' Rnd returns a value below 1 and the assignment to Integer rounds, so the index
-                ' stays within 0 to UBound.
-                Random = Rnd(1) * Ub
+                ' Each place takes an item picked evenly from itself to the end (Rnd is below 1,
+                ' so Int keeps the index within X to UBound).
+                Random = X + Int(Rnd(1) * (Ub - X + 1))
                 Temp = SourceData(X)
                 SourceData(X) = SourceData(Random)
                 SourceData(Random) = Temp
@@ -1110,12 +1111,12 @@ Err_Clean:
                         End If
                     Next Y
                     ' CounterRow0 is one less than the number found, so a round must find at least
-                    ' MinimumFractals + 2 points to be kept; with the default 3 that is five. A
-                    ' round with fewer ends the search before the ReDim.
+                    ' MinimumFractals + 2 points to go on; with the default 3 that is five. A
+                    ' round with fewer ends the search, keeping only the points it found.
+                    ReDim Preserve TempData(CounterRow0)
                     If CounterRow0 <= MinimumFractals Then
                         Exit For
                     End If
-                    ReDim Preserve TempData(CounterRow0)
                 Next X
             Else
                 For X = 1 To FractalDepth
@@ -1129,10 +1130,10 @@ Err_Clean:
                             TempData(CounterRow0) = TempData(Y)
                         End If
                     Next Y
+                    ReDim Preserve TempData(CounterRow0)
                     If CounterRow0 <= MinimumFractals Then
                         Exit For
                     End If
-                    ReDim Preserve TempData(CounterRow0)
                 Next X
             End If
             fnNum_FractalsLegacy = TempData

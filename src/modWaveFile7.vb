@@ -84,9 +84,9 @@ Module modWaveFile7
 
         Dim FirstAudioByte As Integer = ReadInfo.fFirstAudioByte
         Dim LastAudioByte As Integer = ReadInfo.fFirstAudioByte + ReadInfo.gTotalAudioBytes - 1
-        ' Taken from the raw arguments, so this is the requested length. Example: From 1, To 100
-        ' gives 100 bytes.
-        Dim TotalSelectedBytes As Integer = AudioByteTo - AudioByteFrom + 1
+        ' Taken from the raw arguments, so this is the requested length; a From of -1 counts as 1.
+        ' Example: From 1, To 100 gives 100 bytes.
+        Dim TotalSelectedBytes As Integer = AudioByteTo - If(AudioByteFrom < 0, 1, AudioByteFrom) + 1
         Dim SelectFrom As Integer
         Dim SelectTo As Integer
 
@@ -636,7 +636,7 @@ Err_Handler:
                 'Get Known Values...
                 Select Case ApplyZeroPadding
                     Case True
-                        'This adds a full block of zero valued bytes to the END
+                        'This fills the last block with zero valued bytes at the END
                         'OF THE FILE, in order for the first byte at the end to
                         'be in shift or "byte alignment".  This nicely matches the
                         'major programming views for reading this file...
@@ -645,7 +645,7 @@ Err_Handler:
                         If NumberOfExtras > 0 Then
                             PutData = 0
                             Dim c As Integer
-                            For c = 1 To NumberOfExtras
+                            For c = 1 To FileHeader.jBlockAlign - NumberOfExtras
                                 FilePut(FileNum(0), PutData, LOF(FileNum(0)) + 1)
                             Next
                         End If

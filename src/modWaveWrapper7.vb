@@ -591,9 +591,8 @@ PROC_ERR:
                 If udtAudioInfo.d_Samplerate > 0 Then
                     ' This is the total data size. For example, 44100 samples per channel at 2
                     ' channels and 16 bits gives 44100 × 2 × 16 \ 8 = 176400. The product is
-                    ' Integer arithmetic, so a result above Integer.MaxValue raises an overflow
-                    ' that ends in the failure result.
-                    udtAudioInfo.e_BytesPerChannel = intSamplesPerChannel * sngChannels * sngBitDepth \ 8
+                    ' taken in Long, so a long file does not overflow before the division.
+                    udtAudioInfo.e_BytesPerChannel = CLng(intSamplesPerChannel) * sngChannels * sngBitDepth \ 8
                     udtAudioInfo.f_SamplesPerChannel = intSamplesPerChannel
                     udtAudioInfo.g_Seconds = intSamplesPerChannel / intSampleRate
                     udtAudioInfo.h_TimeString = strPlayTime
@@ -609,9 +608,9 @@ PROC_ERR:
                     udtAudioInfo.r_NoiseRmsLeft = 0
                     udtAudioInfo.s_NoiseRmsRight = 0
                     udtAudioInfo.t_NoiseRmsBoth = 0
-                    udtAudioInfo.u_TemppathMax = System.IO.Path.GetTempFileName() & ".wav"
-                    udtAudioInfo.v_TemppathMed = System.IO.Path.GetTempFileName() & ".wav"
-                    udtAudioInfo.w_TemppathMin = System.IO.Path.GetTempFileName() & ".wav"
+                    udtAudioInfo.u_TemppathMax = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName() & ".wav")
+                    udtAudioInfo.v_TemppathMed = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName() & ".wav")
+                    udtAudioInfo.w_TemppathMin = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName() & ".wav")
                     Call objBufferVolRms.fnBuff_BufferSeconds_Set(dblBuffDurationSecs)
 
                     ' This is a first estimate of the block count. For 5 s at 0.0425 s, 117.6

@@ -25,6 +25,7 @@ Public Class WaveFileTests
             Assert.Equal(4000, back.gTotalAudioBytes)
             Assert.Equal(2000, back.dNumberOfSamples)
             Assert.Equal(audio, read)
+            Assert.Equal(audio.Take(100), modWaveFile7.fnGetFileToRam(back, -1, 100)) ' from the start to byte 100
         Finally
             IO.File.Delete(path)
         End Try

@@ -182,7 +182,7 @@ Public Class WaveWrapperTests
         modWaveWrapper7.fnWrap_FileSegment(owner, src, 0.5, 1.0, dst, 16, 2)
         Dim info As modWaveFile7.udtWaveFileInformation
         fnReadWav(dst, info)
-        Assert.InRange(info.eLengthInSeconds, 0.95, 1.0)
+        Assert.InRange(info.eLengthInSeconds, 0.999, 1.001)
     End Sub
 
     <Fact>
