@@ -320,7 +320,7 @@ L1:
                 dblMusicWave = 0.0618034 * dblMusicWave
                 dblWeightPrimary = 1 - (0.0618034) + dblMusicWave
                 dblWeightSecondary = 1 - (dblMusicWave)
-                dblCurrentTime = dblCurrentTime + dblTimeDelta
+                dblCurrentTime = dblCurrentTime + dblTimeDelta * packSize
 
                 dstDelay(i) = dstDelay(i) * dblWeightPrimary
                 dstDelay(i + 1) = dstDelay(i + 1) * dblWeightSecondary

@@ -197,7 +197,8 @@ L1:
         If SampleRibbonLength <= 0 Then SampleRibbonLength = CInt(Round(SampleBufferMonoLength * FX_Fade_MinimumPercent * 2, 0))
         If SampleRibbonLength > SampleBufferMonoLength Then SampleRibbonLength = SampleBufferMonoLength
 
-        SampleRibbonEnd = SampleRibbon - SampleRibbonLength + 2
+        ' An odd length is taken down to even, so the loops start on the channel they fade.
+        SampleRibbonEnd = SampleRibbon - (SampleRibbonLength \ 2) * 2 + 2
 
         pulse = 2 * PI
         pulse_step = 1 / SampleRibbonLength
@@ -332,8 +333,8 @@ L1:
         If dblPercentB < 0 Then dblPercentB = 0
         If dblPercentB > 1 Then dblPercentB = 1
 
-        ' Even with both gains at 1, two full-scale samples sum to about 65468. CShort rejects
-        ' that, and the whole call returns the L1 copy of A.
+        ' Even with both gains at 1, two full-scale samples sum to about 65468, so each sum is
+        ' clipped to the Short range.
         dblPercentA = 0.999 * dblPercentA
         dblPercentB = 0.999 * dblPercentB
 
@@ -360,37 +361,37 @@ L1:
                         ' The literal 32768 is an Integer, so the index 0 to 65535 is formed
                         ' without Short overflow. The table path rounds each term before adding
                         ' while the direct path rounds the sum, so the two can differ by one.
-                        NewBuffer(i) = CShort(aVolumeBuffer(srcSamplesA(i) + 32768) + bVolumeBuffer(srcSamplesB(i) + 32768))
+                        NewBuffer(i) = CShort(Max(-32768, Min(32767, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
                         ' Left-only mode writes the mix to the left channel and silences the
                         ' right. Right-only mode does the reverse.
                         NewBuffer(i + 1) = 0
                     Next i
                 Else
                     For i = 0 To UBound(srcSamplesA) - 1 Step 2
-                        NewBuffer(i) = CShort(Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))
+                        NewBuffer(i) = CShort(Max(-32768.0, Min(32767.0, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
                         NewBuffer(i + 1) = 0
                     Next i
                 End If
             Case udtLxR.b_BothSides
                 If bUseBuffer Then
                     For i = 0 To UBound(srcSamplesA)
-                        NewBuffer(i) = CShort(aVolumeBuffer(srcSamplesA(i) + 32768) + bVolumeBuffer(srcSamplesB(i) + 32768))
+                        NewBuffer(i) = CShort(Max(-32768, Min(32767, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
                     Next i
                 Else
                     For i = 0 To UBound(srcSamplesA)
-                        NewBuffer(i) = CShort(Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))
+                        NewBuffer(i) = CShort(Max(-32768.0, Min(32767.0, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
                     Next i
                 End If
             Case udtLxR.c_RightOnly
                 If bUseBuffer Then
                     For i = 1 To UBound(srcSamplesA) Step 2
                         NewBuffer(i - 1) = 0
-                        NewBuffer(i) = CShort(aVolumeBuffer(srcSamplesA(i) + 32768) + bVolumeBuffer(srcSamplesB(i) + 32768))
+                        NewBuffer(i) = CShort(Max(-32768, Min(32767, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
                     Next i
                 Else
                     For i = 1 To UBound(srcSamplesA) Step 2
                         NewBuffer(i - 1) = 0
-                        NewBuffer(i) = CShort(Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))
+                        NewBuffer(i) = CShort(Max(-32768.0, Min(32767.0, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
                     Next i
                 End If
             Case Else : GoTo L1

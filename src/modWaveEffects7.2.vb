@@ -65,12 +65,12 @@ Partial Module modWaveEffects7
                     iLowestValue = 0
                     blnCheck = False
 
-                    ' Equals the loop's upper bound. K lands on it only when UBound is odd, that
-                    ' is, for an even number of positions.
-                    iSamplesFrame = UBound(srcSamples) - 1 + iAdj
+                    ' The channel's last position, on which the loop ends, also for an odd number
+                    ' of positions.
+                    iSamplesFrame = UBound(srcSamples) - ((UBound(srcSamples) + iAdj) Mod 2)
                     ' Stride 2 reads every second position, so interleaved stereo stays on one
                     ' channel. iAdj moves the scan to odd positions for the right channel.
-                    For K = 2 + iAdj To UBound(srcSamples) - 1 + iAdj Step 2 '^ only against adjacent channel
+                    For K = 2 + iAdj To iSamplesFrame Step 2 '^ only against adjacent channel
                         iSample1 = srcSamples(K - 2)
                         iSample2 = srcSamples(K)
                         blnCheck = False
@@ -232,9 +232,9 @@ Partial Module modWaveEffects7
                                             dNow = dNow + 1
                                         Next
                                         ' Unlike the first pass, zero samples are left out of the
-                                        ' count and the mean is not square-rooted.
+                                        ' count.
                                         If dNow > 0 Then
-                                            .f_yRms = .f_yRms / dNow
+                                            .f_yRms = Math.Sqrt(.f_yRms / dNow)
                                             .d_yAbsMax = TableFloat(srcSamples(.c_xMaxMin) + 32768)
                                             If .f_yRms > 0 Then iCycleMed += 1
                                         End If
@@ -247,7 +247,9 @@ Partial Module modWaveEffects7
 
                     End If
 
-                    ' The scan always passes 2 channels.
+                    ' fnFractals compares the g_yRmsAverage that fnPeakRmsAverage fills. The scan
+                    ' always passes 2 channels.
+                    fnPeakRmsAverage(udtWork)
                     fnFractals(udtWork, iRateHz, 2)
 
                     fnPeakScanLegacy = udtWork
@@ -643,7 +645,7 @@ PROC_ERR:
                 If srcSamples(i) < 0 And srcSamples(i + 2) > 0 Then iStepping = i + 2 : Exit For
             Next
             If iStepping > 0 + iStartIndex Then
-                For i = iStepping + iStartIndex To UBound(srcSamples) - (3 - iStartIndex) Step 2 '^ mono or stereo? deep seek for 2 or 1 channels to consider
+                For i = iStepping To UBound(srcSamples) - (3 - iStartIndex) Step 2 '^ mono or stereo? deep seek for 2 or 1 channels to consider
                     If srcSamples(i) < 0 And srcSamples(i + 2) > 0 Then
                         iCyclesCount += 1 '^ first attempt is in stepping
                         iEndIndex = i '^ see last occurrecnce for that cycle

@@ -158,6 +158,7 @@ Partial Module modWaveEffects7
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((smpUpperBound16 * dblSource), 0)
                                     If dblSource > smpUpperBound16 Then dblSource = smpUpperBound16
+                                    Rest(iSampleL) = CShort(dblSource)
                                 End If
 
                             End If
@@ -188,6 +189,7 @@ Partial Module modWaveEffects7
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((32768 * dblSource), 0)
                                     If dblSource < smpLowerBound16 Then dblSource = smpLowerBound16
+                                    Rest(iSampleL) = CShort(dblSource)
                                 End If
 
                             End If
@@ -242,6 +244,7 @@ Partial Module modWaveEffects7
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((smpUpperBound16 * dblSource), 0)
                                     If dblSource > smpUpperBound16 Then dblSource = smpUpperBound16
+                                    Rest(iSampleL) = CShort(dblSource)
                                 End If
 
                             End If
@@ -272,6 +275,7 @@ Partial Module modWaveEffects7
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((32768 * dblSource), 0)
                                     If dblSource < smpLowerBound16 Then dblSource = smpLowerBound16
+                                    Rest(iSampleL) = CShort(dblSource)
                                 End If
 
                             End If
@@ -358,7 +362,7 @@ Partial Module modWaveEffects7
                 dblSampleB = Rest(iSampleL) * dblMixB
 
                 'Rest mixing by averaging method
-                dblSampleR = Math.Round(((dblSampleA + dblSampleB) / 2), 0)
+                dblSampleR = Math.Round((dblSampleA + dblSampleB), 0)
 
                 If dblSampleR > (smpUpperBound16 * 1) Then dblSampleR = (smpUpperBound16 * 1)
                 If dblSampleR < (smpLowerBound16 * 1) Then dblSampleR = (smpLowerBound16 * 1)
@@ -1009,6 +1013,7 @@ InputProblem:
         Next i0
         X(i).b_Cross_xTo = iLoopEnd
         If i = 0 Then
+            ReDim Preserve X(0)
             X(0).c_Max_yValue = 0
         Else
 

@@ -120,8 +120,8 @@ Partial Module modWaveEffects7
         'limit the impact of non meaningful samples
         sngMeanDiff = 0
         ' lngCounter is zero only when every pair with both channels nonzero was equal or exactly
-        ' opposite. sngMeanDiff then stays exactly 0, which selects the plain averaging branch
-        ' below.
+        ' opposite. sngMeanDiff then stays exactly 0, which selects plain averaging below unless
+        ' most pairs are opposite.
         If lngCounter > 0 Then
             'calculate semi average difference without allowing octaves
             sngMeanDiff = (sngDifferenceMeanAmplitude / lngCounter) / 2
@@ -183,7 +183,7 @@ Partial Module modWaveEffects7
         sngL = 0
         sngR = 0
         sngM = 0
-        If sngMeanDiff = 0 Then
+        If sngMeanDiff = 0 And dblPcntLoRo <= 0.5 Then
             For i = 0 To UBound(srcSamples) - 1 Step 2
                 ' Samples are offset by 32768 so -32768..32767 index TableFloat at 0..65535.
                 sngL = TableFloat(srcSamples(i) + 32768)
@@ -211,7 +211,7 @@ Partial Module modWaveEffects7
             Next i
             fnVolMonoSafe = dstSamples
             Exit Function
-        ElseIf sngMeanDiff > 0 Then
+        Else
 
             ' More than half of all pairs, silent ones included in the denominator, must be exact
             ' opposites before phase-aware averaging is used.

@@ -224,7 +224,7 @@ Partial Module modWaveEffects7
                     End If
                 Next x
 
-                If l < 0 Then GoTo skipSpecial
+                If l < 0 Then GoTo doLow
 
                 'special i hate this
                 If l >= 2 Then
@@ -324,6 +324,7 @@ Partial Module modWaveEffects7
                     Next l
                 End If
 
+doLow:
                 'do low next
                 l = -1
                 ' The right (odd) channel starts at 1. The bound UBound - 2 keeps x + 2 at or
@@ -342,7 +343,7 @@ Partial Module modWaveEffects7
                     End If
                 Next x
 
-                If l < 0 Then GoTo skipSpecial
+                If l < 0 Then Exit Select
 
                 'special i hate this
                 If l >= 3 Then
@@ -571,9 +572,9 @@ Partial Module modWaveEffects7
         fnVolumeLimit = srOutput
         Exit Function
 
-' skipSpecial has no code of its own and falls straight into skipAll. So when a channel has no
-' sign change at all, the whole call returns an unaltered copy of the input. In b_BothSides this
-' throws away the left channel's finished work if the right channel then finds no crossing.
+' skipSpecial has no code of its own and falls straight into skipAll. So when the selected
+' channel has no sign change at all, the whole call returns an unaltered copy of the input. In
+' b_BothSides such a channel is left as it is and the other one is still limited.
 skipSpecial:
         ' ack!
 
@@ -714,8 +715,8 @@ skipAll: ' do this always
 #Region "Harmonic Warmth"
 
     ''' <summary>
-    ''' Returns a copy. The source is returned unchanged when either channel's first peak-scan entry
-    ''' has f_yRms &lt;= 0, or when dblStrength is outside (0, 1]. RMS matching runs only when both
+    ''' Returns a copy. The source is returned unchanged when each selected channel's first peak-scan
+    ''' entry has f_yRms &lt;= 0, or when dblStrength is outside (0, 1]. RMS matching runs only when both
     ''' addHarmonicWarmth and bMatchRms are set.
     ''' </summary>
     Public Function fnVolumeClip(ByRef srcSamples() As Short, ByVal intSampleRate As Integer, Optional ByVal dblStrength As Double = 0.5, Optional ByVal uChannels As udtLxR = modWaveEffects7.udtLxR.b_BothSides, Optional ByVal addHarmonicWarmth As Boolean = False, Optional ByVal bMatchRms As Boolean = False) As Short()
@@ -760,9 +761,9 @@ skipAll: ' do this always
         dblAvgTopPeakRms_Left = udtPeaksLeft(0).f_yRms
         dblAvgTopPeakRms_Right = udtPeaksRight(0).f_yRms
 
-        ' This checks both channels even when only one is selected, so silence on either side
-        ' skips the effect for both.
-        If dblAvgTopPeakRms_Left <= 0.0 Or dblAvgTopPeakRms_Right <= 0.0 Then ' it would seem we are in silence
+        ' Only the selected channels are checked, and the effect is skipped when all of them are
+        ' silent; a silent channel that is processed has no peaks to clamp and stays as it is.
+        If (dblAvgTopPeakRms_Left <= 0.0 Or uChannels = modWaveEffects7.udtLxR.c_RightOnly) And (dblAvgTopPeakRms_Right <= 0.0 Or uChannels = modWaveEffects7.udtLxR.a_LeftOnly) Then ' it would seem we are in silence
             ReDim srcReturn(UBound(srcSamples))
             Buffer.BlockCopy(srcSamples, 0, srcReturn, 0, Buffer.ByteLength(srcSamples))
             fnVolumeClip = srcReturn

@@ -385,9 +385,7 @@ out_of_memory:
                     For i = 1 To UBound(udtCrossings) - 3 Step 4
                         If Rnd(1) < 0.333R Then
                             fltCompensator = udtCrossings(i).b_AbsoluteMax
-                            ' The right-only case uses a milder range, 1.0 down to 0.85, so
-                            ' strength 0.5 gives 0.925 here rather than 0.875.
-                            fltOffset = 0.85R + 0.15R * dblStrength
+                            fltOffset = 0.75R + 0.25R * dblStrength
                             For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i + 3).a_IndexAmp.b_Index_To Step 2
                                 shtSource(i2) = CShort(shtSource(i2) * fltOffset)
                             Next i2

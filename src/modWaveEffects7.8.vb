@@ -55,7 +55,7 @@ Partial Module modWaveEffects7
                         srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                     Next
 
-                    For intX = UBound(srcNew) - 3 To 2 Step 2
+                    For intX = UBound(srcNew) - 3 To 2 Step -2
                         srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                     Next
 
@@ -101,7 +101,7 @@ Partial Module modWaveEffects7
                             srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                         Next
 
-                        For intX = UBound(srcNew) - 3 To 2 Step 2
+                        For intX = UBound(srcNew) - 3 To 2 Step -2
                             srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                         Next
 
@@ -140,7 +140,7 @@ Partial Module modWaveEffects7
                             srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                         Next
 
-                        For intX = UBound(srcNew) - 2 To 3 Step 2
+                        For intX = UBound(srcNew) - 2 To 3 Step -2
                             srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                         Next
 
@@ -180,7 +180,7 @@ Partial Module modWaveEffects7
                             srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                         Next
 
-                        For intX = UBound(srcNew) - 2 To 3 Step 2
+                        For intX = UBound(srcNew) - 2 To 3 Step -2
                             srcNew(intX) = (srcNew(intX - 2) \ 2) + (srcNew(intX + 2) \ 2)
                         Next
 
@@ -687,8 +687,8 @@ PROC_ERR:
             If intSpreadRcalc >= UBound(srcNew) Then Return srcNew
 
             ' ((L + R) * 2) \ 2 equals L + R, e.g. 44100 + 44100 = 88200. The checks above test
-            ' each spread alone, so a buffer shorter than this sum makes the echo loops index past
-            ' the end, and the call returns the copy from PROC_ERR.
+            ' each spread alone, so on a buffer shorter than this sum the head loops stop at its
+            ' end, and a pass whose far delay passes the end adds no echoes.
             intBpmSpreadCompensation = ((intSpreadLcalc + intSpreadRcalc) * 2) \ 2
 
             intDelayNear = 0
@@ -712,7 +712,7 @@ PROC_ERR:
                 ' 14700/29400, 22050/44100 and 44100/88200.
                 intDelayNear = (CInt(intSpreadLcalc / intPass) \ 2) * 2
                 intDelayFar = (CInt(intBpmSpreadCompensation / intPass) \ 2) * 2
-                For intX1 = 0 To intDelayFar - 2 Step 2
+                For intX1 = 0 To Math.Min(intDelayFar - 2, UBound(srcNew) - 1) Step 2
                     ' The first intDelayFar samples have no far history, so they are pulled toward
                     ' srcNew(0) instead.
                     srcNew(intX1) = srcNew(intX1) * (1 - dblPercentLeftCentre) + srcNew(0) * dblPercentLeftCentre
@@ -739,7 +739,7 @@ PROC_ERR:
             For intPass = intTimes To 1 Step -1
                 intDelayNear = (CInt(intSpreadRcalc / intPass) \ 2) * 2
                 intDelayFar = (CInt(intBpmSpreadCompensation / intPass) \ 2) * 2
-                For intX1 = 1 To intDelayFar - 1 Step 2
+                For intX1 = 1 To Math.Min(intDelayFar - 1, UBound(srcNew)) Step 2
                     srcNew(intX1) = srcNew(intX1) * (1 - dblPercentRightCentre) + srcNew(1) * dblPercentRightCentre
                 Next
                 For intX1 = 1 + intDelayFar To UBound(srcNew) Step 2

@@ -400,7 +400,7 @@ ErrHandler:
                     ' 88200.
                     intDelayLengthTopL = (CType(intSampleDelayL / intIndexCnt, Integer) \ 2) * 2
                     intDelayLengthTopR = (CType(intDelayLengthTopFixed / intIndexCnt, Integer) \ 2) * 2
-                    For intSamplePos = 0 To intDelayLengthTopR - 2 Step 2
+                    For intSamplePos = 0 To Math.Min(intDelayLengthTopR - 2, UBound(srcSamplesProcessed) - 1) Step 2
                         ' No earlier audio exists before the cross tap, so the head is blended
                         ' toward the first left entry instead.
                         srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowLeft)) + (srcSamplesProcessed(0) * hRevLowLeft), Short)
@@ -429,7 +429,7 @@ ErrHandler:
                 Do While intIndexCnt >= 1
                     intDelayLengthTopL = (CType(intSampleDelayR / intIndexCnt, Integer) \ 2) * 2
                     intDelayLengthTopR = (CType(intDelayLengthTopFixed / intIndexCnt, Integer) \ 2) * 2
-                    For intSamplePos = 1 To intDelayLengthTopR - 1 Step 2
+                    For intSamplePos = 1 To Math.Min(intDelayLengthTopR - 1, UBound(srcSamplesProcessed)) Step 2
                         srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowRight)) + (srcSamplesProcessed(1) * hRevLowRight), Short)
                     Next
                     For intSamplePos = 1 + intDelayLengthTopR To UBound(srcSamplesProcessed) Step 2

@@ -150,13 +150,13 @@ Partial Module modWaveEffects7
                 destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.c_ZeroFlatlining
                 sPrev = srcSamples(UBound(srcSamples) - 3 + xOffset)
                 If sPrev > 0 Then
-                    destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.b_ZeroCrossingUpward
-                    If booOnly3types Then destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.e_Negative
+                    destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.d_ZeroCrossingDownward
+                    If booOnly3types Then destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.a_Positive
                 ElseIf sPrev = 0 Then
                     destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.c_ZeroFlatlining
                 Else
-                    destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.d_ZeroCrossingDownward
-                    If booOnly3types Then destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.a_Positive
+                    destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.b_ZeroCrossingUpward
+                    If booOnly3types Then destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.e_Negative
                 End If
             Else
                 destDescribe(UBound(destDescribe) - 1 + xOffset) = udtSampleDescription.e_Negative
@@ -305,7 +305,7 @@ ErrHand:
                     ElseIf peakStyleCounterNegative > peakStyleCounterPositive And peakStyleCounterNegative > peakStyleCounterSilence And peakStyleCounterNegative > peakStyleCounterCycles Then
                         thisPeakStyle = udtBumpStyle.d_TroughNeg
                     ElseIf peakStyleCounterCycles > peakStyleCounterPositive And peakStyleCounterCycles > peakStyleCounterSilence And peakStyleCounterCycles > peakStyleCounterNegative Then
-                        thisPeakStyle = udtBumpStyle.d_TroughNeg
+                        thisPeakStyle = udtBumpStyle.a_CyclePosNeg
                     Else
                         thisPeakStyle = udtBumpStyle.f_Unknown
                     End If
