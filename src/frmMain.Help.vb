@@ -40,7 +40,7 @@ Partial Public NotInheritable Class frmMain
     End Sub
 
 
-    'Help releases (the matching MouseDown handlers are in frmMain.7)
+    'Help releases (the matching MouseDown handlers are in frmMain.Interface)
     Private Sub frmMain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         If e.Button = Windows.Forms.MouseButtons.Right Then revokeHelp()
     End Sub
