@@ -1,5 +1,4 @@
 Option Explicit On
-Imports _DeluxeMasteringSuite.My.Resources
 
 
 

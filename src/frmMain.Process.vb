@@ -1,8 +1,8 @@
-Imports WaveGenixAudioPlayer.modWaveWrapper7
+Imports _DeluxeMasteringSuite.modWaveWrapper7
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports System.Math
-Imports WaveGenixAudioPlayer.modWaveAnalysis7
+Imports _DeluxeMasteringSuite.modWaveAnalysis7
 Imports System.IO
 
 Partial Public NotInheritable Class frmMain

@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports System
 Imports System.Runtime.InteropServices
-Imports WaveGenixAudioPlayer
 
 Partial Module modWaveEffects7
 

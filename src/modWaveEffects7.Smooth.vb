@@ -1,5 +1,3 @@
-Imports WaveGenixAudioPlayer
-
 Partial Module modWaveEffects7
 
 #Region "MASTERING - Phase Shifting (for increased depth or space)"
