@@ -275,28 +275,28 @@ Partial Public NotInheritable Class frmMain
     ''' Each marker is centred on a pixel proportional to its channel's RMS value.
     ''' </summary>
     Private Sub setRmsBarValue(ByVal dblRmsPcentL As Double, ByVal dblRmsPcentR As Double)
-        Dim dblTemp As Double 'need as double for rounding = as precise as possible
+        Dim dblBarFraction As Double 'need as double for rounding = as precise as possible
 
         ' The divisor is Sqrt(0.5)/2, about 0.35355, so that input already fills the bar. For
         ' example, 0.1768 on a 200 px bar gives 0.5 and 100 px.
-        dblTemp = dblRmsPcentL / (Math.Sqrt(0.5) / 2) 'hack for sqrt(rms/2) on single channel
+        dblBarFraction = dblRmsPcentL / (Math.Sqrt(0.5) / 2) 'hack for sqrt(rms/2) on single channel
         ' Values above 1 are clamped so the marker never passes the right edge of the bar.
-        If dblTemp > 1 Then dblTemp = 1 'cannot exceed 1 (ie 100%)
+        If dblBarFraction > 1 Then dblBarFraction = 1 'cannot exceed 1 (ie 100%)
         Dim intPix As Int32
-        intPix = CInt(Math.Round(CDbl(picDetRmsLeft.Width) * dblTemp, 0))
-        Dim pntTemp As Point
+        intPix = CInt(Math.Round(CDbl(picDetRmsLeft.Width) * dblBarFraction, 0))
+        Dim pntMarker As Point
         ' Half the label width, by integer division, is subtracted so the label's centre sits on
         ' the pixel rather than its left edge.
-        pntTemp.X = (picDetRmsLeft.Location.X + intPix) - (labDetRmsPosLeft.Width \ 2)
-        pntTemp.Y = labDetRmsPosLeft.Location.Y
-        labDetRmsPosLeft.Location = pntTemp
+        pntMarker.X = (picDetRmsLeft.Location.X + intPix) - (labDetRmsPosLeft.Width \ 2)
+        pntMarker.Y = labDetRmsPosLeft.Location.Y
+        labDetRmsPosLeft.Location = pntMarker
 
-        dblTemp = dblRmsPcentR / (Math.Sqrt(0.5) / 2) 'hack for sqrt(rms/2) on single channel
-        If dblTemp > 1 Then dblTemp = 1 'cannot exceed 1 (ie 100%)
-        intPix = CInt(Math.Round(CDbl(picDetRmsRight.Width) * dblTemp, 0))
-        pntTemp.X = (picDetRmsRight.Location.X + intPix) - (labDetRmsPosRight.Width \ 2)
-        pntTemp.Y = labDetRmsPosRight.Location.Y
-        labDetRmsPosRight.Location = pntTemp
+        dblBarFraction = dblRmsPcentR / (Math.Sqrt(0.5) / 2) 'hack for sqrt(rms/2) on single channel
+        If dblBarFraction > 1 Then dblBarFraction = 1 'cannot exceed 1 (ie 100%)
+        intPix = CInt(Math.Round(CDbl(picDetRmsRight.Width) * dblBarFraction, 0))
+        pntMarker.X = (picDetRmsRight.Location.X + intPix) - (labDetRmsPosRight.Width \ 2)
+        pntMarker.Y = labDetRmsPosRight.Location.Y
+        labDetRmsPosRight.Location = pntMarker
     End Sub
 
     ''' <summary>
@@ -380,7 +380,7 @@ Partial Public NotInheritable Class frmMain
             ' subfolders, then its matching files, then pushes its subfolders for later.
             sysStack.Push(strRoot)
             Do While sysStack.Count > 0
-                strRoot = CStr(sysStack.Pop)
+                strRoot = sysStack.Pop
                 Try
                     myList.AddRange(IO.Directory.GetDirectories(strRoot))
                     If booIncludeFiles Then myList.AddRange(IO.Directory.GetFiles(strRoot, strFilter))
@@ -500,9 +500,9 @@ Partial Public NotInheritable Class frmMain
     ''' nothing.
     ''' </summary>
     Private Sub invokeHelp(Optional ByVal HelpText As String = "", Optional ByVal HelpTitle As String = "")
-        Dim i As Integer, intLen As Integer, intSpc As Integer, strTmp As String
+        Dim i As Integer, intLen As Integer, intSpc As Integer
         Dim intPause As Integer, strFinal As String, strArr() As String
-        Dim strWrd() As String, j As Integer, intWrdLen As Integer
+        Dim strWrd() As String, j As Integer, intWrdCount As Integer
 
         HelpText = Trim(HelpText)
         If HelpText = "" Then Exit Sub
@@ -515,22 +515,20 @@ Partial Public NotInheritable Class frmMain
 
         strWrd = Split(strFinal, " ")
         If strWrd Is Nothing Then
-            intWrdLen = 1
+            intWrdCount = 1
         Else
-            intWrdLen = 1 + UBound(strWrd)
+            intWrdCount = 1 + UBound(strWrd)
         End If
 
-        Dim dblWpms As Double = 2.75
+        Dim dblWordsPerSec As Double = 2.75
         ' The display time is based on 2.75 words per second. For example, 55 words give 55 * 1000
         ' / 2.75 = 20000 ms.
-        intPause = CInt(Math.Round(intWrdLen * 1000 / dblWpms, 0))
+        intPause = CInt(Math.Round(intWrdCount * 1000 / dblWordsPerSec, 0))
         If intPause < 1 Then Exit Sub
 
         'batch up new lines into line breaks with single character separators
-        strTmp = Replace(strFinal, vbNewLine, vbCr)
-        strFinal = strTmp
-        strTmp = Replace(strFinal, vbLf, vbCr)
-        strFinal = strTmp
+        strFinal = Replace(strFinal, vbNewLine, vbCr)
+        strFinal = Replace(strFinal, vbLf, vbCr)
 
         '[1] look for long lines, some kind of limit?
         intLen = 64

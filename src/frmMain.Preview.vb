@@ -102,8 +102,8 @@ Partial Public NotInheritable Class frmMain
 
         ' Generics are always rendered at 16 bit, 2 channels, whatever the destination settings.
         ' buildPreviews passes its own depth and channel values when cutting clips from them.
-        Dim a_preprocessIfaceA As Short = 16
-        Dim a_preprocessIfaceC As Short = 2
+        Dim a_preprocessBitdepth As Short = 16
+        Dim a_preprocessChannels As Short = 2
 
         Dim a_processingParamMax As Double = DestinationParameterMax
         ' Midpoint of the range. For example, min 0.2 and max 1.8 give 1.0.
@@ -117,21 +117,21 @@ Partial Public NotInheritable Class frmMain
             ' Values up to 1 go through c_Decreaser and larger ones through b_Booster. With min
             ' 0.5 and max 2, min uses c_Decreaser while med (1.25) and max use b_Booster.
             If (a_processingParamMax <= 1) Then
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             Else
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             End If
 
             If (a_processingParamMed <= 1) Then
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             Else
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             End If
 
             If (a_processingParamMin <= 1) Then
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.c_Decreaser, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             Else
-                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+                applyProcessing(SourceScanInfo.a_Filepath, udtEffect.b_Booster, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             End If
         End If
 
@@ -139,51 +139,51 @@ Partial Public NotInheritable Class frmMain
             ' For this effect and the dither, reverb and warmth effects, the min version is a
             ' plain copy of the source and med is a 50/50 mix of max and min, so only one effect
             ' render is needed.
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.j_Clipper, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.j_Clipper, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
 
-            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
+            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessBitdepth, a_preprocessChannels)
         End If
 
         If (fraIfaceDither.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.m_Dither, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.m_Dither, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
 
-            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
+            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessBitdepth, a_preprocessChannels)
         End If
 
         If (fraIfaceReverb.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.l_Reverb, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.l_Reverb, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
-            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
+            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessBitdepth, a_preprocessChannels)
         End If
         ' Limit and RMS render all three strengths directly, with no mixing.
         If (fraIfaceLimit.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA) 'leave mixing processing in...this is a simple algo. 
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA) 'leave mixing processing in...this is a simple algo. 
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.a_Limiter, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
         End If
         If (fraIfaceNoise.Visible = True) Then
             ' Both ends are rendered with the effect, but med is still a 50/50 mix rather than its
             ' own render.
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.f_Noisegate, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.f_Noisegate, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.f_Noisegate, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.f_Noisegate, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
+            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessBitdepth, a_preprocessChannels)
         End If
         If (fraIfaceRMS.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMed, SourceScanInfo.v_TemppathMed, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.g_Targeter, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
         End If
         If (fraIfaceWarmth.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.k_TapeSim, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.k_TapeSim, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
             fnWrap_FileCopy(Me, frmAnalysis.prgAnalysisB, SourceScanInfo.a_Filepath, SourceScanInfo.w_TemppathMin) 'save ourselves some processing time...
-            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
+            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessBitdepth, a_preprocessChannels)
         End If
         If (fraIfaceWidth.Visible = True) Then
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.i_Widener, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.i_Widener, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessIfaceA, a_preprocessIfaceC, frmAnalysis.prgAnalysisA)
-            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessIfaceA, a_preprocessIfaceC)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.i_Widener, a_processingParamMax, SourceScanInfo.u_TemppathMax, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
+            applyProcessing(SourceScanInfo.a_Filepath, udtEffect.i_Widener, a_processingParamMin, SourceScanInfo.w_TemppathMin, a_preprocessBitdepth, a_preprocessChannels, frmAnalysis.prgAnalysisA)
+            fnWrap_FileMix(Me, frmAnalysis.prgAnalysisC, SourceScanInfo.u_TemppathMax, SourceScanInfo.w_TemppathMin, SourceScanInfo.v_TemppathMed, 0.5, 0.5, a_preprocessBitdepth, a_preprocessChannels)
         End If
 
         ' This flag must be set before Play is clicked below. cmdPreviewPlay_Click rebuilds
@@ -303,11 +303,11 @@ skiperror:
         setDstChannels()
         setChannelToModify()
 
-        Dim a_preprocessIfaceA As Short = DestinationBitdepth 'determined via calculation
-        Dim a_preprocessIfaceC As Short = DestinationChannels 'determined via calculation
+        Dim a_preprocessBitdepth As Short = DestinationBitdepth 'determined via calculation
+        Dim a_preprocessChannels As Short = DestinationChannels 'determined via calculation
 
         ' Caps the preview depth, so 24 or 32 becomes 16.
-        If (a_preprocessIfaceA > 16) Then a_preprocessIfaceA = 16 'limit the processing bit depth
+        If (a_preprocessBitdepth > 16) Then a_preprocessBitdepth = 16 'limit the processing bit depth
 
         If Not (File.Exists(SourceScanInfo.a_Filepath)) Then
             previewIsReady = False
@@ -335,42 +335,42 @@ skiperror:
         tmpWavDst3 = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
         Dim tmpWavStereoSegment As String = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".wav")
 
-        Dim a_chanX As Boolean
-        Dim a_chanY As Boolean
+        Dim a_cloneLeft As Boolean
+        Dim a_cloneRight As Boolean
 
         ' The source clip is always cut from the original file. In mono mode it is also the input
         ' that fnWrap_ChannelClone combines with each processed clip.
-        a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.a_Filepath, prevPosCentrePcent, prevLenSeconds, tmpWavSrcSegment, a_preprocessIfaceA, a_preprocessIfaceC)
+        a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.a_Filepath, prevPosCentrePcent, prevLenSeconds, tmpWavSrcSegment, a_preprocessBitdepth, a_preprocessChannels)
 
         If (SelectedChannel = 0) Then 'stereo
 
             ' All clips use the same centre and length, so the four tracks stay time aligned when
             ' played together.
-            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.u_TemppathMax, prevPosCentrePcent, prevLenSeconds, tmpWavDst3, a_preprocessIfaceA, a_preprocessIfaceC)
-            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.v_TemppathMed, prevPosCentrePcent, prevLenSeconds, tmpWavDst2, a_preprocessIfaceA, a_preprocessIfaceC)
-            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.w_TemppathMin, prevPosCentrePcent, prevLenSeconds, tmpWavDst1, a_preprocessIfaceA, a_preprocessIfaceC)
+            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.u_TemppathMax, prevPosCentrePcent, prevLenSeconds, tmpWavDst3, a_preprocessBitdepth, a_preprocessChannels)
+            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.v_TemppathMed, prevPosCentrePcent, prevLenSeconds, tmpWavDst2, a_preprocessBitdepth, a_preprocessChannels)
+            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.w_TemppathMin, prevPosCentrePcent, prevLenSeconds, tmpWavDst1, a_preprocessBitdepth, a_preprocessChannels)
 
         Else
             'mono preview...
 
-            a_chanX = False : a_chanY = False
-            ' A negative channel sets the Y flag and a positive one sets the X flag. Zero is
+            a_cloneLeft = False : a_cloneRight = False
+            ' A negative channel sets a_cloneRight and a positive one sets a_cloneLeft. Zero is
             ' handled by the stereo branch and never reaches here.
             If (SelectedChannel < 0) Then
-                a_chanY = True
+                a_cloneRight = True
             ElseIf (SelectedChannel > 0) Then
-                a_chanX = True
+                a_cloneLeft = True
             End If
 
             ' One scratch file is overwritten for each of the three clips and deleted at the end.
-            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.u_TemppathMax, prevPosCentrePcent, prevLenSeconds, tmpWavStereoSegment, a_preprocessIfaceA, a_preprocessIfaceC)
-            fnWrap_ChannelClone(Me, prgFileProcess, tmpWavSrcSegment, tmpWavStereoSegment, tmpWavDst3, a_chanX, a_chanY, a_preprocessIfaceA, a_preprocessIfaceC)
+            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.u_TemppathMax, prevPosCentrePcent, prevLenSeconds, tmpWavStereoSegment, a_preprocessBitdepth, a_preprocessChannels)
+            fnWrap_ChannelClone(Me, prgFileProcess, tmpWavSrcSegment, tmpWavStereoSegment, tmpWavDst3, a_cloneLeft, a_cloneRight, a_preprocessBitdepth, a_preprocessChannels)
 
-            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.v_TemppathMed, prevPosCentrePcent, prevLenSeconds, tmpWavStereoSegment, a_preprocessIfaceA, a_preprocessIfaceC)
-            fnWrap_ChannelClone(Me, prgFileProcess, tmpWavSrcSegment, tmpWavStereoSegment, tmpWavDst2, a_chanX, a_chanY, a_preprocessIfaceA, a_preprocessIfaceC)
+            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.v_TemppathMed, prevPosCentrePcent, prevLenSeconds, tmpWavStereoSegment, a_preprocessBitdepth, a_preprocessChannels)
+            fnWrap_ChannelClone(Me, prgFileProcess, tmpWavSrcSegment, tmpWavStereoSegment, tmpWavDst2, a_cloneLeft, a_cloneRight, a_preprocessBitdepth, a_preprocessChannels)
 
-            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.w_TemppathMin, prevPosCentrePcent, prevLenSeconds, tmpWavStereoSegment, a_preprocessIfaceA, a_preprocessIfaceC)
-            fnWrap_ChannelClone(Me, prgFileProcess, tmpWavSrcSegment, tmpWavStereoSegment, tmpWavDst1, a_chanX, a_chanY, a_preprocessIfaceA, a_preprocessIfaceC)
+            a_positionInSeconds = fnWrap_FileSegment(Me, SourceScanInfo.w_TemppathMin, prevPosCentrePcent, prevLenSeconds, tmpWavStereoSegment, a_preprocessBitdepth, a_preprocessChannels)
+            fnWrap_ChannelClone(Me, prgFileProcess, tmpWavSrcSegment, tmpWavStereoSegment, tmpWavDst1, a_cloneLeft, a_cloneRight, a_preprocessBitdepth, a_preprocessChannels)
         End If
 
         File.Delete(tmpWavStereoSegment)
@@ -391,24 +391,24 @@ skiperror:
         Dim a_storeViewVal As Double = trkParam.Value
 
         'ENSURE THE VSTS ARE NOT PINNING AT MAX PLAY TIME (repeatedly call the vst's process method, but does not seem to effect...
-        Dim a_Initime, a_Instr As String
+        Dim a_Initime, a_Nowtime As String
         Dim a_Indaysecs, a_nowDaysecs As Double
 
         a_Initime = DateString & "," & TimeString
         a_Indaysecs = 0
-        a_Instr = ""
+        a_Nowtime = ""
         a_nowDaysecs = 0
         'get the seconds part
         a_Indaysecs = (Val(Mid(a_Initime, 7, 4))) * 31557600 - 31557600 + (Val(Mid(a_Initime, 1, 2))) * 2629800 - 2629800 + (Val(Mid(a_Initime, 4, 2))) * 24 * 60 * 60 - (24 * 60 * 60) + Val(Mid(a_Initime, 12, 2)) * 60 * 60 - (60 * 60) + Val(Mid(a_Initime, 15, 2)) * 60 - 60 + Val(Mid(a_Initime, 18, 2))
 
         'primary emergency brake... (only a preview that was made can start playing)
         Do While radFileSingle.Checked AndAlso previewIsReady AndAlso (wgMixer.AudioStatusIsPlaying(-1) = False)
-            a_Instr = DateString & "," & TimeString
+            a_Nowtime = DateString & "," & TimeString
             ' DateString & "," & TimeString reads "MM-dd-yyyy,HH:mm:ss", so the year starts at 7,
             ' month at 1, day at 4, hour at 12, minute at 15 and second at 18. A year counts as
             ' 31557600 s (365.25 days) and a month as 2629800 s (one twelfth of that), so the
             ' result is only fit for short differences.
-            a_nowDaysecs = (Val(Mid(a_Instr, 7, 4))) * 31557600 - 31557600 + (Val(Mid(a_Instr, 1, 2))) * 2629800 - 2629800 + (Val(Mid(a_Instr, 4, 2))) * 24 * 60 * 60 - (24 * 60 * 60) + Val(Mid(a_Instr, 12, 2)) * 60 * 60 - (60 * 60) + Val(Mid(a_Instr, 15, 2)) * 60 - 60 + Val(Mid(a_Instr, 18, 2))
+            a_nowDaysecs = (Val(Mid(a_Nowtime, 7, 4))) * 31557600 - 31557600 + (Val(Mid(a_Nowtime, 1, 2))) * 2629800 - 2629800 + (Val(Mid(a_Nowtime, 4, 2))) * 24 * 60 * 60 - (24 * 60 * 60) + Val(Mid(a_Nowtime, 12, 2)) * 60 * 60 - (60 * 60) + Val(Mid(a_Nowtime, 15, 2)) * 60 - 60 + Val(Mid(a_Nowtime, 18, 2))
 
             If ((a_nowDaysecs - a_Indaysecs) > 15) Then
                 Exit Do

@@ -121,14 +121,14 @@ Partial Public NotInheritable Class frmMain
         prevLenSeconds = 0.0# 'will be set from the following code...
 
         Dim widthPixels As Integer
-        Dim widthOfTrap As Double
+        Dim halfWidthOfTrap As Double
         Dim trapTop As Integer
         Dim trapBottom As Integer
         Dim leftKeepOverZero As Integer
         Dim rightKeepUnderMax As Integer
 
-        Dim percentWidthGoesAcross As Double
-        Dim percentWidthCountedAcross As Double
+        Dim percentFrom As Double
+        Dim percentTo As Double
 
         'rows form a screen bitmap from the picturebox
         'we then pass this bitmap by reference to the routine
@@ -145,9 +145,9 @@ Partial Public NotInheritable Class frmMain
 
             ' Half the window width in pixels. At 400 px and width 0.25 this is 50, so centre 0.5
             ' spans columns 150 to 250, 101 columns.
-            widthOfTrap = highLightWidthPcent * BmpImageRamL.Width / 2R ' two representing being a halfsize - to use about cntr highlight pcent above.
-            leftKeepOverZero = Round(highLightCentrePcent * BmpImageRamL.Width - widthOfTrap, 0)
-            rightKeepUnderMax = Round(highLightCentrePcent * BmpImageRamL.Width + widthOfTrap, 0)
+            halfWidthOfTrap = highLightWidthPcent * BmpImageRamL.Width / 2R ' two representing being a halfsize - to use about cntr highlight pcent above.
+            leftKeepOverZero = Round(highLightCentrePcent * BmpImageRamL.Width - halfWidthOfTrap, 0)
+            rightKeepUnderMax = Round(highLightCentrePcent * BmpImageRamL.Width + halfWidthOfTrap, 0)
             widthPixels = rightKeepUnderMax - leftKeepOverZero + 1
             If widthPixels < 1 Then widthPixels = 1
             ' A window running past the left edge is slid back inside with its pixel width kept.
@@ -169,9 +169,9 @@ Partial Public NotInheritable Class frmMain
             prevLenSeconds = widthPixels / BmpImageRamL.Width * SourceScanInfo.g_Seconds
             ' Dividing by Width - 1 maps the last column to exactly 1.0. Column 150 of 400 is
             ' 150/399, about 0.376, or about 30.08 s on 80 s.
-            percentWidthGoesAcross = leftKeepOverZero / (BmpImageRamL.Width - 1)
-            percentWidthCountedAcross = rightKeepUnderMax / (BmpImageRamL.Width - 1)
-            Call updatePrevLocLabel(percentWidthGoesAcross, percentWidthCountedAcross)
+            percentFrom = leftKeepOverZero / (BmpImageRamL.Width - 1)
+            percentTo = rightKeepUnderMax / (BmpImageRamL.Width - 1)
+            Call updatePrevLocLabel(percentFrom, percentTo)
 
         End If
 
@@ -183,9 +183,9 @@ Partial Public NotInheritable Class frmMain
             trapTop = 0
             trapBottom = BmpImageRamR.Height - 1 'extremeties on the image, not on the screen update.
 
-            widthOfTrap = highLightWidthPcent * BmpImageRamR.Width / 2R ' two representing being a halfsize - to use about cntr highlight pcent above.
-            leftKeepOverZero = Round(highLightCentrePcent * BmpImageRamR.Width - widthOfTrap, 0)
-            rightKeepUnderMax = Round(highLightCentrePcent * BmpImageRamR.Width + widthOfTrap, 0)
+            halfWidthOfTrap = highLightWidthPcent * BmpImageRamR.Width / 2R ' two representing being a halfsize - to use about cntr highlight pcent above.
+            leftKeepOverZero = Round(highLightCentrePcent * BmpImageRamR.Width - halfWidthOfTrap, 0)
+            rightKeepUnderMax = Round(highLightCentrePcent * BmpImageRamR.Width + halfWidthOfTrap, 0)
             widthPixels = rightKeepUnderMax - leftKeepOverZero + 1
             If widthPixels < 1 Then widthPixels = 1
             If leftKeepOverZero < 0 Then leftKeepOverZero = 0 : rightKeepUnderMax = leftKeepOverZero + widthPixels - 1
@@ -197,9 +197,9 @@ Partial Public NotInheritable Class frmMain
             Call SourceImagePlotRight.fnGfx_BmpRamToPictureBox(BmpImageRamR, picSrcChR)
             widthPixels = rightKeepUnderMax - leftKeepOverZero + 1
             prevLenSeconds = widthPixels / BmpImageRamR.Width * SourceScanInfo.g_Seconds
-            percentWidthGoesAcross = leftKeepOverZero / (BmpImageRamR.Width - 1)
-            percentWidthCountedAcross = rightKeepUnderMax / (BmpImageRamR.Width - 1)
-            Call updatePrevLocLabel(percentWidthGoesAcross, percentWidthCountedAcross)
+            percentFrom = leftKeepOverZero / (BmpImageRamR.Width - 1)
+            percentTo = rightKeepUnderMax / (BmpImageRamR.Width - 1)
+            Call updatePrevLocLabel(percentFrom, percentTo)
 
         End If
 
