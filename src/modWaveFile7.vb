@@ -132,19 +132,19 @@ Module modWaveFile7
         Dim Bytes(BytesToRead - 1) As Byte
         ' Example: 40000 bytes are read as 2 blocks of 16384 plus 7232 leftover bytes.
         Dim CopySize As Integer = 16384
-        Dim TotalBlocks As Integer = BytesToRead
-        If TotalBlocks > CopySize Then
+        Dim BlockSize As Integer = BytesToRead
+        If BlockSize > CopySize Then
             ' --- Load in blocks for better response...
-            TotalBlocks = CopySize
+            BlockSize = CopySize
             Dim CopyCounts As Integer 'Number of copy blocks...
             Dim CopyRemain As Integer 'Extra bytes to place at end...
-            CopyCounts = BytesToRead \ TotalBlocks
-            CopyRemain = BytesToRead Mod TotalBlocks
+            CopyCounts = BytesToRead \ BlockSize
+            CopyRemain = BytesToRead Mod BlockSize
 
             ' --- Create and fill our buffer ---
             Dim BufferBytes() As Byte
             Dim BufferRemain() As Byte
-            ReDim BufferBytes(TotalBlocks - 1)
+            ReDim BufferBytes(BlockSize - 1)
             ' --- Load First Block ---
             Dim DestinationIndex As Integer = 0
             Dim ReadPosition As Integer = SelectFrom
@@ -153,9 +153,9 @@ Module modWaveFile7
                 ' FileGet into a byte array reads as many bytes as the array holds, so the buffer
                 ' size sets the block size.
                 FileGet(files(0), BufferBytes, ReadPosition)
-                Buffer.BlockCopy(BufferBytes, 0, Bytes, DestinationIndex, TotalBlocks)
-                DestinationIndex += TotalBlocks
-                ReadPosition += TotalBlocks
+                Buffer.BlockCopy(BufferBytes, 0, Bytes, DestinationIndex, BlockSize)
+                DestinationIndex += BlockSize
+                ReadPosition += BlockSize
             Next
             ' --- Load Leftovers ---
             If CopyRemain > 0 Then
@@ -487,8 +487,8 @@ Err_Handler:
     ''' </summary>
     Private Function fnGetFileHeader(Optional ByRef FilePath As String = "") As udtWavFileHead
         On Error GoTo Err_Handler
-        Dim ReadPosition() As Integer
-        ReDim ReadPosition(1)
+        Dim FileNum() As Integer
+        ReDim FileNum(1)
         Dim FileSize As Long
         If My.Computer.FileSystem.FileExists(FilePath) = False Then GoTo Err_Handler
         Dim FileInfo As FileInfo = My.Computer.FileSystem.GetFileInfo(FilePath)
@@ -500,8 +500,8 @@ Err_Handler:
         ' value makes each read take four bytes.
         Dim StreamSz As String = "1234"
 
-        ReadPosition(0) = FreeFile()
-        FileOpen(ReadPosition(0), FilePath, OpenMode.Binary, OpenAccess.Read, , 4)
+        FileNum(0) = FreeFile()
+        FileOpen(FileNum(0), FilePath, OpenMode.Binary, OpenAccess.Read, , 4)
         Dim PosRiff As Long = 0
         Dim PosWave As Long = 0
         Dim PosFormatting As Long = 0
@@ -511,8 +511,8 @@ Err_Handler:
         ' Steps by 2 from position 1, so only even 0-based offsets are checked, and only the first
         ' third of the file is scanned. Each tag is searched for only after the one before it has
         ' been found.
-        For i = 1 To (LOF(ReadPosition(0)) \ 3) Step 2
-            FileGet(ReadPosition(0), StreamSz, i)
+        For i = 1 To (LOF(FileNum(0)) \ 3) Step 2
+            FileGet(FileNum(0), StreamSz, i)
             If PosRiff < 1 Then
                 If StreamSz = "RIFF" Then
                     PosRiff = i
@@ -538,47 +538,47 @@ Err_Handler:
                         Exit For
                     End If
                 Else
-                    If StreamSz = "data" Then FileClose(ReadPosition) : GoTo Err_Handler 'Invalid
+                    If StreamSz = "data" Then FileClose(FileNum) : GoTo Err_Handler 'Invalid
                 End If
             End If
         Next
         ' The data tag must sit at position 37 or later, which is where a canonical 44-byte header
         ' places it.
-        If PosDataStart < 37 Then FileClose(ReadPosition) : GoTo Err_Handler 'Invalid
+        If PosDataStart < 37 Then FileClose(FileNum) : GoTo Err_Handler 'Invalid
         Dim IntStream As Integer, ShortStream As Short
         Dim udtFileHeader As udtWavFileHead
-        FileGet(ReadPosition(0), IntStream, PosRiff)
+        FileGet(FileNum(0), IntStream, PosRiff)
         udtFileHeader.aChunkIdRiff = IntStream
-        FileGet(ReadPosition(0), IntStream, PosWave)
+        FileGet(FileNum(0), IntStream, PosWave)
         udtFileHeader.cRiffTypeIdWave = IntStream
-        FileGet(ReadPosition(0), IntStream, PosFormatting)
+        FileGet(FileNum(0), IntStream, PosFormatting)
         udtFileHeader.dChunkIdFmt = IntStream
-        FileGet(ReadPosition(0), IntStream, PosDataStart)
+        FileGet(FileNum(0), IntStream, PosDataStart)
         udtFileHeader.lChunkIdData = IntStream
         '
-        FileGet(ReadPosition(0), IntStream, PosRiff + 4)
+        FileGet(FileNum(0), IntStream, PosRiff + 4)
         udtFileHeader.bChunkDataSize = IntStream
-        FileGet(ReadPosition(0), IntStream, PosFormatting + 4)
+        FileGet(FileNum(0), IntStream, PosFormatting + 4)
         udtFileHeader.eChunkDataSize = IntStream
-        FileGet(ReadPosition(0), IntStream, PosDataStart + 4)
+        FileGet(FileNum(0), IntStream, PosDataStart + 4)
         udtFileHeader.mChunkDataSize = IntStream
         '
-        FileGet(ReadPosition(0), IntStream, PosFormatting + 12)
+        FileGet(FileNum(0), IntStream, PosFormatting + 12)
         udtFileHeader.hSampleRate = IntStream
-        FileGet(ReadPosition(0), IntStream, PosFormatting + 16)
+        FileGet(FileNum(0), IntStream, PosFormatting + 16)
         udtFileHeader.iAverageBytesPerSecond = IntStream
-        FileClose(ReadPosition)
-        ReadPosition(0) = FreeFile()
-        FileOpen(ReadPosition(0), FilePath, OpenMode.Binary, OpenAccess.Read, , 2)
-        FileGet(ReadPosition(0), ShortStream, PosFormatting + 8)
+        FileClose(FileNum)
+        FileNum(0) = FreeFile()
+        FileOpen(FileNum(0), FilePath, OpenMode.Binary, OpenAccess.Read, , 2)
+        FileGet(FileNum(0), ShortStream, PosFormatting + 8)
         udtFileHeader.fCompressionCode = ShortStream
-        FileGet(ReadPosition(0), ShortStream, PosFormatting + 10)
+        FileGet(FileNum(0), ShortStream, PosFormatting + 10)
         udtFileHeader.gNumberOfChannels = ShortStream
-        FileGet(ReadPosition(0), ShortStream, PosFormatting + 20)
+        FileGet(FileNum(0), ShortStream, PosFormatting + 20)
         udtFileHeader.jBlockAlign = ShortStream
-        FileGet(ReadPosition(0), ShortStream, PosFormatting + 22)
+        FileGet(FileNum(0), ShortStream, PosFormatting + 22)
         udtFileHeader.kSignificantBitsPerSample = ShortStream
-        FileClose(ReadPosition)
+        FileClose(FileNum)
         ' The real file size is passed, so the size checks apply here.
         If fnHeaderIsOk(udtFileHeader, FileSize) = False Then GoTo Err_Handler
         fnGetFileHeader = udtFileHeader
