@@ -52,7 +52,7 @@ ErrorHandler:
                 ' This caps the buffer at a third of the file, keeping at least three chunks for
                 ' the overlap. The cap persists in bufferSeconds.
                 If bufferSeconds > infoOpen.eLengthInSeconds / 3 Then bufferSeconds = infoOpen.eLengthInSeconds / 3
-                buffersRead = Math.Round(Math.Round(infoOpen.eLengthInSeconds / bufferSeconds, 0))
+                buffersRead = Math.Round(infoOpen.eLengthInSeconds / bufferSeconds, 0)
                 If buffersRead < 1 Then buffersRead = 1
                 ' 96 bytes, and its half of 48, are whole multiples of every frame size used here
                 ' (1 to 8 bytes for 8 to 32 bits, mono or stereo), so chunk and half-chunk steps
@@ -119,16 +119,16 @@ ErrorHandler:
             ' The windowed copy becomes the overlap reserve. The first half of the unwindowed
             ' samples is written, since no earlier chunk overlaps it.
             buffReserveShortA = modWaveEffects7.fnHanning(Samples, modWaveEffects7.udtLxR.b_BothSides)
-            Dim dblFirstHalf(0) As Int16
-            ReDim dblFirstHalf((UBound(Samples) + 1) \ 2 - 1)
-            System.Buffer.BlockCopy(Samples, 0, dblFirstHalf, 0, System.Buffer.ByteLength(Samples) \ 2)
-            Return fnBuff_BufferPut(dblFirstHalf, PathSave, Bitdepth, Channels, SampleRate)
+            Dim intFirstHalf(0) As Int16
+            ReDim intFirstHalf((UBound(Samples) + 1) \ 2 - 1)
+            System.Buffer.BlockCopy(Samples, 0, intFirstHalf, 0, System.Buffer.ByteLength(Samples) \ 2)
+            Return fnBuff_BufferPut(intFirstHalf, PathSave, Bitdepth, Channels, SampleRate)
         ElseIf UBound(buffReserveShortA) = UBound(Samples) Then
             ' The unwindowed second half is kept so that a final chunk of half length or less can
             ' be answered with it.
             ReDim buffSecondHalf((UBound(Samples) + 1) \ 2 - 1)
             System.Buffer.BlockCopy(Samples, System.Buffer.ByteLength(Samples) \ 2, buffSecondHalf, 0, System.Buffer.ByteLength(buffSecondHalf))
-            Dim dblFirstHalf() As Int16 = modWaveEffects7.fnHanning(Samples, modWaveEffects7.udtLxR.b_BothSides)
+            Dim intWindowed() As Int16 = modWaveEffects7.fnHanning(Samples, modWaveEffects7.udtLxR.b_BothSides)
             Dim intArrayIndex, intSamplestoUse As Int32
             intSamplestoUse = (UBound(buffReserveShortA) + 1) \ 2
             ReDim buffMixShortAB(intSamplestoUse - 1)
@@ -136,11 +136,11 @@ ErrorHandler:
                 ' Overlap-add: the second half of the previous windowed chunk plus the first half
                 ' of this one. Each call writes half a chunk, matching the half-chunk step of
                 ' fnBuff_BufferGet_Mix.
-                buffMixShortAB(intArrayIndex) = buffReserveShortA(intArrayIndex + intSamplestoUse) + dblFirstHalf(intArrayIndex)
+                buffMixShortAB(intArrayIndex) = buffReserveShortA(intArrayIndex + intSamplestoUse) + intWindowed(intArrayIndex)
             Next intArrayIndex
             ' The whole windowed chunk becomes the new reserve. Only its second half is read on
             ' the next call.
-            System.Buffer.BlockCopy(dblFirstHalf, 0, buffReserveShortA, 0, System.Buffer.ByteLength(dblFirstHalf))
+            System.Buffer.BlockCopy(intWindowed, 0, buffReserveShortA, 0, System.Buffer.ByteLength(intWindowed))
             Return fnBuff_BufferPut(buffMixShortAB, PathSave, Bitdepth, Channels, SampleRate)
         ElseIf UBound(buffReserveShortA) > UBound(Samples) Then
             Dim intReserveLength As Int32 = UBound(buffReserveShortA) + 1
@@ -149,25 +149,25 @@ ErrorHandler:
             ' final chunk of 700, 200 extra samples are taken unwindowed from index 500 to 699.
             Dim intSamplesExtra As Int32 = intSamplesLength - intReserveLength \ 2
             If intSamplesExtra > 0 Then
-                Dim dblSamplesExtra(intSamplesExtra - 1) As Int16
-                Dim bytLength As Int32 = System.Buffer.ByteLength(dblSamplesExtra)
-                Dim bytOffset As Int32 = System.Buffer.ByteLength(Samples) - bytLength
-                System.Buffer.BlockCopy(Samples, bytOffset, dblSamplesExtra, 0, bytLength)
+                Dim intSamplesTail(intSamplesExtra - 1) As Int16
+                Dim intByteLength As Int32 = System.Buffer.ByteLength(intSamplesTail)
+                Dim intByteOffset As Int32 = System.Buffer.ByteLength(Samples) - intByteLength
+                System.Buffer.BlockCopy(Samples, intByteOffset, intSamplesTail, 0, intByteLength)
                 ' The short chunk is zero-padded to the reserve length before windowing, so the
                 ' mix indices line up with the reserve.
-                Dim dblReserveEarly(intReserveLength - 1) As Int16
-                System.Buffer.BlockCopy(Samples, 0, dblReserveEarly, 0, System.Buffer.ByteLength(Samples))
-                Dim dblFirstHalf() As Int16 = modWaveEffects7.fnHanning(dblReserveEarly, modWaveEffects7.udtLxR.b_BothSides)
+                Dim intSamplesPadded(intReserveLength - 1) As Int16
+                System.Buffer.BlockCopy(Samples, 0, intSamplesPadded, 0, System.Buffer.ByteLength(Samples))
+                Dim intWindowed() As Int16 = modWaveEffects7.fnHanning(intSamplesPadded, modWaveEffects7.udtLxR.b_BothSides)
 
                 Dim intArrayIndex, intSamplestoUse, intStatus As Int32
                 intSamplestoUse = (UBound(buffReserveShortA) + 1) \ 2
                 ReDim buffMixShortAB(intSamplestoUse - 1)
                 For intArrayIndex = 0 To UBound(buffMixShortAB)
-                    buffMixShortAB(intArrayIndex) = buffReserveShortA(intArrayIndex + intSamplestoUse) + dblFirstHalf(intArrayIndex)
+                    buffMixShortAB(intArrayIndex) = buffReserveShortA(intArrayIndex + intSamplestoUse) + intWindowed(intArrayIndex)
                 Next intArrayIndex
                 intStatus = fnBuff_BufferPut(buffMixShortAB, PathSave, Bitdepth, Channels, SampleRate)
                 If intStatus < 1 Then GoTo ErrorHandler
-                Return fnBuff_BufferPut(dblSamplesExtra, PathSave, Bitdepth, Channels, SampleRate)
+                Return fnBuff_BufferPut(intSamplesTail, PathSave, Bitdepth, Channels, SampleRate)
             Else
                 ' A final chunk no longer than half the reserve is not written. The stored
                 ' unwindowed second half of the last full chunk ends the output instead.
@@ -185,9 +185,9 @@ ErrorHandler:
     ''' </summary>
     Public Function fnBuff_FileToFile(ByVal PathOpen As String, ByVal PathSave As String, Optional ByVal PercentCentre As Double = 0.5, Optional ByVal DurationSeconds As Double = 10) As Double
         On Error GoTo ErrorHandler
-        Dim bytX() As Byte
+        Dim bytChunk() As Byte
         Dim dblWrap As Double
-        Dim dblSecondsActual, dblPercentToRead, dblPercentTotal, dblPercentEnd As Double
+        Dim dblPercentLength, dblPercentHalf, dblPercentStart, dblPercentEnd As Double
         Dim infoOpen As New modWaveFile7.udtWaveFileInformation
         Dim infoSave As New modWaveFile7.udtWaveFileInformation
         Dim intChannels As Int16
@@ -196,34 +196,33 @@ ErrorHandler:
         Dim intNumSamples As Int32
         Dim strFileInfo As String = ""
         dblWrap = fnWrap_FileInfo(PathOpen, intBitdepth, intChannels, intSampleRate, intNumSamples, strFileInfo)
-        ' Counts audio bytes despite the name.
-        Dim intPcmSamples As Int32 = intNumSamples * intChannels * (intBitdepth / 8)
-        If intPcmSamples < 96 Then GoTo ErrorHandler
-        ' This is a fraction of the file, not seconds: 10 s of a 60 s file gives 0.1667. It is
+        Dim intPcmBytes As Int32 = intNumSamples * intChannels * (intBitdepth / 8)
+        If intPcmBytes < 96 Then GoTo ErrorHandler
+        ' This is a fraction of the file: 10 s of a 60 s file gives 0.1667. It is
         ' capped at 1 when the request is longer than the file.
-        dblSecondsActual = DurationSeconds / (intNumSamples / intSampleRate)
-        If dblSecondsActual > 1 Then dblSecondsActual = 1
-        dblPercentToRead = dblSecondsActual / 2
+        dblPercentLength = DurationSeconds / (intNumSamples / intSampleRate)
+        If dblPercentLength > 1 Then dblPercentLength = 1
+        dblPercentHalf = dblPercentLength / 2
 
         If PercentCentre < 0 Then PercentCentre = 0
         If PercentCentre > 1 Then PercentCentre = 1
-        dblPercentTotal = PercentCentre - dblPercentToRead
-        If dblPercentTotal < 0.0001 Then dblPercentTotal = 0.001
-        dblPercentEnd = dblPercentTotal + dblSecondsActual
+        dblPercentStart = PercentCentre - dblPercentHalf
+        If dblPercentStart < 0.0001 Then dblPercentStart = 0.001
+        dblPercentEnd = dblPercentStart + dblPercentLength
         If dblPercentEnd > 0.9999 Then dblPercentEnd = 0.999
         ' Recomputed from the clamped end, so the section keeps its length when it would run past
         ' the end.
-        dblPercentTotal = dblPercentEnd - dblSecondsActual
-        If dblPercentTotal < 0.0001 Then dblPercentTotal = 0.0001
-        If dblPercentEnd - dblPercentTotal < 0.0001 Then GoTo ErrorHandler
+        dblPercentStart = dblPercentEnd - dblPercentLength
+        If dblPercentStart < 0.0001 Then dblPercentStart = 0.0001
+        If dblPercentEnd - dblPercentStart < 0.0001 Then GoTo ErrorHandler
 
         ' Start and limit are 1-based byte positions on 96-byte boundaries. Example: for 60 s of
         ' 44.1 kHz 16-bit stereo (10,584,000 bytes), centre 0.5 and 10 s, the section is bytes
         ' 4,409,953 to 6,173,951.
-        Dim intStart As Int32 = CInt(Math.Floor(dblPercentTotal * intPcmSamples / 96) * 96) + 1
+        Dim intStart As Int32 = CInt(Math.Floor(dblPercentStart * intPcmBytes / 96) * 96) + 1
         If intStart < 1 Then intStart = 1
-        Dim intLimit As Int32 = CInt(Math.Floor(dblPercentEnd * intPcmSamples / 96) * 96) - 1
-        If intLimit > intPcmSamples Then intLimit = intPcmSamples
+        Dim intLimit As Int32 = CInt(Math.Floor(dblPercentEnd * intPcmBytes / 96) * 96) - 1
+        If intLimit > intPcmBytes Then intLimit = intPcmBytes
         Dim intTotalBytes As Int32 = intLimit - intStart + 1
         If intTotalBytes < 96 Then GoTo ErrorHandler
 
@@ -234,18 +233,18 @@ ErrorHandler:
         infoOpen.hFilePath = PathOpen
         infoSave.hFilePath = PathSave
         For intReadFrom As Int32 = intStart To intLimit Step intBufferBytes
-            bytX = modWaveFile7.fnGetFileToRam(infoOpen, intReadFrom, Math.Min(intReadFrom + intBufferBytes - 1, intLimit), True)
+            bytChunk = modWaveFile7.fnGetFileToRam(infoOpen, intReadFrom, Math.Min(intReadFrom + intBufferBytes - 1, intLimit), True)
             ' The first chunk copies the source format and starts the new file. The chunk at the
             ' loop bound is passed with the second flag set.
             If intReadFrom = intStart Then
                 infoSave.aNumberOfChannels = infoOpen.aNumberOfChannels
                 infoSave.bSampleRate = infoOpen.bSampleRate
                 infoSave.cSignificantBitsPerSample = infoOpen.cSignificantBitsPerSample
-                If modWaveFile7.fnPutRamToFile(bytX, infoSave, True, False, True) = False Then GoTo ErrorHandler
+                If modWaveFile7.fnPutRamToFile(bytChunk, infoSave, True, False, True) = False Then GoTo ErrorHandler
             ElseIf intReadFrom >= intLimit - intBufferBytes + 1 Then
-                If modWaveFile7.fnPutRamToFile(bytX, infoSave, False, True, True) = False Then GoTo ErrorHandler
+                If modWaveFile7.fnPutRamToFile(bytChunk, infoSave, False, True, True) = False Then GoTo ErrorHandler
             Else
-                If modWaveFile7.fnPutRamToFile(bytX, infoSave, False, False, True) = False Then GoTo ErrorHandler
+                If modWaveFile7.fnPutRamToFile(bytChunk, infoSave, False, False, True) = False Then GoTo ErrorHandler
             End If
         Next intReadFrom
         ' Returns 0 on success and failure alike.
@@ -274,7 +273,7 @@ ErrorHandler:
                     bufferSeconds = infoOpen.eLengthInSeconds
                     EntireSound = True
                 End If
-                buffersRead = Math.Round(Math.Round(infoOpen.eLengthInSeconds / bufferSeconds, 0))
+                buffersRead = Math.Round(infoOpen.eLengthInSeconds / bufferSeconds, 0)
                 If buffersRead < 1 Then buffersRead = 1
                 buffSizeRead = (infoOpen.gTotalAudioBytes \ buffersRead \ 96) * 96
                 If (buffSizeRead * buffersRead) < infoOpen.gTotalAudioBytes Then
