@@ -449,8 +449,8 @@ ErrorHandler:
         '------------------------------------------------
         'DECLARATIONS
         Dim graphicalDraw As Graphics
-        Dim bmpFile As Bitmap
-        Dim bmpFrontResized As Bitmap
+        Dim bmpComposite As Bitmap
+        Dim bmpFrontCopy As Bitmap
         Dim widthBack As Integer
         Dim heightBack As Integer
         Dim widthDest As Integer
@@ -475,44 +475,44 @@ ErrorHandler:
             Exit Function
         End If
         'SET OPACITY OF SOURCE IMAGE (Make transparent)
-        bmpFrontResized = New Bitmap(SourceImageBitmapFront.Width, _
-                                     SourceImageBitmapFront.Height)
-        bmpFile = New Bitmap(SourceImageBitmapBack.Width, _
-                             SourceImageBitmapBack.Height)
+        bmpFrontCopy = New Bitmap(SourceImageBitmapFront.Width, _
+                                  SourceImageBitmapFront.Height)
+        bmpComposite = New Bitmap(SourceImageBitmapBack.Width, _
+                                  SourceImageBitmapBack.Height)
 
         '-Set opacity of source data
-        graphicalDraw = Graphics.FromImage(bmpFrontResized)
+        graphicalDraw = Graphics.FromImage(bmpFrontCopy)
         graphicalDraw.InterpolationMode = InterpolationMode.HighQualityBicubic
         graphicalDraw.SmoothingMode = SmoothingMode.HighQuality
         graphicalDraw.CompositingMode = CompositingMode.SourceOver
         graphicalDraw.CompositingQuality = CompositingQuality.HighQuality
-        graphicalDraw.DrawImage(SourceImageBitmapFront, 0, 0, bmpFrontResized.Width, bmpFrontResized.Height)
+        graphicalDraw.DrawImage(SourceImageBitmapFront, 0, 0, bmpFrontCopy.Width, bmpFrontCopy.Height)
         ' Values of 1 or more skip this loop, so the front keeps its own alpha. Otherwise
         ' every pixel gets the same alpha, including fully transparent ones. For example, 0.5
         ' gives 128.
         If (OpacityPercentFront < 1) Then
             Dim opacityInt As Integer
-            Dim pixelB As Color
-            Dim pixelF As Color
+            Dim pixelFaded As Color
+            Dim pixelFront As Color
             Dim swX As Integer
             Dim swY As Integer
             opacityInt = Math.Round(255 * OpacityPercentFront, 0)
-            For swX = 0 To bmpFrontResized.Width - 1 Step 1
-                For swY = 0 To bmpFrontResized.Height - 1 Step 1
-                    pixelF = bmpFrontResized.GetPixel(swX, swY)
-                    pixelB = Color.FromArgb(opacityInt, pixelF)
-                    bmpFrontResized.SetPixel(swX, swY, pixelB)
+            For swX = 0 To bmpFrontCopy.Width - 1 Step 1
+                For swY = 0 To bmpFrontCopy.Height - 1 Step 1
+                    pixelFront = bmpFrontCopy.GetPixel(swX, swY)
+                    pixelFaded = Color.FromArgb(opacityInt, pixelFront)
+                    bmpFrontCopy.SetPixel(swX, swY, pixelFaded)
                 Next
             Next
         End If
         'IMPOSE ONE IMAGE ONTO ANOTHER VIA NEW IMAGE FILE
         graphicalDraw.Dispose()
-        graphicalDraw = Graphics.FromImage(bmpFile)
+        graphicalDraw = Graphics.FromImage(bmpComposite)
         ' The back is drawn first so the translucent front blends over it.
-        graphicalDraw.DrawImage(SourceImageBitmapBack, 0, 0, bmpFile.Width, bmpFile.Height)
-        graphicalDraw.DrawImage(bmpFrontResized, UpperLeftX, UpperLeftY, widthDest, heightDest)
+        graphicalDraw.DrawImage(SourceImageBitmapBack, 0, 0, bmpComposite.Width, bmpComposite.Height)
+        graphicalDraw.DrawImage(bmpFrontCopy, UpperLeftX, UpperLeftY, widthDest, heightDest)
         'CLEAN UP
-        fnGfx_BmpRamComposite = bmpFile
+        fnGfx_BmpRamComposite = bmpComposite
         graphicalDraw.Dispose() : graphicalDraw = Nothing
         Exit Function
 ErrorHandler:
@@ -681,7 +681,7 @@ ErrorHandler:
         Dim valR As Integer
         Dim valG As Integer
         Dim valB As Integer
-        Dim valTmp As Double
+        Dim valDelta As Double
         Dim colorIN As Color
         Dim colorOUT As Color
         'Allow for better looking effect than with Color Adjustments only
@@ -698,21 +698,21 @@ ErrorHandler:
                 colorIN = DestinationImageBitmap.GetPixel(swColumn, swRow)
                 valR = colorIN.R : valG = colorIN.G : valB = colorIN.B
                 avg = (valR + valG + valB) / 3
-                valTmp = valR - avg
-                valTmp = valTmp * StrengthPercent
-                valR = valTmp + avg
+                valDelta = valR - avg
+                valDelta = valDelta * StrengthPercent
+                valR = valDelta + avg
                 If (valR < 0) Then valR = 0
                 If (valR > 255) Then valR = 255
 
-                valTmp = valG - avg
-                valTmp = valTmp * StrengthPercent
-                valG = valTmp + avg
+                valDelta = valG - avg
+                valDelta = valDelta * StrengthPercent
+                valG = valDelta + avg
                 If (valG < 0) Then valG = 0
                 If (valG > 255) Then valG = 255
 
-                valTmp = valB - avg
-                valTmp = valTmp * StrengthPercent
-                valB = valTmp + avg
+                valDelta = valB - avg
+                valDelta = valDelta * StrengthPercent
+                valB = valDelta + avg
                 If (valB < 0) Then valB = 0
                 If (valB > 255) Then valB = 255
 
@@ -803,27 +803,25 @@ ErrorHandler:
 
         'PLOT DATA SERIES
         Dim stepRatio As Double
-        Dim offset As Double
         Dim bmpHandle As Graphics
         Dim pointRam() As Point
-        Dim iLine As Pen
-        Dim iFill As Pen
+        Dim penFore As Pen
+        Dim penBack As Pen
         Dim ptrSwitch As Integer
         Dim yMax As Double
         Dim swZero As Integer
         Dim colorArray() As Color
-        Dim maxGradLevels As Double
+        Dim gradStep As Double
         Dim ptrGradient As Double
-        Dim bmpFinal1 As Bitmap
+        Dim bmpHalf As Bitmap
         Dim swRow As Integer
 
         ' The ratio of points to output columns sets the working height as well. For example,
         ' 2400 points over 800 columns gives 3, so a height of 200 becomes a 600-row work
         ' bitmap.
         stepRatio = (UBound(bmpData, 1) + 1) / DestinationWidth
-        offset = stepRatio
         bmpImage = New Bitmap(UBound(bmpData, 1) + 1, _
-                              CInt(Math.Round(DestinationHeight * offset, 0)))
+                              CInt(Math.Round(DestinationHeight * stepRatio, 0)))
         bmpHandle = Graphics.FromImage(bmpImage)
         bmpHandle.InterpolationMode = InterpolationMode.HighQualityBicubic
         bmpHandle.SmoothingMode = SmoothingMode.HighQuality
@@ -850,13 +848,13 @@ ErrorHandler:
         pointRam(UBound(pointRam, 1)).X = bmpImage.Width - 1
         bmpHandle.Clear(colorBackGround)
         swZero = bmpImage.Height - 1
-        iLine = New Pen(colorForeGround)
-        iFill = New Pen(colorBackGround)
+        penFore = New Pen(colorForeGround)
+        penBack = New Pen(colorBackGround)
         ' Either branch fills the columns first. The polygon outline is then traced over them
         ' in the background color, so the edge pixels end up in the background color.
         If (UseGradientBlending = False) Then
             For swColumn = 0 To UBound(pointRam, 1) Step 1
-                bmpHandle.DrawLine(iLine, pointRam(swColumn).X, pointRam(swColumn).Y, pointRam(swColumn).X, swZero)
+                bmpHandle.DrawLine(penFore, pointRam(swColumn).X, pointRam(swColumn).Y, pointRam(swColumn).X, swZero)
             Next
         Else
             ' The ramp always starts at black at the baseline, not at the background color,
@@ -867,19 +865,19 @@ ErrorHandler:
                 ' (ramp length / column height). For example, with 600 levels and a column 300
                 ' rows tall, it steps by 2 and ends near index 598, so even short peaks reach
                 ' close to the foreground color.
-                maxGradLevels = (UBound(colorArray, 1) + 1) / ((swZero + 1) - pointRam(ptrSwitch).Y)
+                gradStep = (UBound(colorArray, 1) + 1) / ((swZero + 1) - pointRam(ptrSwitch).Y)
                 ptrGradient = 0
                 For swRow = swZero To pointRam(ptrSwitch).Y Step -1
                     bmpImage.SetPixel(pointRam(ptrSwitch).X, swRow, colorArray(CInt((ptrGradient))))
-                    ptrGradient = ptrGradient + maxGradLevels
+                    ptrGradient = ptrGradient + gradStep
                 Next swRow
             Next
         End If
 
         'CLEAN UP
-        bmpHandle.DrawPolygon(iFill, pointRam)
-        iFill.Dispose()
-        iLine.Dispose()
+        bmpHandle.DrawPolygon(penBack, pointRam)
+        penBack.Dispose()
+        penFore.Dispose()
         bmpHandle.Dispose()
 
         'NOW WORK WAVEFORM AND OVERSAMPLE
@@ -888,10 +886,10 @@ ErrorHandler:
             ' so an odd size can shift by one pixel (601 → 300 → 600). The final resize
             ' divides by the current size, so the output still comes out at DestinationWidth ×
             ' DestinationHeight.
-            bmpFinal1 = fnGfx_BmpRamResize(bmpImage, 0.5, 0.5) 'DOWNSAMPLE
+            bmpHalf = fnGfx_BmpRamResize(bmpImage, 0.5, 0.5) 'DOWNSAMPLE
             bmpImage.Dispose()
-            bmpImage = fnGfx_BmpRamResize(bmpFinal1, 2, 2) 'UPSAMPLE
-            bmpFinal1.Dispose()
+            bmpImage = fnGfx_BmpRamResize(bmpHalf, 2, 2) 'UPSAMPLE
+            bmpHalf.Dispose()
         End If
         ' Rotate180FlipX is a vertical flip, which moves the baseline to the top.
         If (FlipImage) Then 'USED FOR SHOWING INVERSE NORMAL WAVEFORMS
