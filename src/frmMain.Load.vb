@@ -87,9 +87,9 @@ Partial Public NotInheritable Class frmMain
         cmdGimbleType2.Parent = picGimble
 
         Dim tmpGimblePoint As System.Drawing.Point
-        Dim iLevelBound As Integer
+        Dim iPoint As Integer
         Dim dParamInc As Double, dParamVal As Double
-        Dim dSoundPressure() As Double, dSoundPressureX() As Double, dSoundPressureY() As Double, dSoundPressureZ() As Double
+        Dim dDummyRmsLeft() As Double, dDummyRmsRight() As Double, dDummyAmpLeft() As Double, dDummyAmpRight() As Double
         ' This centres the row of horizontal A, the vertical column and horizontal B. For example,
         ' a width of 400 with track widths 120, 120 and 40 gives X = (400 - 280) \ 2 = 60. The
         ' column is sized by trkVerticalA's width only.
@@ -141,37 +141,37 @@ Partial Public NotInheritable Class frmMain
         SourceImagePlotRight = New clsWaveImage7
         ' ReDim takes an upper bound, so this gives Width * 33 + 1 points. For example, a width of
         ' 200 gives 6601 points.
-        ReDim dSoundPressure(picSrcChL.Width * 33)
-        ReDim dSoundPressureX(UBound(dSoundPressure))
-        ReDim dSoundPressureY(UBound(dSoundPressure))
-        ReDim dSoundPressureZ(UBound(dSoundPressureY))
-        iLevelBound = 0
+        ReDim dDummyRmsLeft(picSrcChL.Width * 33)
+        ReDim dDummyRmsRight(UBound(dDummyRmsLeft))
+        ReDim dDummyAmpLeft(UBound(dDummyRmsLeft))
+        ReDim dDummyAmpRight(UBound(dDummyAmpLeft))
+        iPoint = 0
         ' The step is 1 / point count, so the parameter covers exactly one unit, from -0.875 up to
         ' just below 0.125.
-        dParamInc = 1 / (UBound(dSoundPressure) + 1)
+        dParamInc = 1 / (UBound(dDummyRmsLeft) + 1)
         dParamVal = -0.875
-        For iLevelBound = 0 To UBound(dSoundPressure)
+        For iPoint = 0 To UBound(dDummyRmsLeft)
             ' 7.853981633974483 is 2.5 * pi. (cos + 1) / 2 keeps every value between 0 and 1. At
             ' the first point, cos(-2.1875 * pi) is about 0.831, which gives about 0.916.
-            dSoundPressure(iLevelBound) = (Cos(7.853981633974483 * dParamVal) + 1) / 2
-            dSoundPressureX(iLevelBound) = dSoundPressure(iLevelBound)
-            ' Squaring a value in 0 to 1 stays in 0 to 1, so the Y and Z series are a deeper copy
+            dDummyRmsLeft(iPoint) = (Cos(7.853981633974483 * dParamVal) + 1) / 2
+            dDummyRmsRight(iPoint) = dDummyRmsLeft(iPoint)
+            ' Squaring a value in 0 to 1 stays in 0 to 1, so the two peak series are a deeper copy
             ' of the same curve.
-            dSoundPressureY(iLevelBound) = dSoundPressure(iLevelBound) ^ 2
-            dSoundPressureZ(iLevelBound) = dSoundPressureY(iLevelBound)
+            dDummyAmpLeft(iPoint) = dDummyRmsLeft(iPoint) ^ 2
+            dDummyAmpRight(iPoint) = dDummyAmpLeft(iPoint)
             dParamVal = dParamVal + dParamInc
         Next
 
         If InStr(LCase(Application.ProductName), fnStereoFromMono("O%>-{")) > 0 Then
-            doGraphPlot(dSoundPressure, dSoundPressureX, dSoundPressureY, dSoundPressureZ, 60, 60, True, False, False, True, 18, 28, 38, 18, 28, 38, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
+            doGraphPlot(dDummyRmsLeft, dDummyRmsRight, dDummyAmpLeft, dDummyAmpRight, 60, 60, True, False, False, True, 18, 28, 38, 18, 28, 38, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
         ElseIf InStr(LCase(Application.ProductName), fnStereoFromMono("k{%-?")) > 0 Then
-            doGraphPlot(dSoundPressure, dSoundPressureX, dSoundPressureY, dSoundPressureZ, 60, 60, True, False, False, True, 28, 18, 38, 28, 18, 38, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
+            doGraphPlot(dDummyRmsLeft, dDummyRmsRight, dDummyAmpLeft, dDummyAmpRight, 60, 60, True, False, False, True, 28, 18, 38, 28, 18, 38, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
         ElseIf InStr(LCase(Application.ProductName), fnStereoFromMono(",%j35")) > 0 Then
-            doGraphPlot(dSoundPressure, dSoundPressureX, dSoundPressureY, dSoundPressureZ, 60, 60, True, False, False, True, 28, 38, 18, 28, 38, 18, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
+            doGraphPlot(dDummyRmsLeft, dDummyRmsRight, dDummyAmpLeft, dDummyAmpRight, 60, 60, True, False, False, True, 28, 38, 18, 28, 38, 18, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
         ElseIf InStr(LCase(Application.ProductName), fnStereoFromMono("?k%2k")) > 0 Then
-            doGraphPlot(dSoundPressure, dSoundPressureX, dSoundPressureY, dSoundPressureZ, 60, 60, True, False, False, True, 38, 18, 18, 38, 18, 18, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
+            doGraphPlot(dDummyRmsLeft, dDummyRmsRight, dDummyAmpLeft, dDummyAmpRight, 60, 60, True, False, False, True, 38, 18, 18, 38, 18, 18, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
         ElseIf InStr(LCase(Application.ProductName), fnStereoFromMono("k(%2>")) > 0 Then
-            doGraphPlot(dSoundPressure, dSoundPressureX, dSoundPressureY, dSoundPressureZ, 60, 60, True, False, False, True, 38, 33, 18, 38, 33, 18, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
+            doGraphPlot(dDummyRmsLeft, dDummyRmsRight, dDummyAmpLeft, dDummyAmpRight, 60, 60, True, False, False, True, 38, 33, 18, 38, 33, 18, &H3F, &HFF, &H3F, &HFF, &H3F, &H3F)
         End If
 
         'CHECK THE SOFTWARE UNLOCK STATUS
@@ -352,14 +352,14 @@ Partial Public NotInheritable Class frmMain
         On Error Resume Next
 
         'DECLARATIONS
-        Dim genericBoo1 As Boolean
+        Dim destroyOk As Boolean
 
         'KILL ALL AUDIO OBJECTS IN THE MAIN AUDIO MIXER AND ITS ASSOCIATED TRACKS
-        genericBoo1 = True
+        destroyOk = True
         ' The track indices are reset to -1 whatever AudioObjectDestroy returns, so no stale index
         ' remains after cleanup.
         If (Not wgMixer Is Nothing) Then
-            genericBoo1 = wgMixer.AudioObjectDestroy(-1)
+            destroyOk = wgMixer.AudioObjectDestroy(-1)
             wgMixTrackIndexBypass = -1
             wgMixTrackIndexEffMax = -1
             wgMixTrackIndexEffMed = -1
@@ -389,33 +389,33 @@ Partial Public NotInheritable Class frmMain
         labClickablePost.Visible = Not picClickablePre.Visible
 
         'INITIALISE APPLICATION PROPERTIES
-        Dim sTemp As String = ""
+        Dim sTitleSuffix As String = ""
         If Not Me.IsLoudestAmplitude Then
-            sTemp = fnStereoFromMono("pIO%{%>kHO5k=H")
+            sTitleSuffix = fnStereoFromMono("pIO%{%>kHO5k=H")
         End If
         ' DateString is formatted as mm-dd-yyyy, so characters 7 to 10 are the four-digit year.
-        Me.Text = Application.ProductName & " v" & Application.ProductVersion.ToString & sTemp & " Copyright " & Mid(DateString, 7, 4) & " " & Application.CompanyName
+        Me.Text = Application.ProductName & " v" & Application.ProductVersion.ToString & sTitleSuffix & " Copyright " & Mid(DateString, 7, 4) & " " & Application.CompanyName
 
     End Sub
 
     'SELECT WHICH CHANNEL WE'RE FOCUSED ON
     Private Sub setChannelToModify()
         'THE LEFT BUTTON IS PRESSED
-        SelectedChannel = 0
+        SelectedChannel = udtLxR.b_BothSides
         If (radChanSelectL.Checked) Then
-            SelectedChannel = -1
+            SelectedChannel = udtLxR.a_LeftOnly
             Exit Sub
         End If
 
         'THE CENTRED BUTTON IS PRESSED
         If (radChanSelectX.Checked) Then
-            SelectedChannel = 0
+            SelectedChannel = udtLxR.b_BothSides
             Exit Sub
         End If
 
         'THE RIGHT BUTTON IS PRESSED
         If (radChanSelectR.Checked) Then
-            SelectedChannel = 1
+            SelectedChannel = udtLxR.c_RightOnly
             Exit Sub
         End If
     End Sub
@@ -484,7 +484,7 @@ Partial Public NotInheritable Class frmMain
 
         'DECLARATIONS
         Dim i As Integer
-        Dim dDouble As Double
+        Dim dMax As Double
 
         'TRAP THE NULL CASE
         If SourceData Is Nothing Then
@@ -492,15 +492,15 @@ Partial Public NotInheritable Class frmMain
         End If
         ' The maximum starts from the first element rather than 0, so an array of all negative
         ' values returns its true largest value.
-        dDouble = CDbl(SourceData(0))
+        dMax = SourceData(0)
 
         'GET THE REQUIRED CHANNEL'S PEAK LEVELS
         For i = 0 To UBound(SourceData)
-            If CDbl(SourceData(i)) > dDouble Then dDouble = CDbl(SourceData(i))
+            If SourceData(i) > dMax Then dMax = SourceData(i)
         Next
 
         'RETURN VALUE
-        Return (dDouble)
+        Return (dMax)
 
     End Function
 #End Region
