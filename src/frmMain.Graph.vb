@@ -183,7 +183,7 @@ Partial Public NotInheritable Class frmMain
 
         Dim chanLeftAmpPlotAry() As Double
         Dim chanRightAmpPlotAry() As Double
-        Dim plotBpmAry() As Double
+        Dim plotZeroAry() As Double
 
         ' A missing or single-point left array falls through to the blank fallback at the end of
         ' this method.
@@ -197,19 +197,19 @@ Partial Public NotInheritable Class frmMain
                 ReDim chanRightAmpPlotAry(0 To UBound(chanRightAmpSrcAry))
                 ' Sized to the longer channel and never filled, so it stays all zeros. It draws a
                 ' flat graph for a channel whose peak is zero.
-                ReDim plotBpmAry(0 To UBound(chanLeftAmpSrcAry))
+                ReDim plotZeroAry(0 To UBound(chanLeftAmpSrcAry))
                 If UBound(chanLeftAmpSrcAry) < UBound(chanRightAmpSrcAry) Then
-                    ReDim plotBpmAry(0 To UBound(chanRightAmpSrcAry))
+                    ReDim plotZeroAry(0 To UBound(chanRightAmpSrcAry))
                 End If
 
-                Dim maxAmpVal As Double = findMaxDouble(chanLeftAmpSrcAry)
-                Dim maxAmpVal2 As Double = findMaxDouble(chanRightAmpSrcAry)
-                Dim maxAmpVal3 As Double = maxAmpVal
-                If maxAmpVal2 > maxAmpVal3 Then
-                    maxAmpVal3 = maxAmpVal2
+                Dim maxAmpLeft As Double = findMaxDouble(chanLeftAmpSrcAry)
+                Dim maxAmpRight As Double = findMaxDouble(chanRightAmpSrcAry)
+                Dim maxAmpBoth As Double = maxAmpLeft
+                If maxAmpRight > maxAmpBoth Then
+                    maxAmpBoth = maxAmpRight
                 End If
                 ' If both channels are silent, the method exits without redrawing.
-                If maxAmpVal3 <= 0.0# Then
+                If maxAmpBoth <= 0.0# Then
                     Exit Sub
                 End If
 
@@ -217,18 +217,18 @@ Partial Public NotInheritable Class frmMain
                 ' or below 1 is drawn as is. normalizedGraph also stretches quieter material, so a
                 ' peak of 0.5 gives 2.
                 Dim Scale As Double = 1.0#
-                If maxAmpVal3 > 1.0# Then
-                    Scale = 1.0# / maxAmpVal3
+                If maxAmpBoth > 1.0# Then
+                    Scale = 1.0# / maxAmpBoth
                 End If
                 If normalizedGraph Then
-                    If maxAmpVal3 > 0.0# Then
-                        Scale = 1.0# / maxAmpVal3
+                    If maxAmpBoth > 0.0# Then
+                        Scale = 1.0# / maxAmpBoth
                     Else
                         Scale = 1.0#
                     End If
                 End If
 
-                If maxAmpVal > 0.0# Then
+                If maxAmpLeft > 0.0# Then
                     For i = 0 To UBound(chanLeftAmpSrcAry)
                         ' The plot array has the same bound as the source, so this guard never
                         ' cuts the loop short.
@@ -241,11 +241,11 @@ Partial Public NotInheritable Class frmMain
                     ' channel when editing either call.
                     Me.SourceImagePlotLeft.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotLeft.fnGfx_BmpRamPlot(chanLeftAmpPlotAry, False, Me.picSrcChL.Width, Me.picSrcChL.Height, bkgrndRedLeft, bkgrndGreenLeft, bkgrndBlueLeft, False, frgrndRedLeft, frgrndGreenLeft, frgrndBlueLeft, False, True, False, False), Me.picSrcChL)
                 Else
-                    Me.SourceImagePlotLeft.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotLeft.fnGfx_BmpRamPlot(plotBpmAry, False, Me.picSrcChL.Width, Me.picSrcChL.Height, bkgrndRedLeft, bkgrndGreenLeft, bkgrndBlueLeft, False, frgrndRedLeft, frgrndGreenLeft, frgrndBlueLeft, False, True, False, False), Me.picSrcChL)
+                    Me.SourceImagePlotLeft.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotLeft.fnGfx_BmpRamPlot(plotZeroAry, False, Me.picSrcChL.Width, Me.picSrcChL.Height, bkgrndRedLeft, bkgrndGreenLeft, bkgrndBlueLeft, False, frgrndRedLeft, frgrndGreenLeft, frgrndBlueLeft, False, True, False, False), Me.picSrcChL)
                 End If
 
 
-                If maxAmpVal2 > 0.0# Then
+                If maxAmpRight > 0.0# Then
                     For i = 0 To UBound(chanRightAmpSrcAry)
                         If i > UBound(chanRightAmpPlotAry) Then
                             Exit For
@@ -254,7 +254,7 @@ Partial Public NotInheritable Class frmMain
                     Next i
                     Me.SourceImagePlotRight.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotRight.fnGfx_BmpRamPlot(chanRightAmpPlotAry, False, Me.picSrcChR.Width, Me.picSrcChR.Height, bkgrndRedRight, bkgrndGreenRight, bkgrndBlueRight, False, frgrndRedRight, frgrndGreenRight, frgrndBlueRight, False, True, False, True), Me.picSrcChR)
                 Else
-                    Me.SourceImagePlotRight.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotRight.fnGfx_BmpRamPlot(plotBpmAry, False, Me.picSrcChR.Width, Me.picSrcChR.Height, bkgrndRedRight, bkgrndGreenRight, bkgrndBlueRight, False, frgrndRedRight, frgrndGreenRight, frgrndBlueRight, False, True, False, True), Me.picSrcChR)
+                    Me.SourceImagePlotRight.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotRight.fnGfx_BmpRamPlot(plotZeroAry, False, Me.picSrcChR.Width, Me.picSrcChR.Height, bkgrndRedRight, bkgrndGreenRight, bkgrndBlueRight, False, frgrndRedRight, frgrndGreenRight, frgrndBlueRight, False, True, False, True), Me.picSrcChR)
                 End If
 
                 setPrevLocCentre()
@@ -267,9 +267,9 @@ Partial Public NotInheritable Class frmMain
         ' Fallback for missing data draws a blank ten-point graph in both boxes. Errors are
         ' ignored from here to the end of the method.
         On Error Resume Next
-        ReDim plotBpmAry(0 To 9)
-        Me.SourceImagePlotLeft.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotLeft.fnGfx_BmpRamPlot(plotBpmAry, False, Me.picSrcChL.Width, Me.picSrcChL.Height, bkgrndRedLeft, bkgrndGreenLeft, bkgrndBlueLeft, False, frgrndRedLeft, frgrndGreenLeft, frgrndBlueLeft, False, True, True, False), Me.picSrcChL)
-        Me.SourceImagePlotRight.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotRight.fnGfx_BmpRamPlot(plotBpmAry, False, Me.picSrcChR.Width, Me.picSrcChR.Height, bkgrndRedRight, bkgrndGreenRight, bkgrndBlueRight, False, frgrndRedRight, frgrndGreenRight, frgrndBlueRight, False, True, True, True), Me.picSrcChR)
+        ReDim plotZeroAry(0 To 9)
+        Me.SourceImagePlotLeft.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotLeft.fnGfx_BmpRamPlot(plotZeroAry, False, Me.picSrcChL.Width, Me.picSrcChL.Height, bkgrndRedLeft, bkgrndGreenLeft, bkgrndBlueLeft, False, frgrndRedLeft, frgrndGreenLeft, frgrndBlueLeft, False, True, True, False), Me.picSrcChL)
+        Me.SourceImagePlotRight.fnGfx_BmpRamToPictureBox(Me.SourceImagePlotRight.fnGfx_BmpRamPlot(plotZeroAry, False, Me.picSrcChR.Width, Me.picSrcChR.Height, bkgrndRedRight, bkgrndGreenRight, bkgrndBlueRight, False, frgrndRedRight, frgrndGreenRight, frgrndBlueRight, False, True, True, True), Me.picSrcChR)
 
     End Sub
 
@@ -416,29 +416,29 @@ Partial Public NotInheritable Class frmMain
         Dim RmsRightDb As Double = Math.Round(fnMathPcentToDb(Me.SourceScanInfo.j_NonZeroRmsRight), 2)
         Dim RmsLeftPc As Double = Math.Round(Me.SourceScanInfo.i_NonZeroRmsLeft, 4)
         Dim RmsRightPc As Double = Math.Round(Me.SourceScanInfo.j_NonZeroRmsRight, 4)
-        Dim rmsSuffixL1 As String = " %"
-        Dim rmsSuffixR1 As String = " %"
-        Dim rmsSuffixL2 As String = " dB"
-        Dim rmsSuffixR2 As String = " dB"
+        Dim rmsPcTextLeft As String = " %"
+        Dim rmsPcTextRight As String = " %"
+        Dim rmsDbTextLeft As String = " dB"
+        Dim rmsDbTextRight As String = " dB"
         ' The test uses the value rounded to four places, so an RMS below 0.00005 also shows as
         ' "-inf. dB". Zero has no finite decibel value.
         If RmsLeftPc = 0.0# Then
-            rmsSuffixL2 = "-inf." & rmsSuffixL2
-            rmsSuffixL1 = decimalFormat("0", 2) & rmsSuffixL1
+            rmsDbTextLeft = "-inf." & rmsDbTextLeft
+            rmsPcTextLeft = decimalFormat("0", 2) & rmsPcTextLeft
         Else
-            rmsSuffixL2 = decimalFormat(CStr(RmsLeftDb), 2) & rmsSuffixL2
+            rmsDbTextLeft = decimalFormat(CStr(RmsLeftDb), 2) & rmsDbTextLeft
             ' The RMS fraction is shown as a percentage, so 0.25 gives 25.
-            rmsSuffixL1 = decimalFormat(CStr(100.0# * RmsLeftPc), 2) & rmsSuffixL1
+            rmsPcTextLeft = decimalFormat(CStr(100.0# * RmsLeftPc), 2) & rmsPcTextLeft
         End If
-        labDetRmsLeft.Text = "Left: " & rmsSuffixL2 & " = " & rmsSuffixL1
+        labDetRmsLeft.Text = "Left: " & rmsDbTextLeft & " = " & rmsPcTextLeft
         If RmsRightPc = 0.0# Then
-            rmsSuffixR2 = "-inf." & rmsSuffixR2
-            rmsSuffixR1 = decimalFormat("0", 2) & rmsSuffixR1
+            rmsDbTextRight = "-inf." & rmsDbTextRight
+            rmsPcTextRight = decimalFormat("0", 2) & rmsPcTextRight
         Else
-            rmsSuffixR2 = decimalFormat(CStr(RmsRightDb), 2) & rmsSuffixR2
-            rmsSuffixR1 = decimalFormat(CStr(100.0# * RmsRightPc), 2) & rmsSuffixR1
+            rmsDbTextRight = decimalFormat(CStr(RmsRightDb), 2) & rmsDbTextRight
+            rmsPcTextRight = decimalFormat(CStr(100.0# * RmsRightPc), 2) & rmsPcTextRight
         End If
-        labDetRmsRight.Text = "Right: " & rmsSuffixR2 & " = " & rmsSuffixR1
+        labDetRmsRight.Text = "Right: " & rmsDbTextRight & " = " & rmsPcTextRight
 
         ' The graph and parameter range are set only when at least one channel has more than one
         ' RMS point.
@@ -584,25 +584,25 @@ Partial Public NotInheritable Class frmMain
         End If
 
         Dim needUpdateScroll As Boolean = False
-        Dim MinSideValue, MaxSideValue, CurSideValue As Integer
+        Dim MinTrackValue, MaxTrackValue, CurTrackValue As Integer
         ' Integer conversion rounds. For 0.001..0.999 the scale is about 1.002, giving Minimum 0,
         ' Maximum 100 and Value 67. For 0.001..0.02 it gives Minimum 5 and Maximum 105.
-        MinSideValue = 100.0# * Me.DestinationParameterMin * Me.DestinationParameterScale
-        MaxSideValue = 100.0# * Me.DestinationParameterMax * Me.DestinationParameterScale
-        CurSideValue = 100.0# * Me.DestinationParameter * Me.DestinationParameterScale
+        MinTrackValue = 100.0# * Me.DestinationParameterMin * Me.DestinationParameterScale
+        MaxTrackValue = 100.0# * Me.DestinationParameterMax * Me.DestinationParameterScale
+        CurTrackValue = 100.0# * Me.DestinationParameter * Me.DestinationParameterScale
 
-        If Me.trkParam.Minimum <> MinSideValue Then
-            Me.trkParam.Minimum = MinSideValue
+        If Me.trkParam.Minimum <> MinTrackValue Then
+            Me.trkParam.Minimum = MinTrackValue
             needUpdateScroll = True
         End If
-        If Me.trkParam.Maximum <> MaxSideValue Then
-            Me.trkParam.Maximum = MaxSideValue
+        If Me.trkParam.Maximum <> MaxTrackValue Then
+            Me.trkParam.Maximum = MaxTrackValue
             needUpdateScroll = True
         End If
         ' Value is assigned last so it falls inside the new Minimum and Maximum. TrackBar rejects
         ' a value outside its range.
-        If Me.trkParam.Value <> CurSideValue Then
-            Me.trkParam.Value = CurSideValue
+        If Me.trkParam.Value <> CurTrackValue Then
+            Me.trkParam.Value = CurTrackValue
             needUpdateScroll = True
         End If
         ' Dependent updates run only when the track bar actually changed.
