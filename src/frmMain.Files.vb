@@ -15,8 +15,7 @@ Partial Public NotInheritable Class frmMain
     ''' </summary>
     Private Sub AssignOpenFile(Optional ByVal forcedPath As String = "")
 
-        Dim stringPathForced As String = Trim(forcedPath)
-        Dim stringPathProposed As String = stringPathForced
+        Dim stringPathProposed As String = Trim(forcedPath)
 
         If stringPathProposed = "" Then stringPathProposed = fnWrap_GetFilePathOpen("Open your wave file...", "Wave Types (*.WAV)|*.wav")
 
@@ -41,37 +40,37 @@ Partial Public NotInheritable Class frmMain
 
                     ' Each half is 500 to 1000, so this adds 6 to 8 digits, e.g. Rnd values 0.25
                     ' and 0.9 give "625950". Two saves within the same second then still differ.
-                    Dim fileNew As String = Math.Round((1 + Rnd(1)) * 500) & Math.Round((1 + Rnd(1)) * 500)
+                    Dim fileRandomDigits As String = Math.Round((1 + Rnd(1)) * 500) & Math.Round((1 + Rnd(1)) * 500)
                     ' Assumes a four-character extension such as ".wav".
-                    Dim fileFolder As String = Strings.Left(stringPathProposed, Len(stringPathProposed) - 4)
+                    Dim fileBase As String = Strings.Left(stringPathProposed, Len(stringPathProposed) - 4)
 
-                    ' dump the folder name if the same one was just saved
-                    If InStr(fileFolder, "_") > 0 Then
+                    ' dump the earlier stamp from the name if the same one was just saved
+                    If InStr(fileBase, "_") > 0 Then
                         ' Reversed so InStr finds the last underscore.
-                        fileFolder = StrReverse(fileFolder)
-                        Dim labelUnderscore As Integer = InStr(fileFolder, "_")
+                        fileBase = StrReverse(fileBase)
+                        Dim posUnderscore As Integer = InStr(fileBase, "_")
                         ' An underscore at the very end leaves nothing to test, so the name is
                         ' kept.
-                        If labelUnderscore > 1 Then
-                            Dim fileTest As String = StrReverse(Strings.Left(fileFolder, labelUnderscore - 1))
+                        If posUnderscore > 1 Then
+                            Dim fileTest As String = StrReverse(Strings.Left(fileBase, posUnderscore - 1))
                             ' A tail of 14 or more characters starting with the current year is
                             ' taken as an earlier stamp and dropped, so stamps do not pile up on
                             ' repeated saves. A stamp from another year stays.
                             If Len(fileTest) >= 14 AndAlso Strings.Left(fileTest, 4) = Mid(DateString, 7, 4) Then
-                                fileFolder = Strings.Right(fileFolder, Len(fileFolder) - labelUnderscore)
+                                fileBase = Strings.Right(fileBase, Len(fileBase) - posUnderscore)
                             End If
                         End If
-                        fileFolder = StrReverse(fileFolder)
+                        fileBase = StrReverse(fileBase)
                     End If
 
                     Dim fileType As String = Strings.Right(stringPathProposed, 4)
-                    Dim filename As String = DateString & "," & TimeString
+                    Dim fileStamp As String = DateString & "," & TimeString
                     ' DateString is MM-dd-yyyy and TimeString is HH:mm:ss, so the joined text is
                     ' cut into yyyyMMddHHmmss, 14 characters. That length is what the check above
                     ' looks for.
-                    filename = Mid(filename, 7, 4) & Strings.Left(filename, 2) & Mid(filename, 4, 2) & Mid(filename, 12, 2) & Mid(filename, 15, 2) & Mid(filename, 18, 2)
+                    fileStamp = Mid(fileStamp, 7, 4) & Strings.Left(fileStamp, 2) & Mid(fileStamp, 4, 2) & Mid(fileStamp, 12, 2) & Mid(fileStamp, 15, 2) & Mid(fileStamp, 18, 2)
 
-                    Dim fileAssembled As String = fileFolder & "_" & filename & fileNew & fileType
+                    Dim fileAssembled As String = fileBase & "_" & fileStamp & fileRandomDigits & fileType
                     ' The new name differs from the open path, so AssignSaveFileAs stores it
                     ' without stamping it again.
                     AssignSaveFileAs(fileAssembled)
@@ -108,8 +107,7 @@ Partial Public NotInheritable Class frmMain
     ''' </summary>
     Private Sub AssignSaveFileAs(Optional ByVal forcedPath As String = "")
 
-        Dim stringPathForced As String = Trim(forcedPath)
-        Dim stringPathProposed As String = stringPathForced
+        Dim stringPathProposed As String = Trim(forcedPath)
 
         If stringPathProposed = "" Then stringPathProposed = fnWrap_GetFilePathSave("Save your wave file...", "Wave Types (*.WAV)|*.wav")
 
@@ -118,27 +116,27 @@ Partial Public NotInheritable Class frmMain
 
                 ' check to see if the save path is pointing to the file that is currently open
                 If stringPathProposed = arrayPathOpen(0) Then
-                    Dim fileNew As String = Math.Round((1 + Rnd(1)) * 500) & Math.Round((1 + Rnd(1)) * 500)
-                    Dim filename As String = DateString & "," & TimeString
-                    filename = Mid(filename, 7, 4) & Strings.Left(filename, 2) & Mid(filename, 4, 2) & Mid(filename, 12, 2) & Mid(filename, 15, 2) & Mid(filename, 18, 2)
-                    Dim fileFolder As String = Strings.Left(stringPathProposed, Len(stringPathProposed) - 4)
+                    Dim fileRandomDigits As String = Math.Round((1 + Rnd(1)) * 500) & Math.Round((1 + Rnd(1)) * 500)
+                    Dim fileStamp As String = DateString & "," & TimeString
+                    fileStamp = Mid(fileStamp, 7, 4) & Strings.Left(fileStamp, 2) & Mid(fileStamp, 4, 2) & Mid(fileStamp, 12, 2) & Mid(fileStamp, 15, 2) & Mid(fileStamp, 18, 2)
+                    Dim fileBase As String = Strings.Left(stringPathProposed, Len(stringPathProposed) - 4)
 
-                    ' dump the folder name if the same one was just saved
-                    If InStr(fileFolder, "_") > 0 Then
-                        fileFolder = StrReverse(fileFolder)
-                        Dim labelUnderscore As Integer = InStr(fileFolder, "_")
-                        If labelUnderscore > 1 Then
-                            Dim fileTest As String = StrReverse(Strings.Left(fileFolder, labelUnderscore - 1))
+                    ' dump the earlier stamp from the name if the same one was just saved
+                    If InStr(fileBase, "_") > 0 Then
+                        fileBase = StrReverse(fileBase)
+                        Dim posUnderscore As Integer = InStr(fileBase, "_")
+                        If posUnderscore > 1 Then
+                            Dim fileTest As String = StrReverse(Strings.Left(fileBase, posUnderscore - 1))
                             If Len(fileTest) >= 14 AndAlso Strings.Left(fileTest, 4) = Mid(DateString, 7, 4) Then
-                                fileFolder = Strings.Right(fileFolder, Len(fileFolder) - labelUnderscore)
+                                fileBase = Strings.Right(fileBase, Len(fileBase) - posUnderscore)
                             End If
                         End If
-                        fileFolder = StrReverse(fileFolder)
+                        fileBase = StrReverse(fileBase)
                     End If
 
                     Dim fileType As String = Strings.Right(stringPathProposed, 4)
 
-                    stringPathProposed = fileFolder & "_" & filename & fileNew & fileType
+                    stringPathProposed = fileBase & "_" & fileStamp & fileRandomDigits & fileType
                 End If
 
                 ReDim arrayPathSave(0)
@@ -219,17 +217,17 @@ Partial Public NotInheritable Class frmMain
 
     Private Sub cmdSaveFolder_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdSaveFolder.Click
 
-        Dim tempPathOld As String = folPathOpen
+        Dim sourceFolder As String = folPathOpen
         Dim stringPath As String = fnWrap_GetFolderPath("This is where your processed source material (and other non-processed files) will be saved...")
 
         If stringPath <> "" Then
-            Dim tempPathNew As String = stringPath
+            Dim chosenFolder As String = stringPath
             ' The source folder itself and any folder inside it are refused; a sibling such as
             ' "Mix2" beside "Mix" is not. While no source folder is set, every choice is taken.
-            If tempPathOld <> "" AndAlso (tempPathNew = tempPathOld OrElse InStr(tempPathNew, tempPathOld & IO.Path.DirectorySeparatorChar) = 1) Then ' check to see if the save path is pointing to the folder that is currently open, or to a sub-folder of it...
+            If sourceFolder <> "" AndAlso (chosenFolder = sourceFolder OrElse InStr(chosenFolder, sourceFolder & IO.Path.DirectorySeparatorChar) = 1) Then ' check to see if the save path is pointing to the folder that is currently open, or to a sub-folder of it...
                 MsgBox(fnStereoFromMono("pV{3UHk,2-O?HI%35H2-ORHV{%\H{,%*FIO,H{[I?kO>H{%Hk2-?Hka35H>I3H2k>*OFH>k%F%*3-tH3Hk?OOV,HA2O22kH?%V{H>%O(3HO7HWjI%??k,O2UHjI%2->Hk2kV{H>k(3?Hk~HO{H?k*%FH2OFHk*~%??OU5%H{%H?ka35H?%V7HpV{3UHjI%??k,O2UHO%>-3Hk,2-O?H>k%F%,kU?HR*?-O%(k2UH2-ORHV{%\H?{,%*FIO,H{%H2OHR{U5kH?[{%H2kV{%1Hp2O22kHI3HjI%?-3,H?%HRF%,kU?HO{HjI%{U5k{{3Hk2[-ORH2k>*OFHIO%{3I%{?k>HkV7"), MsgBoxStyle.Exclamation, fnStereoFromMono("ppp2O22kH2k>*Ov"))
             Else
-                folPathSave = tempPathNew ' everything's cool, so let's save the new save path
+                folPathSave = chosenFolder ' everything's cool, so let's save the new save path
                 labSaveFolder.Text = "  " & trimmedString(folPathSave, 80, "[...]")
                 setControls()
             End If
@@ -258,19 +256,19 @@ Partial Public NotInheritable Class frmMain
         If Len(SrcFolder) < 3 Then Exit Sub
 
         ' get the name of the last folder of the source path, to be added to the destination path
-        Dim folderFirst As String = StrReverse(SrcFolder)
-        If InStr(2, folderFirst, IO.Path.DirectorySeparatorChar) > 1 Then
-            folderFirst = Strings.Left(folderFirst, InStr(2, folderFirst, IO.Path.DirectorySeparatorChar) - 1)
-            folderFirst = StrReverse(folderFirst)
+        Dim folderLast As String = StrReverse(SrcFolder)
+        If InStr(2, folderLast, IO.Path.DirectorySeparatorChar) > 1 Then
+            folderLast = Strings.Left(folderLast, InStr(2, folderLast, IO.Path.DirectorySeparatorChar) - 1)
+            folderLast = StrReverse(folderLast)
         Else
-            folderFirst = ""
+            folderLast = ""
         End If
 
         DstFolder = Trim(DstFolder)
         If Strings.Right(DstFolder, 1) <> IO.Path.DirectorySeparatorChar Then DstFolder = DstFolder & IO.Path.DirectorySeparatorChar
         If Len(DstFolder) < 3 Then Exit Sub
         ' E.g. "D:\Out" with source "C:\Audio\Mix" gives "D:\Out\Mix\".
-        DstFolder = DstFolder & folderFirst
+        DstFolder = DstFolder & folderLast
 
         ' create the destination folder on the harddrive if it otherwise does not exists
         If IncludeSubfolders = False Then
@@ -283,25 +281,25 @@ Partial Public NotInheritable Class frmMain
         Else
             ' check to see if all the destination subfolders exist, and then create the ones that do not exist yet
             Dim groupFolders() As String = buildDirectoryList(SrcFolder, False, "*.*", IncludeSubfolders, False)
-            Dim label, skip As Integer
+            Dim iFolder, foldersReady As Integer
             Dim foldStringDST As String
             ' Starts at -1 so that, when every entry exists or is created, the count ends equal to
             ' UBound. Empty entries are not counted, so any empty entry leads to the message.
-            skip = -1
-            For label = 0 To UBound(groupFolders)
-                If groupFolders(label) <> "" Then
-                    foldStringDST = Replace(groupFolders(label), SrcFolder, DstFolder)
+            foldersReady = -1
+            For iFolder = 0 To UBound(groupFolders)
+                If groupFolders(iFolder) <> "" Then
+                    foldStringDST = Replace(groupFolders(iFolder), SrcFolder, DstFolder)
                     If My.Computer.FileSystem.DirectoryExists(foldStringDST) = True Then
-                        skip = skip + 1
+                        foldersReady = foldersReady + 1
                     Else
                         My.Computer.FileSystem.CreateDirectory(foldStringDST)
-                        If My.Computer.FileSystem.DirectoryExists(foldStringDST) = True Then skip = skip + 1
+                        If My.Computer.FileSystem.DirectoryExists(foldStringDST) = True Then foldersReady = foldersReady + 1
                     End If
                 End If
             Next
             ' Reaching L0 without an error still shows the failure message; only the exits above
             ' skip it.
-            If skip = UBound(groupFolders) Then Exit Sub
+            If foldersReady = UBound(groupFolders) Then Exit Sub
         End If
 
 L0:
