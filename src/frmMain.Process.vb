@@ -24,7 +24,7 @@ Partial Public NotInheritable Class frmMain
 
             'CREATING ARRAYS OF INTUITIVELY NAMED DESTINATION PATHS/FILENAMES/DIRECTORIES'
             '
-            Dim folPathRoot, folPathDest, strPathExts As String
+            Dim folPathRoot, folPathDest, strRootFolderName As String
             '
             Dim intFolder, intFile, intFileWav, intFileNotWav As Integer
             Dim folPathDirs(-1) As String
@@ -42,19 +42,19 @@ Partial Public NotInheritable Class frmMain
             ' The last folder name of the source root becomes a subfolder of the save folder. For
             ' "C:\Music\Albums\" the reversed text is "\smublA\cisuM\:C", the second backslash
             ' sits at 8, and the 7 characters before it reverse to "Albums\".
-            strPathExts = StrReverse(folPathRoot)
+            strRootFolderName = StrReverse(folPathRoot)
             'shave of the ending root
-            If InStr(2, strPathExts, IO.Path.DirectorySeparatorChar) > 1 Then
-                strPathExts = Strings.Left(strPathExts, InStr(2, strPathExts, IO.Path.DirectorySeparatorChar) - 1)
-                strPathExts = StrReverse(strPathExts)
+            If InStr(2, strRootFolderName, IO.Path.DirectorySeparatorChar) > 1 Then
+                strRootFolderName = Strings.Left(strRootFolderName, InStr(2, strRootFolderName, IO.Path.DirectorySeparatorChar) - 1)
+                strRootFolderName = StrReverse(strRootFolderName)
             Else
-                strPathExts = ""
+                strRootFolderName = ""
             End If
             ' A drive root such as "C:\" has no second backslash and yields "", so it becomes
             ' "root_C_drive\". A last folder name of two characters or fewer, such as "D:\X\"
             ' giving "X\", is renamed the same way.
-            If Len(strPathExts) <= 3 Then
-                strPathExts = "root_" & Strings.Left(folPathRoot, 1) & "_drive" & IO.Path.DirectorySeparatorChar
+            If Len(strRootFolderName) <= 3 Then
+                strRootFolderName = "root_" & Strings.Left(folPathRoot, 1) & "_drive" & IO.Path.DirectorySeparatorChar
             End If
             '
             folPathDest = folPathSave
@@ -62,7 +62,7 @@ Partial Public NotInheritable Class frmMain
             If Strings.Right(folPathDest, 1) <> IO.Path.DirectorySeparatorChar Then
                 folPathDest = folPathDest & IO.Path.DirectorySeparatorChar
             End If
-            folPathDest = folPathDest & strPathExts
+            folPathDest = folPathDest & strRootFolderName
             '
             '
             '
@@ -381,7 +381,7 @@ BREAKOUT:
 
     Private Sub doProcess(ByVal SoundFxType As udtEffect, ByVal SoundFxParameter As Double)
 
-        Dim EffectParamOld As Integer
+        Dim EffectTrackValue As Integer
         '
         Dim intSrcStat, intSrcNext, intPipCount, intPipTotal As Integer
         Dim ArrayPips() As Integer
@@ -406,13 +406,13 @@ BREAKOUT:
         '
         '
         '
-        EffectParamOld = CInt(Round(100 * (SoundFxParameter * DestinationParameterScale), 0))
-        If EffectParamOld < trkParam.Minimum Then
+        EffectTrackValue = CInt(Round(100 * (SoundFxParameter * DestinationParameterScale), 0))
+        If EffectTrackValue < trkParam.Minimum Then
             trkParam.Value = trkParam.Minimum
-        ElseIf EffectParamOld > trkParam.Maximum Then
+        ElseIf EffectTrackValue > trkParam.Maximum Then
             trkParam.Value = trkParam.Maximum
         Else
-            trkParam.Value = EffectParamOld
+            trkParam.Value = EffectTrackValue
         End If
         '
         '
@@ -520,7 +520,7 @@ BREAKOUT:
     ByRef ProgressStatus As ProgressBar)
 
         Dim OkayStatus As Double
-        Dim NormalAmplitude, ReduceVolume, VolumeNorm As Double
+        Dim PeakAmplitude, TargetAmplitude, VolumeNorm As Double
 
         Select Case EffectType
 
@@ -556,19 +556,19 @@ BREAKOUT:
                 ' SelectedChannel 0 takes the peak of both channels, a negative value the left and
                 ' a positive value the right.
                 If SelectedChannel = 0 Then
-                    NormalAmplitude = SourceScanInfo.n_MaxAmplitudeBoth
+                    PeakAmplitude = SourceScanInfo.n_MaxAmplitudeBoth
                 ElseIf SelectedChannel < 0 Then
-                    NormalAmplitude = SourceScanInfo.l_MaxAmplitudeLeft
+                    PeakAmplitude = SourceScanInfo.l_MaxAmplitudeLeft
                 Else
-                    NormalAmplitude = SourceScanInfo.m_MaxAmplitudeRight
+                    PeakAmplitude = SourceScanInfo.m_MaxAmplitudeRight
                 End If
-                ReduceVolume = EffectParameter
+                TargetAmplitude = EffectParameter
                 VolumeNorm = 1
-                If NormalAmplitude > 0 Then
+                If PeakAmplitude > 0 Then
                     ' Gain = target / peak. A target of 0.9 with a peak of 0.45 gives 2, so the
                     ' increase path is taken. A zero peak keeps gain 1, which goes down the
                     ' decrease path.
-                    VolumeNorm = ReduceVolume / NormalAmplitude
+                    VolumeNorm = TargetAmplitude / PeakAmplitude
                 End If
                 EffectParameter = VolumeNorm
                 If VolumeNorm > 1 Then 'PROCESSING WAVE AMPLITUDE VOLUME
@@ -663,9 +663,7 @@ BREAKOUT:
                 End If
             Next intMessyStringChar
             '
-            Dim messyStringNew As String
-            messyStringNew = Replace(messyString, "#", "")
-            alphaClean = messyStringNew
+            alphaClean = Replace(messyString, "#", "")
             '
             Exit Function
             '
