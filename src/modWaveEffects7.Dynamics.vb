@@ -10,8 +10,8 @@ Partial Module modWaveEffects7
         
         Dim i As Integer
         Dim i2 As Integer
-        Dim fltCompensator As Double = 0.333R, fltOffset As Double
-        Dim fltWProc As Double, fltWOrg As Double
+        Dim fltCompensator As Double = 0.333R, fltWOrg As Double
+        Dim fltRmsGain As Double
         Dim fltOrgRMS As Double, fltCompRMS As Double, fltFactor As Double
         Dim udtCrossings() As udtCrossingXY, udtFactor As udtFactor
         Dim shtLimitTop As Short, shtLimitBottom As Short, shtProcessed() As Short
@@ -34,7 +34,7 @@ Partial Module modWaveEffects7
         
         'compute clipping compensation
         fltFactor = 0.99R / fltCompensator
-        fltOffset = 1.0R - dblStrength
+        fltWOrg = 1.0R - dblStrength
         
         'process
         Select Case uChannels
@@ -53,8 +53,8 @@ Partial Module modWaveEffects7
                     ' compensator in [0.01, 0.99]. With 0.333 the limits are 10911 and -10912, and
                     ' times fltFactor (about 2.973) they become 32438 and -32441, about 99 percent
                     ' of full scale.
-                    shtLimitTop = CShort(32767.0R * fltCompensator)
-                    shtLimitBottom = CShort(-32768.0R * fltCompensator)
+                    shtLimitTop = CShort(Short.MaxValue * fltCompensator)
+                    shtLimitBottom = CShort(Short.MinValue * fltCompensator)
                     ' Left samples sit at even indices. UBound - 1 is the last even index when the
                     ' array holds whole stereo pairs.
                     For i = 0 To UBound(shtTemp) - 1 Step 2
@@ -87,20 +87,20 @@ Partial Module modWaveEffects7
                     ' with the clipped result. Both are Short values and the weights add to 1, so
                     ' the result stays in range. For example, strength 0.5 with clipped 20000 and
                     ' original 8000 gives 14000.
-                    shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltOffset)
+                    shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltWOrg)
                 Next i
                 'process dynamic
                 fltCompRMS = fnRmsScan(shtTemp, udtLxR.a_LeftOnly).a_Percent
-                fltWProc = 1.0R
+                fltRmsGain = 1.0R
                 If fltCompRMS > 0.0R Then
                     ' This is the gain that brings the blended channel back to its original
                     ' loudness: an original RMS of 0.30 against 0.25 after blending gives 1.2. A
                     ' processed RMS of zero leaves the blend as it is.
-                    fltWProc = fltOrgRMS / fltCompRMS
-                    If fltWProc <> 1.0R Then
+                    fltRmsGain = fltOrgRMS / fltCompRMS
+                    If fltRmsGain <> 1.0R Then
                         With udtFactor
                             .a_Channels = udtLxR.a_LeftOnly
-                            .c_Factor.a_Percent = fltWProc
+                            .c_Factor.a_Percent = fltRmsGain
                         End With
                         shtProcessed = fnProcessDynamics(shtTemp, udtFactor, fmtSamplerate)
                         ' Only left samples are copied back from fnProcessDynamics, so the right
@@ -122,8 +122,8 @@ Partial Module modWaveEffects7
                     udtCrossings = fnCrossingsWavewise(shtTemp, udtChannelSelect.a_Only_Channel_Left)
                     'apply clipping correction
                     If UBound(udtCrossings) = 0 Then 'clipping in entire file
-                        shtLimitTop = CShort(32767.0R * fltCompensator)
-                        shtLimitBottom = CShort(-32768.0R * fltCompensator)
+                        shtLimitTop = CShort(Short.MaxValue * fltCompensator)
+                        shtLimitBottom = CShort(Short.MinValue * fltCompensator)
                         For i = 0 To UBound(shtTemp) - 1 Step 2
                             If shtTemp(i) > shtLimitTop Then
                                 shtTemp(i) = shtLimitTop
@@ -148,17 +148,17 @@ Partial Module modWaveEffects7
                     End If
                     'apply effect strength
                     For i = 0 To UBound(shtTemp) - 1 Step 2
-                        shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltOffset)
+                        shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltWOrg)
                     Next i
                     'process dynamic
                     fltCompRMS = fnRmsScan(shtTemp, udtLxR.a_LeftOnly).a_Percent
-                    fltWProc = 1.0R
+                    fltRmsGain = 1.0R
                     If fltCompRMS > 0.0R Then
-                        fltWProc = fltOrgRMS / fltCompRMS
-                        If fltWProc <> 1.0R Then
+                        fltRmsGain = fltOrgRMS / fltCompRMS
+                        If fltRmsGain <> 1.0R Then
                             With udtFactor
                                 .a_Channels = udtLxR.a_LeftOnly
-                                .c_Factor.a_Percent = fltWProc
+                                .c_Factor.a_Percent = fltRmsGain
                             End With
                             shtProcessed = fnProcessDynamics(shtTemp, udtFactor, fmtSamplerate)
                             For i = 0 To UBound(shtTemp) - 1 Step 2
@@ -176,8 +176,8 @@ Partial Module modWaveEffects7
                     udtCrossings = fnCrossingsWavewise(shtTemp, udtChannelSelect.b_Only_Channel_Right)
                     'apply clipping correction
                     If UBound(udtCrossings) = 0 Then 'clipping in entire file
-                        shtLimitTop = CShort(32767.0R * fltCompensator)
-                        shtLimitBottom = CShort(-32768.0R * fltCompensator)
+                        shtLimitTop = CShort(Short.MaxValue * fltCompensator)
+                        shtLimitBottom = CShort(Short.MinValue * fltCompensator)
                         For i = 1 To UBound(shtTemp) Step 2
                             If shtTemp(i) > shtLimitTop Then
                                 shtTemp(i) = shtLimitTop
@@ -202,17 +202,17 @@ Partial Module modWaveEffects7
                     End If
                     'apply effect strength
                     For i = 1 To UBound(shtTemp) Step 2
-                        shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltOffset)
+                        shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltWOrg)
                     Next i
                     'process dynamic
                     fltCompRMS = fnRmsScan(shtTemp, udtLxR.c_RightOnly).a_Percent
-                    fltWProc = 1.0R
+                    fltRmsGain = 1.0R
                     If fltCompRMS > 0.0R Then
-                        fltWProc = fltOrgRMS / fltCompRMS
-                        If fltWProc <> 1.0R Then
+                        fltRmsGain = fltOrgRMS / fltCompRMS
+                        If fltRmsGain <> 1.0R Then
                             With udtFactor
                                 .a_Channels = udtLxR.c_RightOnly
-                                .c_Factor.a_Percent = fltWProc
+                                .c_Factor.a_Percent = fltRmsGain
                             End With
                             shtProcessed = fnProcessDynamics(shtTemp, udtFactor, fmtSamplerate)
                             For i = 1 To UBound(shtTemp) Step 2
@@ -230,8 +230,8 @@ Partial Module modWaveEffects7
                 udtCrossings = fnCrossingsWavewise(shtTemp, udtChannelSelect.b_Only_Channel_Right)
                 'apply clipping correction
                 If UBound(udtCrossings) = 0 Then 'clipping in entire file
-                    shtLimitTop = CShort(32767.0R * fltCompensator)
-                    shtLimitBottom = CShort(-32768.0R * fltCompensator)
+                    shtLimitTop = CShort(Short.MaxValue * fltCompensator)
+                    shtLimitBottom = CShort(Short.MinValue * fltCompensator)
                     For i = 1 To UBound(shtTemp) Step 2
                         If shtTemp(i) > shtLimitTop Then
                             shtTemp(i) = shtLimitTop
@@ -256,17 +256,17 @@ Partial Module modWaveEffects7
                 End If
                 'apply effect strength
                 For i = 1 To UBound(shtTemp) Step 2
-                    shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltOffset)
+                    shtTemp(i) = CShort(shtTemp(i) * dblStrength + srcSamples(i) * fltWOrg)
                 Next i
                 'process dynamic
                 fltCompRMS = fnRmsScan(shtTemp, udtLxR.c_RightOnly).a_Percent
-                fltWProc = 1.0R
+                fltRmsGain = 1.0R
                 If fltCompRMS > 0.0R Then
-                    fltWProc = fltOrgRMS / fltCompRMS
-                    If fltWProc <> 1.0R Then
+                    fltRmsGain = fltOrgRMS / fltCompRMS
+                    If fltRmsGain <> 1.0R Then
                         With udtFactor
                             .a_Channels = udtLxR.c_RightOnly
-                            .c_Factor.a_Percent = fltWProc
+                            .c_Factor.a_Percent = fltRmsGain
                         End With
                         shtProcessed = fnProcessDynamics(shtTemp, udtFactor, fmtSamplerate)
                         For i = 1 To UBound(shtTemp) Step 2
@@ -305,7 +305,7 @@ out_of_memory:
         On Error GoTo out_of_memory
         
         Dim i As Integer, i2 As Integer
-        Dim fltCompensator As Double, fltOffset As Double
+        Dim fltGain As Double
         Dim udtCrossings() As udtCrossingXY, shtSource() As Short
         
         ReDim shtSource(UBound(srcSamples))
@@ -333,12 +333,11 @@ out_of_memory:
                         ' Rnd(1) returns a value in [0, 1), so roughly one group in three is
                         ' lowered.
                         If Rnd(1) < 0.333R Then
-                            fltCompensator = udtCrossings(i).b_AbsoluteMax
                             ' The gain runs from 1.0 down toward 0.75, giving 0.875 at strength
                             ' 0.5. Being at most 1, it cannot push a sample out of Short range.
-                            fltOffset = 0.75R + 0.25R * dblStrength
+                            fltGain = 0.75R + 0.25R * dblStrength
                             For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i + 3).a_IndexAmp.b_Index_To Step 2
-                                shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                                shtSource(i2) = CShort(shtSource(i2) * fltGain)
                             Next i2
                         End If
                     Next i
@@ -352,10 +351,9 @@ out_of_memory:
                 If UBound(udtCrossings) > 3 Then
                     For i = 1 To UBound(udtCrossings) - 3 Step 4
                         If Rnd(1) < 0.333R Then
-                            fltCompensator = udtCrossings(i).b_AbsoluteMax
-                            fltOffset = 0.75R + 0.25R * dblStrength
+                            fltGain = 0.75R + 0.25R * dblStrength
                             For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i + 3).a_IndexAmp.b_Index_To Step 2
-                                shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                                shtSource(i2) = CShort(shtSource(i2) * fltGain)
                             Next i2
                         End If
                     Next i
@@ -368,10 +366,9 @@ out_of_memory:
                 If UBound(udtCrossings) > 3 Then
                     For i = 1 To UBound(udtCrossings) - 3 Step 4
                         If Rnd(1) < 0.333R Then
-                            fltCompensator = udtCrossings(i).b_AbsoluteMax
-                            fltOffset = 0.75R + 0.25R * dblStrength
+                            fltGain = 0.75R + 0.25R * dblStrength
                             For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i + 3).a_IndexAmp.b_Index_To Step 2
-                                shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                                shtSource(i2) = CShort(shtSource(i2) * fltGain)
                             Next i2
                         End If
                     Next i
@@ -384,10 +381,9 @@ out_of_memory:
                 If UBound(udtCrossings) > 3 Then
                     For i = 1 To UBound(udtCrossings) - 3 Step 4
                         If Rnd(1) < 0.333R Then
-                            fltCompensator = udtCrossings(i).b_AbsoluteMax
-                            fltOffset = 0.75R + 0.25R * dblStrength
+                            fltGain = 0.75R + 0.25R * dblStrength
                             For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i + 3).a_IndexAmp.b_Index_To Step 2
-                                shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                                shtSource(i2) = CShort(shtSource(i2) * fltGain)
                             Next i2
                         End If
                     Next i
@@ -421,7 +417,7 @@ out_of_memory:
         On Error GoTo out_of_memory
         
         Dim i As Integer, i2 As Integer
-        Dim fltCompensator As Double, fltOffset As Double
+        Dim fltPeak As Double, fltGain As Double
         Dim udtCrossings() As udtCrossingXY, shtSource() As Short
         
         ReDim shtSource(UBound(srcSamples))
@@ -445,16 +441,16 @@ out_of_memory:
                     ' The first and last crossings are skipped and keep their volume. The guard
                     ' above needs at least three crossings.
                     For i = 1 To UBound(udtCrossings) - 1
-                        fltCompensator = udtCrossings(i).b_AbsoluteMax
+                        fltPeak = udtCrossings(i).b_AbsoluteMax
                         ' The gain is 0.96875 * peak^(e - 1), so louder waves are turned down
                         ' more. With level 0.5, e is about 0.833: a peak of 32767 gets about 0.171
                         ' and ends near 5600, while a peak of 1000 gets about 0.306 and ends near
                         ' 306. For peaks of 1 or more the gain is at most 0.96875, so no sample
                         ' can leave Short range. It needs b_AbsoluteMax above 0, since a zero peak
                         ' makes this 0/0.
-                        fltOffset = 0.96875R * (fltCompensator ^ dblCompressionLevel) / fltCompensator
+                        fltGain = 0.96875R * (fltPeak ^ dblCompressionLevel) / fltPeak
                         For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i).a_IndexAmp.b_Index_To Step 2
-                            shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                            shtSource(i2) = CShort(shtSource(i2) * fltGain)
                         Next i2
                     Next i
                 End If
@@ -465,10 +461,10 @@ out_of_memory:
                 udtCrossings = fnCrossingsPeakwise(shtSource, udtChannelSelect.a_Only_Channel_Left)
                 If UBound(udtCrossings) > 1 Then
                     For i = 1 To UBound(udtCrossings) - 1
-                        fltCompensator = udtCrossings(i).b_AbsoluteMax
-                        fltOffset = 0.96875R * (fltCompensator ^ dblCompressionLevel) / fltCompensator
+                        fltPeak = udtCrossings(i).b_AbsoluteMax
+                        fltGain = 0.96875R * (fltPeak ^ dblCompressionLevel) / fltPeak
                         For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i).a_IndexAmp.b_Index_To Step 2
-                            shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                            shtSource(i2) = CShort(shtSource(i2) * fltGain)
                         Next i2
                     Next i
                 End If
@@ -478,10 +474,10 @@ out_of_memory:
                 udtCrossings = fnCrossingsPeakwise(shtSource, udtChannelSelect.b_Only_Channel_Right)
                 If UBound(udtCrossings) > 1 Then
                     For i = 1 To UBound(udtCrossings) - 1
-                        fltCompensator = udtCrossings(i).b_AbsoluteMax
-                        fltOffset = 0.96875R * (fltCompensator ^ dblCompressionLevel) / fltCompensator
+                        fltPeak = udtCrossings(i).b_AbsoluteMax
+                        fltGain = 0.96875R * (fltPeak ^ dblCompressionLevel) / fltPeak
                         For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i).a_IndexAmp.b_Index_To Step 2
-                            shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                            shtSource(i2) = CShort(shtSource(i2) * fltGain)
                         Next i2
                     Next i
                 End If
@@ -491,10 +487,10 @@ out_of_memory:
                 udtCrossings = fnCrossingsPeakwise(shtSource, udtChannelSelect.b_Only_Channel_Right)
                 If UBound(udtCrossings) > 1 Then
                     For i = 1 To UBound(udtCrossings) - 1
-                        fltCompensator = udtCrossings(i).b_AbsoluteMax
-                        fltOffset = 0.96875R * (fltCompensator ^ dblCompressionLevel) / fltCompensator
+                        fltPeak = udtCrossings(i).b_AbsoluteMax
+                        fltGain = 0.96875R * (fltPeak ^ dblCompressionLevel) / fltPeak
                         For i2 = udtCrossings(i).a_IndexAmp.a_Index_From To udtCrossings(i).a_IndexAmp.b_Index_To Step 2
-                            shtSource(i2) = CShort(shtSource(i2) * fltOffset)
+                            shtSource(i2) = CShort(shtSource(i2) * fltGain)
                         Next i2
                     Next i
                 End If
@@ -527,7 +523,7 @@ out_of_memory:
         On Error GoTo out_of_memory
         
         Dim i As Integer
-        Dim fltWProc As Double, shtSource() As Short
+        Dim fltRms As Double, shtSource() As Short
         
         ReDim shtSource(UBound(srcSamples))
         Buffer.BlockCopy(srcSamples, 0, shtSource, 0, Buffer.ByteLength(srcSamples))
@@ -543,10 +539,10 @@ out_of_memory:
             
             Case udtLxR.a_LeftOnly
                 'check samples-rms level
-                fltWProc = fnRmsScan(shtSource, udtLxR.a_LeftOnly, True).a_Percent
+                fltRms = fnRmsScan(shtSource, udtLxR.a_LeftOnly, True).a_Percent
                 ' Below the threshold the whole left channel is silenced. At or above it the
                 ' channel is untouched, and no partial gain is applied.
-                If fltWProc < dblThreshold Then
+                If fltRms < dblThreshold Then
                     For i = 0 To UBound(shtSource) - 1 Step 2
                         shtSource(i) = 0
                     Next
@@ -554,10 +550,10 @@ out_of_memory:
                 
             Case udtLxR.b_BothSides
                 'check samples-rms level
-                fltWProc = fnRmsScan(shtSource, udtLxR.b_BothSides, True).a_Percent
+                fltRms = fnRmsScan(shtSource, udtLxR.b_BothSides, True).a_Percent
                 ' One RMS over both channels decides here, and the whole array, both channels, is
                 ' zeroed together.
-                If fltWProc < dblThreshold Then
+                If fltRms < dblThreshold Then
                     For i = 0 To UBound(shtSource)
                         shtSource(i) = 0
                     Next
@@ -565,8 +561,8 @@ out_of_memory:
                 
             Case udtLxR.c_RightOnly
                 'check samples-rms level
-                fltWProc = fnRmsScan(shtSource, udtLxR.c_RightOnly, True).a_Percent
-                If fltWProc < dblThreshold Then
+                fltRms = fnRmsScan(shtSource, udtLxR.c_RightOnly, True).a_Percent
+                If fltRms < dblThreshold Then
                     For i = 1 To UBound(shtSource) Step 2
                         shtSource(i) = 0
                     Next

@@ -19,47 +19,45 @@ Partial Module modWaveEffects7
 
         On Error GoTo skipAll
 
-        Dim lngMinMaxSpacing As Integer
         Dim srOutput() As Short
         Dim shtCeiling As Short
         Dim shtFloor As Short
         Dim x As Integer
         Dim y As Integer
 
-        Dim sngSkull As Double
+        Dim dblHeadroom As Double
 
-        Dim lngLargest As Short
-        Dim lngSmallest As Short
+        Dim shtLowest As Short
+        Dim shtHighest As Short
 
         Dim l As Integer
         Dim m As Integer
 
-        Dim dblVariance As Double
-        Dim dblIntro As Double
-        Dim dblOutro As Double
+        Dim dblRatio As Double
+        Dim dblRandMin As Double
+        Dim dblRandSpan As Double
 
         'always copy samples
-        lngMinMaxSpacing = UBound(srcSamples) + 1
         ReDim srOutput(UBound(srcSamples))
         Buffer.BlockCopy(srcSamples, 0, srOutput, 0, Buffer.ByteLength(srcSamples))
 
         'calculate min and max limits
-        sngSkull = 0.96875
-        If sngSkull > 0.96875 Then sngSkull = 0.96875
+        dblHeadroom = 0.96875
+        If dblHeadroom > 0.96875 Then dblHeadroom = 0.96875
         ' Example: with dblCeiling 1.0 the ceiling is 32767 * 0.96875 = 31743.03, stored as 31743,
         ' and the floor is -31744. A dblCeiling above about 1.032 pushes either limit outside the
         ' Short range. The resulting overflow error jumps to skipAll, which returns the input
         ' unchanged.
-        shtCeiling = 32767.0 * sngSkull * dblCeiling
-        shtFloor = -32768.0 * sngSkull * dblCeiling
+        shtCeiling = Short.MaxValue * dblHeadroom * dblCeiling
+        shtFloor = Short.MinValue * dblHeadroom * dblCeiling
 
         'create two sheets of randomization for our low and high levels
-        dblIntro = 253.0 / 255.0
-        If dblIntro < 252.0 / 255.0 Then dblIntro = 252.0 / 255.0
-        If dblIntro > 254.0 / 255.0 Then dblIntro = 254.0 / 255.0
+        dblRandMin = 253.0 / 255.0
+        If dblRandMin < 252.0 / 255.0 Then dblRandMin = 252.0 / 255.0
+        If dblRandMin > 254.0 / 255.0 Then dblRandMin = 254.0 / 255.0
         ' Rnd() is in [0, 1), so the random factor is in [253/255, 1), about 0.99216 up to just
         ' under 1. Rescaled humps therefore land up to 0.8% below the limit and never above it.
-        dblOutro = 1.0 - dblIntro
+        dblRandSpan = 1.0 - dblRandMin
 
         Select Case uChannels
 
@@ -111,34 +109,34 @@ Partial Module modWaveEffects7
                             y = x
 
                             'get the lowest volume across this hump
-                            lngLargest = 0
+                            shtLowest = 0
 
-                            ' lngLargest starts at 0, so a negative hump's minimum is never above
+                            ' shtLowest starts at 0, so a negative hump's minimum is never above
                             ' 0. Only humps reaching below shtFloor are touched.
                             For l = m To y Step 2
 
-                                If srOutput(l) < lngLargest Then lngLargest = srOutput(l)
+                                If srOutput(l) < shtLowest Then shtLowest = srOutput(l)
 
                             Next l
 
                             'rescale the lowest volume in one pass
-                            If lngLargest < shtFloor Then
+                            If shtLowest < shtFloor Then
 
                                 ' Both values are negative here, so the ratio is positive and
-                                ' below 1. The division cannot hit zero because lngLargest is
+                                ' below 1. The division cannot hit zero because shtLowest is
                                 ' already below shtFloor.
-                                dblVariance = shtFloor / lngLargest
+                                dblRatio = shtFloor / shtLowest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
                                     ' The whole hump is scaled by one factor, so its shape is kept
                                     ' rather than flattened. A factor below 1 cannot push a Short
                                     ' out of range.
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -158,31 +156,31 @@ Partial Module modWaveEffects7
                             y = x
 
                             'get the highest volume across this hump
-                            lngSmallest = -1
+                            shtHighest = -1
 
-                            ' lngSmallest starts at -1; every sample of a positive hump is at
+                            ' shtHighest starts at -1; every sample of a positive hump is at
                             ' least 0, so the true maximum always replaces it.
                             For l = m To y Step 2
 
-                                If srOutput(l) > lngSmallest Then lngSmallest = srOutput(l)
+                                If srOutput(l) > shtHighest Then shtHighest = srOutput(l)
 
                             Next l
 
                             'rescale the highest volume in one pass
-                            If lngSmallest > shtCeiling Then
+                            If shtHighest > shtCeiling Then
 
                                 ' Example: a hump peaking at 32000 against a ceiling of 31743
                                 ' gives a ratio of 0.99197. After the random factor the new peak
                                 ' lies between about 31494 and 31743.
-                                dblVariance = shtCeiling / lngSmallest
+                                dblRatio = shtCeiling / shtHighest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -246,26 +244,26 @@ Partial Module modWaveEffects7
                             y = x
 
                             'get the lowest volume across this hump
-                            lngLargest = 0
+                            shtLowest = 0
 
                             For l = m To y Step 2
 
-                                If srOutput(l) < lngLargest Then lngLargest = srOutput(l)
+                                If srOutput(l) < shtLowest Then shtLowest = srOutput(l)
 
                             Next l
 
                             'rescale the lowest volume in one pass
-                            If lngLargest < shtFloor Then
+                            If shtLowest < shtFloor Then
 
-                                dblVariance = shtFloor / lngLargest
+                                dblRatio = shtFloor / shtLowest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -284,26 +282,26 @@ Partial Module modWaveEffects7
                             y = x
 
                             'get the highest volume across this hump
-                            lngSmallest = -1
+                            shtHighest = -1
 
                             For l = m To y Step 2
 
-                                If srOutput(l) > lngSmallest Then lngSmallest = srOutput(l)
+                                If srOutput(l) > shtHighest Then shtHighest = srOutput(l)
 
                             Next l
 
                             'rescale the highest volume in one pass
-                            If lngSmallest > shtCeiling Then
+                            If shtHighest > shtCeiling Then
 
-                                dblVariance = shtCeiling / lngSmallest
+                                dblRatio = shtCeiling / shtHighest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -366,26 +364,26 @@ doLow:
                             y = x
 
                             'get the lowest volume across this hump
-                            lngLargest = 0
+                            shtLowest = 0
 
                             For l = m To y Step 2
 
-                                If srOutput(l) < lngLargest Then lngLargest = srOutput(l)
+                                If srOutput(l) < shtLowest Then shtLowest = srOutput(l)
 
                             Next l
 
                             'rescale the lowest volume in one pass
-                            If lngLargest < shtFloor Then
+                            If shtLowest < shtFloor Then
 
-                                dblVariance = shtFloor / lngLargest
+                                dblRatio = shtFloor / shtLowest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -404,26 +402,26 @@ doLow:
                             y = x
 
                             'get the highest volume across this hump
-                            lngSmallest = -1
+                            shtHighest = -1
 
                             For l = m To y Step 2
 
-                                If srOutput(l) > lngSmallest Then lngSmallest = srOutput(l)
+                                If srOutput(l) > shtHighest Then shtHighest = srOutput(l)
 
                             Next l
 
                             'rescale the highest volume in one pass
-                            If lngSmallest > shtCeiling Then
+                            If shtHighest > shtCeiling Then
 
-                                dblVariance = shtCeiling / lngSmallest
+                                dblRatio = shtCeiling / shtHighest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -485,26 +483,26 @@ doLow:
                             y = x
 
                             'get the lowest volume across this hump
-                            lngLargest = 0
+                            shtLowest = 0
 
                             For l = m To y Step 2
 
-                                If srOutput(l) < lngLargest Then lngLargest = srOutput(l)
+                                If srOutput(l) < shtLowest Then shtLowest = srOutput(l)
 
                             Next l
 
                             'rescale the lowest volume in one pass
-                            If lngLargest < shtFloor Then
+                            If shtLowest < shtFloor Then
 
-                                dblVariance = shtFloor / lngLargest
+                                dblRatio = shtFloor / shtLowest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -523,26 +521,26 @@ doLow:
                             y = x
 
                             'get the highest volume across this hump
-                            lngSmallest = -1
+                            shtHighest = -1
 
                             For l = m To y Step 2
 
-                                If srOutput(l) > lngSmallest Then lngSmallest = srOutput(l)
+                                If srOutput(l) > shtHighest Then shtHighest = srOutput(l)
 
                             Next l
 
                             'rescale the highest volume in one pass
-                            If lngSmallest > shtCeiling Then
+                            If shtHighest > shtCeiling Then
 
-                                dblVariance = shtCeiling / lngSmallest
+                                dblRatio = shtCeiling / shtHighest
 
                                 'Do some randomization here to give the FCC more of a natural feel
                                 'we are going to do this by adjusting the ratio between 254/256 and 1
-                                dblVariance *= dblIntro + (dblOutro * Rnd())
+                                dblRatio *= dblRandMin + (dblRandSpan * Rnd())
 
                                 For l = m To y Step 2
 
-                                    srOutput(l) = dblVariance * srOutput(l)
+                                    srOutput(l) = dblRatio * srOutput(l)
 
                                 Next l
 
@@ -735,12 +733,11 @@ skipAll: ' do this always
         Dim dblAvgTopPeakRms_Right As Double
         Dim dblAvgBottomPeakRms_Left As Double
         Dim dblAvgBottomPeakRms_Right As Double
-        Dim dblVariance_Left As Double
-        Dim dblVariance_Right As Double
+        Dim dblRatio_Left As Double
+        Dim dblRatio_Right As Double
         Dim dblGain As Double
 
         Dim srcReturn() As Short
-        Dim srcTemp() As Short
         Dim srTemp() As Short
         Dim x As Integer
         Dim y As Integer
@@ -750,8 +747,8 @@ skipAll: ' do this always
         Dim udtPeaksRight() As udtPeak
         Dim lngPeakLen As Integer
 
-        Dim dblVariance As Double
-        Dim dblVolume As Short
+        Dim dblStep As Double
+        Dim shtVolume As Short
 
         udtPeaksLeft = fnPeakScan(srcSamples, intSampleRate, modWaveEffects7.udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
         udtPeaksRight = fnPeakScan(srcSamples, intSampleRate, modWaveEffects7.udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
@@ -771,11 +768,11 @@ skipAll: ' do this always
 
         dblAvgBottomPeakRms_Left = 0.0
         dblAvgBottomPeakRms_Right = 0.0
-        dblVolume = 0
+        shtVolume = 0
 
-        dblVariance = 0
-        dblVariance_Left = 0.0
-        dblVariance_Right = 0.0
+        dblStep = 0
+        dblRatio_Left = 0.0
+        dblRatio_Right = 0.0
         dblGain = 0.0
 
         'prepare our output array
@@ -805,57 +802,57 @@ skipAll: ' do this always
                 If lngPeakLen <= 0 Then GoTo nextPeakElem
 
                 'get target volume
-                dblVolume = 0
+                shtVolume = 0
 
                 'Note that we are using the average of our lowest peaks here to create arl least some friction
 
                 If udtPeaksLeft(y).e_yStyle = modWaveEffects7.udtBumpStyle.b_PeakPos Then
-                    ' dblVolume is a Short. If f_yRms times the scale leaves the Short range, the
+                    ' shtVolume is a Short. If f_yRms times the scale leaves the Short range, the
                     ' error sends the whole call to skipAll.
-                    dblVolume = System.Math.Round((udtPeaksLeft(y).f_yRms) * 32766.0)
+                    shtVolume = System.Math.Round((udtPeaksLeft(y).f_yRms) * 32766.0)
                 ElseIf udtPeaksLeft(y).e_yStyle = modWaveEffects7.udtBumpStyle.d_TroughNeg Then
-                    dblVolume = System.Math.Round((udtPeaksLeft(y).f_yRms) * -32767.0)
+                    shtVolume = System.Math.Round((udtPeaksLeft(y).f_yRms) * -32767.0)
                 Else
-                    dblVolume = 0
+                    shtVolume = 0
                 End If
 
                 ' Peaks of any other style, or peaks that round to zero, keep their source
                 ' samples.
-                If dblVolume = 0 Then GoTo nextPeakElem
+                If shtVolume = 0 Then GoTo nextPeakElem
 
                 If addHarmonicWarmth = True Then
                     'ramps are rendered so that direction is the source of success
                     If udtPeaksLeft(y).e_yStyle = modWaveEffects7.udtBumpStyle.b_PeakPos Then
 
-                        dblNewVolume = dblVolume
+                        dblNewVolume = shtVolume
                         ' Ramp example: V = 20000 and lngPeakLen = 10 give a step of 2000. The
                         ' samples written are 20000, 19000, 18500, 18250 and so on, halving each
                         ' time and never dropping below 18000.
-                        dblVariance = dblNewVolume / lngPeakLen
+                        dblStep = dblNewVolume / lngPeakLen
 
                         For x = udtPeaksLeft(y).a_xFrom To udtPeaksLeft(y).b_xTo Step 2
-                            'dblVolume gets truncated here
-                            dblVolume = dblNewVolume
-                            srcReturn(x) = dblVolume
-                            dblVariance /= 2.0
-                            dblNewVolume -= dblVariance
+                            'shtVolume gets truncated here
+                            shtVolume = dblNewVolume
+                            srcReturn(x) = shtVolume
+                            dblStep /= 2.0
+                            dblNewVolume -= dblStep
                         Next x
 
                     ElseIf udtPeaksLeft(y).e_yStyle = modWaveEffects7.udtBumpStyle.d_TroughNeg Then
 
-                        dblNewVolume = dblVolume
+                        dblNewVolume = shtVolume
                         ' V is negative here, so the step is positive. With V = -20000 the samples
                         ' go -20000, -19000, -18500 and so on toward -18000.
-                        dblVariance = -1.0 * (dblNewVolume / lngPeakLen)
+                        dblStep = -1.0 * (dblNewVolume / lngPeakLen)
 
                         ' The trough ramp is written backwards, so its largest magnitude sits at
                         ' b_xTo and decays toward a_xFrom.
                         For x = udtPeaksLeft(y).b_xTo To udtPeaksLeft(y).a_xFrom Step -2
-                            'dblVolume gets truncated here
-                            dblVolume = dblNewVolume
-                            srcReturn(x) = dblVolume
-                            dblVariance /= 2.0
-                            dblNewVolume += dblVariance
+                            'shtVolume gets truncated here
+                            shtVolume = dblNewVolume
+                            srcReturn(x) = shtVolume
+                            dblStep /= 2.0
+                            dblNewVolume += dblStep
                         Next x
 
                     End If
@@ -863,7 +860,7 @@ skipAll: ' do this always
                     ' Step 2 keeps the parity of a_xFrom, so a_xFrom must be an index on this
                     ' channel for the clamp to stay on this side.
                     For x = udtPeaksLeft(y).a_xFrom To udtPeaksLeft(y).b_xTo Step 2 ' ignore right channel here
-                        srcReturn(x) = dblVolume
+                        srcReturn(x) = shtVolume
                     Next x
                 End If
 
@@ -890,51 +887,51 @@ nextPeakElem:
                 If lngPeakLen <= 0 Then GoTo nextRPeakElem
 
                 'get target volume
-                dblVolume = 0
+                shtVolume = 0
 
                 'Note that we are using the average of our lowest peaks here to create arl least some friction
                 If udtPeaksRight(y).e_yStyle = modWaveEffects7.udtBumpStyle.b_PeakPos Then
-                    dblVolume = System.Math.Round((udtPeaksRight(y).f_yRms) * 32766.0)
+                    shtVolume = System.Math.Round((udtPeaksRight(y).f_yRms) * 32766.0)
                 ElseIf udtPeaksRight(y).e_yStyle = modWaveEffects7.udtBumpStyle.d_TroughNeg Then
-                    dblVolume = System.Math.Round((udtPeaksRight(y).f_yRms) * -32767.0)
+                    shtVolume = System.Math.Round((udtPeaksRight(y).f_yRms) * -32767.0)
                 Else
-                    dblVolume = 0
+                    shtVolume = 0
                 End If
 
-                If dblVolume = 0 Then GoTo nextRPeakElem
+                If shtVolume = 0 Then GoTo nextRPeakElem
 
                 If addHarmonicWarmth = True Then
                     'ramps are rendered so that direction is the source of success
                     If udtPeaksRight(y).e_yStyle = modWaveEffects7.udtBumpStyle.b_PeakPos Then
 
-                        dblNewVolume = dblVolume
-                        dblVariance = dblNewVolume / lngPeakLen
+                        dblNewVolume = shtVolume
+                        dblStep = dblNewVolume / lngPeakLen
 
                         For x = udtPeaksRight(y).a_xFrom To udtPeaksRight(y).b_xTo Step 2
-                            'dblVolume gets truncated here
-                            dblVolume = dblNewVolume
-                            srcReturn(x) = dblVolume
-                            dblVariance /= 2.0
-                            dblNewVolume -= dblVariance
+                            'shtVolume gets truncated here
+                            shtVolume = dblNewVolume
+                            srcReturn(x) = shtVolume
+                            dblStep /= 2.0
+                            dblNewVolume -= dblStep
                         Next x
 
                     ElseIf udtPeaksRight(y).e_yStyle = modWaveEffects7.udtBumpStyle.d_TroughNeg Then
 
-                        dblNewVolume = dblVolume
-                        dblVariance = -1.0 * (dblNewVolume / lngPeakLen)
+                        dblNewVolume = shtVolume
+                        dblStep = -1.0 * (dblNewVolume / lngPeakLen)
 
                         For x = udtPeaksRight(y).b_xTo To udtPeaksRight(y).a_xFrom Step -2
-                            'dblVolume gets truncated here
-                            dblVolume = dblNewVolume
-                            srcReturn(x) = dblVolume
-                            dblVariance /= 2.0
-                            dblNewVolume += dblVariance
+                            'shtVolume gets truncated here
+                            shtVolume = dblNewVolume
+                            srcReturn(x) = shtVolume
+                            dblStep /= 2.0
+                            dblNewVolume += dblStep
                         Next x
 
                     End If
                 Else
                     For x = udtPeaksRight(y).a_xFrom To udtPeaksRight(y).b_xTo Step 2 ' ignore left channel here
-                        srcReturn(x) = dblVolume
+                        srcReturn(x) = shtVolume
                     Next x
                 End If
 
@@ -956,17 +953,17 @@ nextRPeakElem:
                 'left channel only for this
                 udtPeaksLeft = fnPeakScan(srcReturn, intSampleRate, modWaveEffects7.udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
                 dblAvgBottomPeakRms_Left = udtPeaksLeft(0).f_yRms
-                dblVariance_Left = 1.0
+                dblRatio_Left = 1.0
 
                 If dblAvgBottomPeakRms_Left > 0.0 Then
                     ' Example: an original f_yRms of 0.4 against 0.32 after clipping gives a gain
                     ' of 1.25.
-                    dblVariance_Left = dblAvgTopPeakRms_Left / dblAvgBottomPeakRms_Left
-                    If dblVariance_Left <> 1.0 Then
+                    dblRatio_Left = dblAvgTopPeakRms_Left / dblAvgBottomPeakRms_Left
+                    If dblRatio_Left <> 1.0 Then
 
                         'run this once on each channel rather than risk bouncing on
                         'the first channel
-                        srTemp = fnVolumeChange(srcReturn, modWaveEffects7.udtLxR.a_LeftOnly, dblVariance_Left, True, False, False, MaxSensibleRmsDb)
+                        srTemp = fnVolumeChange(srcReturn, modWaveEffects7.udtLxR.a_LeftOnly, dblRatio_Left, True, False, False, MaxSensibleRmsDb)
 
                         'a is important here due to the fnVolumeChange param list
                         For x = 0 To UBound(srcReturn) - 1 Step 2
@@ -986,16 +983,16 @@ nextRPeakElem:
                 ' right channel, so the left change does not affect it.
                 udtPeaksRight = fnPeakScan(srcReturn, intSampleRate, modWaveEffects7.udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
                 dblAvgBottomPeakRms_Right = udtPeaksRight(0).f_yRms
-                dblVariance_Right = 1.0
+                dblRatio_Right = 1.0
 
                 If dblAvgBottomPeakRms_Right > 0.0 Then
-                    dblVariance_Right = dblAvgTopPeakRms_Right / dblAvgBottomPeakRms_Right
+                    dblRatio_Right = dblAvgTopPeakRms_Right / dblAvgBottomPeakRms_Right
                     'only force level change if an accurate level change has occured
-                    If dblVariance_Right <> 1.0 Then
+                    If dblRatio_Right <> 1.0 Then
 
                         'run this once on each channel rather than risk bouncing on
                         'the first channel
-                        srTemp = fnVolumeChange(srcReturn, modWaveEffects7.udtLxR.c_RightOnly, dblVariance_Right, True, False, False, MaxSensibleRmsDb)
+                        srTemp = fnVolumeChange(srcReturn, modWaveEffects7.udtLxR.c_RightOnly, dblRatio_Right, True, False, False, MaxSensibleRmsDb)
 
                         'b is important here due to the fnVolumeChange param list
                         For x = 1 To UBound(srcReturn) Step 2
@@ -1014,13 +1011,13 @@ branchEnd:
 
 skipAll: ' always do this
         On Error Resume Next
-        Dim srTTABENUT() As Short
-        ReDim srTTABENUT(0)
+        Dim srUnchanged() As Short
+        ReDim srUnchanged(0)
         If UBound(srcSamples) > 0 Then
-            ReDim srTTABENUT(UBound(srcSamples))
-            Buffer.BlockCopy(srcSamples, 0, srTTABENUT, 0, Buffer.ByteLength(srcSamples))
+            ReDim srUnchanged(UBound(srcSamples))
+            Buffer.BlockCopy(srcSamples, 0, srUnchanged, 0, Buffer.ByteLength(srcSamples))
         End If
-        fnVolumeClip = srTTABENUT
+        fnVolumeClip = srUnchanged
 
     End Function
 
