@@ -23,7 +23,7 @@ Partial Module modWaveEffects7
         Dim dblDefaultStr As Double
         Dim dblFadeStr As Double
 
-        Dim dblPos As Double
+        Dim dblRnd As Double
 
         ' srcSamples is only read here even though it is passed ByRef. Every early Return hands
         ' back this separate copy.
@@ -74,8 +74,8 @@ Partial Module modWaveEffects7
                 End If
 
             Case udtLxR.b_BothSides
-                dblPos = Rnd(1.0F)
-                If dblPos <= 1.0F Then
+                dblRnd = Rnd(1.0F)
+                If dblRnd <= 1.0F Then
                     ' Get the absolute wave length
                     intAudioLen = fnWaveLength(srcSamples, udtChannelSelect.a_Only_Channel_Left)
 
@@ -287,19 +287,19 @@ L1:
             If intPass < 1 Then intPass = 1
 
             ' Create a sample smoothing lookup table
-            Dim pSmoothTableLeft(65535) As Short
+            Dim pSmoothTable(65535) As Short
             Dim intIndex As Integer = 0
-            For intIndex = 0 To UBound(pSmoothTableLeft)
+            For intIndex = 0 To UBound(pSmoothTable)
                 ' Each entry is the sample value divided by 4, truncated toward zero, and is
                 ' indexed by sample + 32768. The filter adds prev + 2 × current + next, a 1-2-1
                 ' low-pass: prev 100, current 200, next 300 give 25 + 50 + 50 + 75 = 200. Four
                 ' quarters sum to between -32768 and 32764, so the result always fits in a Short.
-                pSmoothTableLeft(intIndex) = (intIndex - 32768) \ 4
+                pSmoothTable(intIndex) = (intIndex - 32768) \ 4
             Next
 
             Dim pBuffer() As Short = {0}
 
-            Dim intPrevRmsDb As Double = 0.0R
+            Dim dblPrevRmsDb As Double = 0.0R
 
             Dim dblLeftPCnt As Double = 0.0R
             Dim dblRightPCnt As Double = 0.0R
@@ -336,7 +336,7 @@ L1:
 
                 Dim uDbPcnt As udtDbPercent
 
-                uDbPcnt = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, intPrevRmsDb)
+                uDbPcnt = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, dblPrevRmsDb)
 
                 dblLeftPCnt = uDbPcnt.a_Percent
 
@@ -368,7 +368,7 @@ L1:
 
                                 ' Duplicate the index, including the current, left & right samples,
                                 '  and their respective indexes in the lookup table
-                                pDest(intAudioPos) = (pSmoothTableLeft(srcSamples(intAudioPos - 2S) + 32768) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(srcSamples(intAudioPos + 2S) + 32768))
+                                pDest(intAudioPos) = (pSmoothTable(srcSamples(intAudioPos - 2S) + 32768) + pSmoothTable(intTabPos) + pSmoothTable(intTabPos) + pSmoothTable(srcSamples(intAudioPos + 2S) + 32768))
 
                             Next
 
@@ -398,7 +398,7 @@ L1:
 
                                 ' Duplicate the index, including the current, left & right samples,
                                 '  and their respective indexes in the lookup table
-                                pDest(intAudioPos) = pSmoothTableLeft(pBuffer(intAudioPos - 2S) + 32768) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(pBuffer(intAudioPos + 2S) + 32768)
+                                pDest(intAudioPos) = pSmoothTable(pBuffer(intAudioPos - 2S) + 32768) + pSmoothTable(intTabPos) + pSmoothTable(intTabPos) + pSmoothTable(pBuffer(intAudioPos + 2S) + 32768)
 
                             Next
 
@@ -448,7 +448,7 @@ L1:
 
                 Dim uDbPcnt As udtDbPercent
 
-                uDbPcnt = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, intPrevRmsDb)
+                uDbPcnt = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, dblPrevRmsDb)
 
                 dblRightPCnt = uDbPcnt.a_Percent
 
@@ -476,7 +476,7 @@ L1:
 
                                 ' Duplicate the index, including the current, left & right samples,
                                 '  and their respective indexes in the lookup table
-                                pDest(intAudioPos) = pSmoothTableLeft(srcSamples(intAudioPos - 2S) + 32768) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(srcSamples(intAudioPos + 2S) + 32768)
+                                pDest(intAudioPos) = pSmoothTable(srcSamples(intAudioPos - 2S) + 32768) + pSmoothTable(intTabPos) + pSmoothTable(intTabPos) + pSmoothTable(srcSamples(intAudioPos + 2S) + 32768)
 
                             Next
 
@@ -506,7 +506,7 @@ L1:
 
                                 ' Duplicate the index, including the current, left & right samples,
                                 '  and their respective indexes in the lookup table
-                                pDest(intAudioPos) = pSmoothTableLeft(pBuffer(intAudioPos - 2S) + 32768) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(intTabPos) + pSmoothTableLeft(pBuffer(intAudioPos + 2S) + 32768)
+                                pDest(intAudioPos) = pSmoothTable(pBuffer(intAudioPos - 2S) + 32768) + pSmoothTable(intTabPos) + pSmoothTable(intTabPos) + pSmoothTable(pBuffer(intAudioPos + 2S) + 32768)
 
                             Next
 
@@ -582,7 +582,7 @@ L0:
 
             Dim pBuffer() As Short = {0}
 
-            Dim intPrevRmsDb As Double = 0.0R
+            Dim dblPrevRmsDb As Double = 0.0R
 
             Dim dblLeftPCntSet As Double = 0.0R
             Dim dblRightPCntSet As Double = 0.0R
@@ -598,8 +598,8 @@ L0:
 
             Dim dblPrevStr As Double = 1.0R - dblStrength
 
-            Dim intLeftGrbEdgeCnt As Integer = 0
-            Dim intRightGrbEdgeCnt As Integer = 0
+            Dim intLeftPeakCnt As Integer = 0
+            Dim intRightPeakCnt As Integer = 0
 
             Dim intLeftRangeEnd As Integer = 0
             Dim intLeftPeakRange As Integer = 0
@@ -616,16 +616,16 @@ L0:
                 ' A peak is a sample strictly greater than both its previous and next sample in
                 ' the same channel, so flat tops and silence are not counted. The right-channel
                 ' test reads pos + 3, which is why the loop stops at UBound - 3.
-                If srcSamples(intAudioPos - 2S) < srcSamples(intAudioPos) And srcSamples(intAudioPos) > srcSamples(intAudioPos + 2S) Then intLeftGrbEdgeCnt += 1
-                If srcSamples(intAudioPos - 1S) < srcSamples(intAudioPos + 1S) And srcSamples(intAudioPos + 1S) > srcSamples(intAudioPos + 3S) Then intRightGrbEdgeCnt += 1
+                If srcSamples(intAudioPos - 2S) < srcSamples(intAudioPos) And srcSamples(intAudioPos) > srcSamples(intAudioPos + 2S) Then intLeftPeakCnt += 1
+                If srcSamples(intAudioPos - 1S) < srcSamples(intAudioPos + 1S) And srcSamples(intAudioPos + 1S) > srcSamples(intAudioPos + 3S) Then intRightPeakCnt += 1
 
             Next
 
             ' With fewer than two peaks, a single-channel request returns an unprocessed copy
             ' through L1. For both sides, each channel is skipped instead by its own check further
             ' down.
-            If intLeftGrbEdgeCnt < 2 And uChannels = udtLxR.a_LeftOnly Then GoTo L1
-            If intRightGrbEdgeCnt < 2 And uChannels = udtLxR.c_RightOnly Then GoTo L1
+            If intLeftPeakCnt < 2 And uChannels = udtLxR.a_LeftOnly Then GoTo L1
+            If intRightPeakCnt < 2 And uChannels = udtLxR.c_RightOnly Then GoTo L1
 
             Dim pDest() As Short
 
@@ -642,27 +642,27 @@ L0:
             If uChannels = udtLxR.a_LeftOnly Or uChannels = udtLxR.b_BothSides Then
 
                 Dim uDbPcnt As udtDbPercent
-                uDbPcnt = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, intPrevRmsDb)
+                uDbPcnt = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, dblPrevRmsDb)
 
                 dblLeftPCntSet = uDbPcnt.a_Percent
 
-                If dblLeftPCntSet > 0.0R And intLeftGrbEdgeCnt > 1 Then
+                If dblLeftPCntSet > 0.0R And intLeftPeakCnt > 1 Then
 
                     ' Determine samples pass scan iterations based on the length of the audio file
                     '------------------------------------------------------------------------------
-                    intLeftGrbEdgeCnt = intLeftGrbEdgeCnt \ 2S
+                    intLeftPeakCnt = intLeftPeakCnt \ 2S
                     ' Together with the halving above, the peak count is divided by up to 8, each
                     ' further halving only while it is above 1. It enters above 1, so it never
                     ' reaches 0 and the division below cannot be by zero. More peaks give a
                     ' shorter window.
-                    If intLeftGrbEdgeCnt > 1 Then intLeftGrbEdgeCnt = intLeftGrbEdgeCnt \ 2S
-                    If intLeftGrbEdgeCnt > 1 Then intLeftGrbEdgeCnt = intLeftGrbEdgeCnt \ 2S
+                    If intLeftPeakCnt > 1 Then intLeftPeakCnt = intLeftPeakCnt \ 2S
+                    If intLeftPeakCnt > 1 Then intLeftPeakCnt = intLeftPeakCnt \ 2S
 
                     ' The window length comes from the average spacing between peaks. Example:
                     ' 88200 elements (UBound 88199) with 800 left peaks, halved to 100, give
                     ' CInt(44099 / 100) = 441, then \ 2 = 220. PeakRangeDouble is then 441 samples
                     ' and RangeEnd is 882 elements.
-                    intLeftPeakRange = CInt((UBound(srcSamples) \ 2) / intLeftGrbEdgeCnt) \ 2
+                    intLeftPeakRange = CInt((UBound(srcSamples) \ 2) / intLeftPeakCnt) \ 2
                     intLeftPeakRangeDouble = (intLeftPeakRange * 2) + 1
                     intLeftRangeEnd = intLeftPeakRangeDouble * 2
 
@@ -765,17 +765,17 @@ L0:
 
                 Dim uDbPcnt As udtDbPercent
 
-                uDbPcnt = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, intPrevRmsDb)
+                uDbPcnt = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, dblPrevRmsDb)
 
                 dblRightPCntSet = uDbPcnt.a_Percent
 
-                If dblRightPCntSet > 0.0R And intRightGrbEdgeCnt > 1 Then
+                If dblRightPCntSet > 0.0R And intRightPeakCnt > 1 Then
 
-                    intRightGrbEdgeCnt = intRightGrbEdgeCnt \ 2S
-                    If intRightGrbEdgeCnt > 1 Then intRightGrbEdgeCnt = intRightGrbEdgeCnt \ 2S
-                    If intRightGrbEdgeCnt > 1 Then intRightGrbEdgeCnt = intRightGrbEdgeCnt \ 2S
+                    intRightPeakCnt = intRightPeakCnt \ 2S
+                    If intRightPeakCnt > 1 Then intRightPeakCnt = intRightPeakCnt \ 2S
+                    If intRightPeakCnt > 1 Then intRightPeakCnt = intRightPeakCnt \ 2S
 
-                    intRightPeakRange = (CInt((UBound(srcSamples) \ 2) / intRightGrbEdgeCnt)) \ 2
+                    intRightPeakRange = (CInt((UBound(srcSamples) \ 2) / intRightPeakCnt)) \ 2
                     intRightPeakRangeDouble = (intRightPeakRange * 2) + 1
                     intRightRangeEnd = intRightPeakRangeDouble * 2
 

@@ -12,8 +12,8 @@ Partial Module modWaveEffects7
             Optional ByVal intSampleRate As Integer = 44100) As Short()
 
         On Error GoTo PROC_ERR
-        Dim dblOldSideDB As Double
-        Dim dblNewSideDB As Double
+        Dim dblOldSidePcnt As Double
+        Dim dblNewSidePcnt As Double
         Dim intPasses As Integer
         Dim intPass As Integer
         Dim intX As Integer
@@ -42,9 +42,9 @@ Partial Module modWaveEffects7
 
             Case udtLxR.a_LeftOnly
 
-                dblOldSideDB = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
+                dblOldSidePcnt = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
 
-                If dblOldSideDB <= 0 Then GoTo PROC_EXIT
+                If dblOldSidePcnt <= 0 Then GoTo PROC_EXIT
 
                 For intPass = 1 To intPasses
 
@@ -67,14 +67,14 @@ Partial Module modWaveEffects7
                     srcNew(intX) = srcNew(intX) * dblStrength + srcSamples(intX) * dbReduction
                 Next
 
-                dblNewSideDB = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
+                dblNewSidePcnt = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
 
                 dblM = 1
-                If dblNewSideDB > 0 Then
+                If dblNewSidePcnt > 0 Then
 
                     ' The gain restores the pre-smoothing loudness, e.g. 0.2 / 0.16 = 1.25. Only
                     ' this channel's indices are copied back, so the other channel is untouched.
-                    dblM = dblOldSideDB / dblNewSideDB
+                    dblM = dblOldSidePcnt / dblNewSidePcnt
 
                     If dblM <> 1 Then
                         uFactor.a_Channels = udtLxR.a_LeftOnly
@@ -91,9 +91,9 @@ Partial Module modWaveEffects7
 
                 ' In both-sides mode a silent left channel is skipped but the right is still
                 ' processed, whereas left-only mode exits.
-                dblOldSideDB = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
+                dblOldSidePcnt = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
 
-                If dblOldSideDB > 0 Then
+                If dblOldSidePcnt > 0 Then
 
                     For intPass = 1 To intPasses
 
@@ -111,11 +111,11 @@ Partial Module modWaveEffects7
                         srcNew(intX) = srcNew(intX) * dblStrength + srcSamples(intX) * dbReduction
                     Next
 
-                    dblNewSideDB = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
+                    dblNewSidePcnt = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
 
                     dblM = 1
-                    If dblNewSideDB > 0 Then
-                        dblM = dblOldSideDB / dblNewSideDB
+                    If dblNewSidePcnt > 0 Then
+                        dblM = dblOldSidePcnt / dblNewSidePcnt
                         If dblM <> 1 Then
                             uFactor.a_Channels = udtLxR.a_LeftOnly
                             uFactor.c_Factor.a_Percent = dblM
@@ -130,9 +130,9 @@ Partial Module modWaveEffects7
                 End If
 
 
-                dblOldSideDB = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
+                dblOldSidePcnt = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
 
-                If dblOldSideDB > 0 Then
+                If dblOldSidePcnt > 0 Then
 
                     For intPass = 1 To intPasses
 
@@ -150,11 +150,11 @@ Partial Module modWaveEffects7
                         srcNew(intX) = srcNew(intX) * dblStrength + srcSamples(intX) * dbReduction
                     Next
 
-                    dblNewSideDB = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
+                    dblNewSidePcnt = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
 
                     dblM = 1
-                    If dblNewSideDB > 0 Then
-                        dblM = dblOldSideDB / dblNewSideDB
+                    If dblNewSidePcnt > 0 Then
+                        dblM = dblOldSidePcnt / dblNewSidePcnt
                         If dblM <> 1 Then
                             uFactor.a_Channels = udtLxR.c_RightOnly
                             uFactor.c_Factor.a_Percent = dblM
@@ -170,9 +170,9 @@ Partial Module modWaveEffects7
 
             Case udtLxR.c_RightOnly
 
-                dblOldSideDB = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
+                dblOldSidePcnt = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
 
-                If dblOldSideDB > 0 Then
+                If dblOldSidePcnt > 0 Then
 
                     For intPass = 1 To intPasses
 
@@ -190,11 +190,11 @@ Partial Module modWaveEffects7
                         srcNew(intX) = srcNew(intX) * dblStrength + srcSamples(intX) * dbReduction
                     Next
 
-                    dblNewSideDB = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
+                    dblNewSidePcnt = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
 
                     dblM = 1
-                    If dblNewSideDB > 0 Then
-                        dblM = dblOldSideDB / dblNewSideDB
+                    If dblNewSidePcnt > 0 Then
+                        dblM = dblOldSidePcnt / dblNewSidePcnt
                         If dblM <> 1 Then
                             uFactor.a_Channels = udtLxR.c_RightOnly
                             uFactor.c_Factor.a_Percent = dblM
@@ -243,7 +243,7 @@ PROC_ERR:
         Dim peakAllRight() As udtPeak
         Dim dblLeftYRms As Double
         Dim dblRightYRms As Double
-        Dim dblLeftCentre As Double, dblRightCentre As Double
+        Dim dblLeftNewYRms As Double, dblRightNewYRms As Double
         Dim dblStrengthCentre As Double
         Dim dblM1 As Double
         Dim dblM2 As Double
@@ -254,8 +254,8 @@ PROC_ERR:
         Dim intCount As Integer
         Dim srcNew() As Short
         Dim intX1 As Integer
-        Dim sngMidl As Short, sngMidr As Short
-        Dim sngSidel As Short, sngSider As Short
+        Dim shtMidl As Short, shtMidr As Short
+        Dim shtSidel As Short, shtSider As Short
 
         peakAllLeft = fnPeakScan(srcSamples, intSampleRate, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
         peakAllRight = fnPeakScan(srcSamples, intSampleRate, udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
@@ -272,8 +272,8 @@ PROC_ERR:
             Return srcNew
         End If
 
-        dblLeftCentre = 0
-        dblRightCentre = 0
+        dblLeftNewYRms = 0
+        dblRightNewYRms = 0
         intCount = 0
 
         ReDim srcNew(0 To UBound(srcSamples))
@@ -293,9 +293,9 @@ PROC_ERR:
                     For intX1 = peakAllLeft(intX).a_xFrom To peakAllLeft(intX).b_xTo Step 2
                         ' The sign comes from the original sample, and zero is pushed to -32768.
                         If srcSamples(intX1) > 0 Then
-                            srcNew(intX1) = 32767
+                            srcNew(intX1) = Short.MaxValue
                         Else
-                            srcNew(intX1) = -32768
+                            srcNew(intX1) = Short.MinValue
                         End If
                     Next
                 End If
@@ -315,9 +315,9 @@ PROC_ERR:
                 If intCount > 0 Then
                     For intX1 = peakAllRight(intX).a_xFrom To peakAllRight(intX).b_xTo Step 2
                         If srcSamples(intX1) > 0 Then
-                            srcNew(intX1) = 32767
+                            srcNew(intX1) = Short.MaxValue
                         Else
-                            srcNew(intX1) = -32768
+                            srcNew(intX1) = Short.MinValue
                         End If
                     Next
                 End If
@@ -331,22 +331,22 @@ PROC_ERR:
             ' Each channel is halved and loses a third of the other's half. L 9000 and R 3000
             ' become 4000 and 0. At most 16384 + 5461 in magnitude, so it fits a Short.
             For intX = 0 To UBound(srcNew) - 1 Step 2
-                sngMidl = srcNew(intX) \ 2
-                sngMidr = srcNew(intX + 1) \ 2
-                sngSidel = -(sngMidr \ 3)
-                sngSider = -(sngMidl \ 3)
-                srcNew(intX) = sngMidl + sngSidel
-                srcNew(intX + 1) = sngMidr + sngSider
+                shtMidl = srcNew(intX) \ 2
+                shtMidr = srcNew(intX + 1) \ 2
+                shtSidel = -(shtMidr \ 3)
+                shtSider = -(shtMidl \ 3)
+                srcNew(intX) = shtMidl + shtSidel
+                srcNew(intX + 1) = shtMidr + shtSider
             Next
         End If
 
         uPeak = fnPeakScan(srcNew, intSampleRate, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
-        dblLeftCentre = uPeak(0).f_yRms
+        dblLeftNewYRms = uPeak(0).f_yRms
         dblM1 = 1
-        If dblLeftCentre > 0 Then
+        If dblLeftNewYRms > 0 Then
             ' This restores the original loudness, e.g. 0.3 / 0.2 = 1.5. Only this channel's
             ' indices are copied back.
-            dblM1 = dblLeftYRms / dblLeftCentre
+            dblM1 = dblLeftYRms / dblLeftNewYRms
             If dblM1 <> 1 Then
                 vReturn = fnVolumeChange(srcNew, udtLxR.a_LeftOnly, dblM1, True, False, False, MaxSensibleRmsDb)
                 For intX = 0 To UBound(srcNew) - 1 Step 2
@@ -356,10 +356,10 @@ PROC_ERR:
         End If
 
         uPeak = fnPeakScan(srcNew, intSampleRate, udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
-        dblRightCentre = uPeak(0).f_yRms
+        dblRightNewYRms = uPeak(0).f_yRms
         dblM2 = 1
-        If dblRightCentre > 0 Then
-            dblM2 = dblRightYRms / dblRightCentre
+        If dblRightNewYRms > 0 Then
+            dblM2 = dblRightYRms / dblRightNewYRms
             If dblM2 <> 1 Then
                 vReturn = fnVolumeChange(srcNew, udtLxR.c_RightOnly, dblM2, True, False, False, MaxSensibleRmsDb)
                 For intX = 1 To UBound(srcNew) Step 2
@@ -405,7 +405,7 @@ PROC_ERR:
         Dim dblThisBpmLeft As Double
         Dim dblThisBpmRight As Double
 
-        Dim intSpreadR As Integer, intSpreadL As Integer, vAddDelayL() As Short
+        Dim intSpreadR As Integer, intSpreadL As Integer, vAddDelay() As Short
         booSafetyEnabled = False
         srcMono = fnVolMonoSafe(srcSamples, booSafetyEnabled)
         If srcMono Is Nothing Then GoTo PROC_ERR
@@ -452,30 +452,30 @@ PROC_ERR:
         If intSpreadL >= UBound(srcMono) - 1 Then GoTo PROC_ERR
         If intSpreadR >= UBound(srcMono) Then GoTo PROC_ERR
 
-        Dim dblDelayLoopL As Double
+        Dim dblDelayStep As Double
 
         Dim intX As Integer
         Dim dblDelay As Double
         Dim dblDelayLoop As Double
 
-        dblDelayLoopL = 0
+        dblDelayStep = 0
         dblDelayLoop = 0
 
-        dblDelayLoopL = 1 / (intSpreadL / 2)
+        dblDelayStep = 1 / (intSpreadL / 2)
         dblDelayLoop = 0
         ' This ramps the first intSpreadL samples from extendedMono(0) up to the signal, one step
         ' of 1 / (intSpreadL / 2) per frame. For example, a spread of 44100 gives steps of
         ' 1/22050.
         For intX = 0 To intSpreadL - 2 Step 2
             extendedMono(intX) = (1 - dblDelayLoop) * extendedMono(0) + dblDelayLoop * extendedMono(intX)
-            dblDelayLoop = dblDelayLoop + dblDelayLoopL
+            dblDelayLoop = dblDelayLoop + dblDelayStep
         Next
 
-        dblDelayLoopL = 1 / (intSpreadR / 2)
+        dblDelayStep = 1 / (intSpreadR / 2)
         dblDelayLoop = 0
         For intX = 1 To intSpreadR + 1 - 2 Step 2
             extendedMono(intX) = (1 - dblDelayLoop) * extendedMono(1) + dblDelayLoop * extendedMono(intX)
-            dblDelayLoop = dblDelayLoop + dblDelayLoopL
+            dblDelayLoop = dblDelayLoop + dblDelayStep
         Next
 
         ' apply to samples
@@ -492,46 +492,46 @@ PROC_ERR:
         Next
 
         ' obtain discords
-        ReDim vAddDelayL(0 To UBound(extendedMono))
+        ReDim vAddDelay(0 To UBound(extendedMono))
         dblDelay = 0
         For intX = 0 To UBound(extendedMono)
             ' The wet minus dry difference can reach twice the Short range, so it is clamped
             ' before storing.
             dblDelay = CDbl(extendedMono(intX)) - CDbl(srcMono(intX))
-            If dblDelay > 32767 Then dblDelay = 32767
-            If dblDelay < -32768 Then dblDelay = -32768
-            vAddDelayL(intX) = dblDelay
+            If dblDelay > Short.MaxValue Then dblDelay = Short.MaxValue
+            If dblDelay < Short.MinValue Then dblDelay = Short.MinValue
+            vAddDelay(intX) = dblDelay
         Next
 
         ' apply echoes
-        Dim audibleL() As Short
-        audibleL = fnAnalogue(vAddDelayL, intSampleRate, uChannels, 1)
+        Dim vAudible() As Short
+        vAudible = fnAnalogue(vAddDelay, intSampleRate, uChannels, 1)
 
-        Dim gigaDegrade As Double
-        gigaDegrade = 0
+        Dim dblMix As Double
+        dblMix = 0
 
         For intX = 0 To UBound(extendedMono)
-            gigaDegrade = CDbl(Table382(srcMono(intX) + 32768)) + CDbl(Table618(audibleL(intX) + 32768))
-            If gigaDegrade > 32767 Then gigaDegrade = 32767
-            If gigaDegrade < -32768 Then gigaDegrade = -32768
-            extendedMono(intX) = gigaDegrade
+            dblMix = CDbl(Table382(srcMono(intX) + 32768)) + CDbl(Table618(vAudible(intX) + 32768))
+            If dblMix > Short.MaxValue Then dblMix = Short.MaxValue
+            If dblMix < Short.MinValue Then dblMix = Short.MinValue
+            extendedMono(intX) = dblMix
         Next
 
         If dblStrength < 1 Then
-            Dim strCentre As Double
-            strCentre = 1 - dblStrength
+            Dim dblStrengthCentre As Double
+            dblStrengthCentre = 1 - dblStrength
 
             ' solve precision issue
             dblStrength = dblStrength * 0.999
-            strCentre = strCentre * 0.999
+            dblStrengthCentre = dblStrengthCentre * 0.999
 
-            If fnIsReadyTableMix(strCentre, dblStrength) = True Then
+            If fnIsReadyTableMix(dblStrengthCentre, dblStrength) = True Then
                 For intX = 0 To UBound(extendedMono)
                     extendedMono(intX) = TableMixA(srcMono(intX) + 32768) + TableMixB(extendedMono(intX) + 32768)
                 Next
             Else
                 For intX = 0 To UBound(extendedMono)
-                    extendedMono(intX) = (strCentre * srcMono(intX)) + (dblStrength * extendedMono(intX))
+                    extendedMono(intX) = (dblStrengthCentre * srcMono(intX)) + (dblStrength * extendedMono(intX))
                 Next
             End If
         End If
@@ -586,16 +586,16 @@ PROC_ERR:
         If UBound(srcSamples) > 1 Then
             Dim intX As Integer, intX1 As Integer
             Dim srcNew() As Short
-            Dim dblPercentLeftNew As Double
-            Dim dblPercentRightNew As Double
-            Dim dblLeftNewSideDB As Double
-            Dim dblRightNewSideDB As Double
+            Dim dblPercentRightOrig As Double
+            Dim dblPercentLeftOrig As Double
+            Dim dblLeftNewSidePcnt As Double
+            Dim dblRightNewSidePcnt As Double
             Dim dblM As Double
             Dim dblM2 As Double
-            Dim sngMidl As Short
-            Dim sngMidr As Short
-            Dim sngSidel As Short
-            Dim sngSider As Short
+            Dim shtMidl As Short
+            Dim shtMidr As Short
+            Dim shtSidel As Short
+            Dim shtSider As Short
             Dim vReturnF() As Short
             Dim uFactor As udtFactor
             Dim uFactorRight As udtFactor
@@ -613,26 +613,24 @@ PROC_ERR:
             ReDim srcNew(0 To UBound(srcSamples))
             Call Buffer.BlockCopy(srcSamples, 0, srcNew, 0, Buffer.ByteLength(srcSamples))
 
-            ' dblPercentRightNew is measured on the left channel and dblPercentLeftNew on the
-            ' right. The loudness restore below pairs them the same way.
-            dblPercentRightNew = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, 0).a_Percent
-            dblPercentLeftNew = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, 0).a_Percent
+            dblPercentLeftOrig = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, 0).a_Percent
+            dblPercentRightOrig = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, 0).a_Percent
 
 
             ' Both silent returns the copy. If one channel is silent, it is filled from the other
             ' and takes that channel's loudness as its target.
-            If dblPercentRightNew <= 0 And dblPercentLeftNew <= 0 Then
+            If dblPercentLeftOrig <= 0 And dblPercentRightOrig <= 0 Then
                 Return srcNew
-            ElseIf dblPercentRightNew > 0 And dblPercentLeftNew <= 0 Then
+            ElseIf dblPercentLeftOrig > 0 And dblPercentRightOrig <= 0 Then
                 For intX = 1 To UBound(srcSamples) Step 2
                     srcNew(intX) = srcNew(intX - 1)
                 Next
-                dblPercentLeftNew = dblPercentRightNew
-            ElseIf dblPercentRightNew <= 0 And dblPercentLeftNew > 0 Then
+                dblPercentRightOrig = dblPercentLeftOrig
+            ElseIf dblPercentLeftOrig <= 0 And dblPercentRightOrig > 0 Then
                 For intX = 0 To UBound(srcSamples) - 1 Step 2
                     srcNew(intX) = srcNew(intX + 1)
                 Next
-                dblPercentRightNew = dblPercentLeftNew
+                dblPercentLeftOrig = dblPercentRightOrig
             End If
 
             ' src is the dry reference for the strength blend. It is taken after the fill, so a
@@ -756,19 +754,19 @@ PROC_ERR:
 
             ' widen
             For intX1 = 0 To UBound(srcNew) - 1 Step 2
-                sngMidl = srcNew(intX1) \ 2
-                sngMidr = srcNew(intX1 + 1) \ 2
-                sngSidel = -(sngMidr \ 3)
-                sngSider = -(sngMidl \ 3)
-                srcNew(intX1) = sngMidl + sngSidel
-                srcNew(intX1 + 1) = sngMidr + sngSider
+                shtMidl = srcNew(intX1) \ 2
+                shtMidr = srcNew(intX1 + 1) \ 2
+                shtSidel = -(shtMidr \ 3)
+                shtSider = -(shtMidl \ 3)
+                srcNew(intX1) = shtMidl + shtSidel
+                srcNew(intX1 + 1) = shtMidr + shtSider
             Next
 
             ' restore loudness of each channel
-            dblLeftNewSideDB = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
+            dblLeftNewSidePcnt = fnRmsScan(srcNew, udtLxR.a_LeftOnly, False, 0).a_Percent
             dblM = 1
-            If dblLeftNewSideDB > 0 Then
-                dblM = dblPercentRightNew / dblLeftNewSideDB
+            If dblLeftNewSidePcnt > 0 Then
+                dblM = dblPercentLeftOrig / dblLeftNewSidePcnt
                 If dblM <> 1 Then
                     uFactor.a_Channels = udtLxR.a_LeftOnly
                     uFactor.c_Factor.a_Percent = dblM
@@ -779,10 +777,10 @@ PROC_ERR:
                 End If
             End If
 
-            dblRightNewSideDB = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
+            dblRightNewSidePcnt = fnRmsScan(srcNew, udtLxR.c_RightOnly, False, 0).a_Percent
             dblM2 = 1
-            If dblRightNewSideDB > 0 Then
-                dblM2 = dblPercentLeftNew / dblRightNewSideDB
+            If dblRightNewSidePcnt > 0 Then
+                dblM2 = dblPercentRightOrig / dblRightNewSidePcnt
                 If dblM2 <> 1 Then
                     uFactorRight.a_Channels = udtLxR.c_RightOnly
                     uFactorRight.c_Factor.a_Percent = dblM2
