@@ -12,14 +12,14 @@ Partial Module modWaveEffects7
         ' Applies a one-beat crossed echo, a tempo-driven left/right gain wobble, two crossfeed
         ' stages and per-channel RMS matching, then blends with the input by dblStrength. Any
         ' runtime error returns a copy of the input.
-        Dim decCoin0 As Double = 1
+        Dim dblMixStrength As Double = 1
         On Error GoTo ErrHandler
 
         Dim intChannels As Integer
         Dim intStart As Integer
         Dim dblBeatsPerSec As Double
-        Dim xS As Double
-        Dim xI As Double
+        Dim dblDryWeight As Double
+        Dim dblWetWeight As Double
         Dim xL As Short
         Dim xR As Short
         Dim xLx As Short
@@ -27,9 +27,9 @@ Partial Module modWaveEffects7
         Dim xLx0 As Short
         Dim xRx0 As Short
 
-        Dim intSampleDelayVarL As Integer
+        Dim intSampleDelay As Integer
 
-        Dim dblTempL As Double
+        Dim dblModWave As Double
         Dim dblGainL As Double
         Dim dblGainR As Double
         Dim decStrengthRev As Double
@@ -53,16 +53,16 @@ Partial Module modWaveEffects7
 
         intChannels = 2
         intStart = 0
-        xS = 0
-        xI = 0
+        dblDryWeight = 0
+        dblWetWeight = 0
         xL = 0
         xR = 0
 
-        ' With decCoin0 at 1, xI is 1 and xS is 0, so the mix-back at the end of the main loop
-        ' keeps only the processed value.
-        xI = (decCoin0 - 0.5) / 0.5
-        xI = CDbl(Math.Sqrt(xI))
-        xS = 1 - xI
+        ' With dblMixStrength at 1, dblWetWeight is 1 and dblDryWeight is 0, so the mix-back at
+        ' the end of the main loop keeps only the processed value.
+        dblWetWeight = (dblMixStrength - 0.5) / 0.5
+        dblWetWeight = Math.Sqrt(dblWetWeight)
+        dblDryWeight = 1 - dblWetWeight
 
         xLx0 = 0
         xRx0 = 0
@@ -83,25 +83,25 @@ Partial Module modWaveEffects7
         dblBeatsPerSec = dblBpmCh / 60
         If intSampleRate < 1 Then intSampleRate = 1
         '*2 / 2 is to properly grab the active waveform
-        Dim intReverbDelayLengthL As Integer
+        Dim intReverbDelayLength As Integer
         ' One beat in interleaved entries. The *2 keeps it even, so the taps stay frame-aligned.
         ' At 44100 Hz and 120 BPM this is 22050 frames, or 44100 entries.
-        intReverbDelayLengthL = CType(Math.Round(intSampleRate / dblBeatsPerSec, 0), Integer) * intChannels
+        intReverbDelayLength = CType(Math.Round(intSampleRate / dblBeatsPerSec, 0), Integer) * intChannels
 
-        intSampleDelayVarL = (intReverbDelayLengthL * intChannels) \ intChannels
+        intSampleDelay = (intReverbDelayLength * intChannels) \ intChannels
 
         ' Input no longer than one beat skips the echo stage.
-        If intSampleDelayVarL < UBound(srcSamples) Then
-            For intStart = intSampleDelayVarL To UBound(srcSamplesProcessed) - 1 Step 2
+        If intSampleDelay < UBound(srcSamples) Then
+            For intStart = intSampleDelay To UBound(srcSamplesProcessed) - 1 Step 2
                 ' The taps read the untouched input, so this echo is a single repeat with no
                 ' feedback. The +1 offsets cross the channels: xL comes from the right entry one
                 ' beat back, and xR from the left entry of the following frame.
-                xL = CType(srcSamples(intStart - intSampleDelayVarL + 1) / 2, Short)
-                xR = CType(srcSamples(intStart + 1 - intSampleDelayVarL + 1) / 2, Short)
+                xL = CType(srcSamples(intStart - intSampleDelay + 1) / 2, Short)
+                xR = CType(srcSamples(intStart + 1 - intSampleDelay + 1) / 2, Short)
                 xLx0 = CType(xL \ 2 + xR \ 2, Short)
                 ' The right channel gets the echo inverted, so the echo sits out of phase between
                 ' the two sides.
-                xRx0 = CType(-xLx0, Short)
+                xRx0 = -xLx0
                 ' Dividing before doubling keeps the two-thirds dry part within Short range.
                 ' Adding a third of the echo cannot overflow either.
                 xL = CType(2 * (srcSamples(intStart) \ 3), Short)
@@ -112,40 +112,40 @@ Partial Module modWaveEffects7
         End If
 
         '2 peak shape test
-        Dim dblCoin As Double
+        Dim dblModFrequency As Double
         Dim dblAngle As Double
         Dim intPosition As Integer
         Dim dblAngleIncrement As Double
-        Dim dblAngleChL0 As Double
-        Dim dblAngleChL1 As Double
-        Dim dblAngleChL2 As Double
+        Dim dblAngularFreq0 As Double
+        Dim dblAngularFreq1 As Double
+        Dim dblAngularFreq2 As Double
         dblAngleIncrement = 1 / (intSampleRate * intChannels)
         dblAngle = 0
-        dblCoin = dblBpmCh / 60
-        dblAngleChL0 = 6.28318 * dblCoin
-        dblAngleChL1 = dblAngleChL0 / 1.49
-        dblAngleChL2 = dblAngleChL0 * 1.49
-        dblTempL = 0
+        dblModFrequency = dblBpmCh / 60
+        dblAngularFreq0 = 6.28318 * dblModFrequency
+        dblAngularFreq1 = dblAngularFreq0 / 1.49
+        dblAngularFreq2 = dblAngularFreq0 * 1.49
+        dblModWave = 0
         dblGainL = 0
         dblGainR = 0
         xLx = 0
         xRx = 0
 
-        Dim dblMinL0 As Double
-        Dim dblMaxL0 As Double
-        dblMaxL0 = 0
-        dblMinL0 = 0
+        Dim dblModMin As Double
+        Dim dblModMax As Double
+        dblModMax = 0
+        dblModMin = 0
         dblAngle = 0
         ' Min and max are sampled over angle 0 to 1, one second's worth of interleaved entries.
         For intPosition = 0 To intSampleRate * intChannels - 1
-            ' At angle 0 the sum is 4/4 = 1, so dblMaxL0 becomes 1. Because dblMinL0 starts at 0,
+            ' At angle 0 the sum is 4/4 = 1, so dblModMax becomes 1. Because dblModMin starts at 0,
             ' the divisor in the normalisation below is at least 1.
-            dblTempL = (2 * Math.Cos(dblAngleChL0 * dblAngle) + Math.Cos(dblAngleChL1 * dblAngle) + Math.Cos(dblAngleChL2 * dblAngle)) / 4
+            dblModWave = (2 * Math.Cos(dblAngularFreq0 * dblAngle) + Math.Cos(dblAngularFreq1 * dblAngle) + Math.Cos(dblAngularFreq2 * dblAngle)) / 4
             dblAngle += dblAngleIncrement
-            If dblTempL > dblMaxL0 Then
-                dblMaxL0 = dblTempL
-            ElseIf dblTempL < dblMinL0 Then
-                dblMinL0 = dblTempL
+            If dblModWave > dblModMax Then
+                dblModMax = dblModWave
+            ElseIf dblModWave < dblModMin Then
+                dblModMin = dblModWave
             End If
         Next
 
@@ -157,20 +157,20 @@ Partial Module modWaveEffects7
             xR = CType(srcSamplesProcessed(intPosition + 1) \ 2, Short)
             xLx = CType(-(xR \ 6), Short) '0.1666
             xRx = CType(-(xL \ 6), Short) '0.1666
-            srcSamplesProcessed(intPosition) = CType(xL + xLx, Short)
-            srcSamplesProcessed(intPosition + 1) = CType(xR + xRx, Short)
+            srcSamplesProcessed(intPosition) = xL + xLx
+            srcSamplesProcessed(intPosition + 1) = xR + xRx
             'end change mute
 
             'this is mod shaping
-            dblTempL = (2 * Math.Cos(dblAngleChL0 * dblAngle) + Math.Cos(dblAngleChL1 * dblAngle) + Math.Cos(dblAngleChL2 * dblAngle)) / 4
+            dblModWave = (2 * Math.Cos(dblAngularFreq0 * dblAngle) + Math.Cos(dblAngularFreq1 * dblAngle) + Math.Cos(dblAngularFreq2 * dblAngle)) / 4
             'this is mod norm 1.00x to 1.0618034x
-            dblTempL = (dblTempL - dblMinL0) / (dblMaxL0 - dblMinL0)
+            dblModWave = (dblModWave - dblModMin) / (dblModMax - dblModMin)
             ' The left gain runs from 0.9381966 to 1 and the right from 1 to 0.9381966. Their sum
             ' is always 1.9381966, so one side dips as the other rises. Neither gain exceeds 1, so
             ' the products fit in Short.
-            dblTempL = dblTempL * 0.0618034
-            dblGainL = 0.9381966 + dblTempL
-            dblGainR = 1 - dblTempL
+            dblModWave = dblModWave * 0.0618034
+            dblGainL = 0.9381966 + dblModWave
+            dblGainR = 1 - dblModWave
             dblAngle += dblAngleIncrement
             'end shaping
 
@@ -184,12 +184,12 @@ Partial Module modWaveEffects7
             xR = CType(srcSamplesProcessed(intPosition + 1) \ 2, Short)
             xLx = CType(-(xR \ 3), Short)
             xRx = CType(-(xL \ 3), Short)
-            srcSamplesProcessed(intPosition) = CType(xL + xLx, Short)
-            srcSamplesProcessed(intPosition + 1) = CType(xR + xRx, Short)
+            srcSamplesProcessed(intPosition) = xL + xLx
+            srcSamplesProcessed(intPosition + 1) = xR + xRx
 
             'this is mix back to current peak
-            srcSamplesProcessed(intPosition) = CType(xS * srcSamples(intPosition) + xI * srcSamplesProcessed(intPosition), Short)
-            srcSamplesProcessed(intPosition + 1) = CType(xS * srcSamples(intPosition + 1) + xI * srcSamplesProcessed(intPosition + 1), Short)
+            srcSamplesProcessed(intPosition) = CType(dblDryWeight * srcSamples(intPosition) + dblWetWeight * srcSamplesProcessed(intPosition), Short)
+            srcSamplesProcessed(intPosition + 1) = CType(dblDryWeight * srcSamples(intPosition + 1) + dblWetWeight * srcSamplesProcessed(intPosition + 1), Short)
         Next
 
         Dim dblVolRmsPercent0 As Double
@@ -206,8 +206,8 @@ Partial Module modWaveEffects7
         ' Each channel is taken from the result rescaled for it, since fnVolumeChange was given
         ' the whole array each time.
         For intPosition = 0 To UBound(srcSamplesProcessed) - 1 Step 2
-            srcSamplesProcessed(intPosition) = CType(srcSamplesProcessedL(intPosition), Short)
-            srcSamplesProcessed(intPosition + 1) = CType(srcSamplesProcessedR(intPosition + 1), Short)
+            srcSamplesProcessed(intPosition) = srcSamplesProcessedL(intPosition)
+            srcSamplesProcessed(intPosition + 1) = srcSamplesProcessedR(intPosition + 1)
         Next
 
         decStrengthRev = 1 - dblStrength
@@ -241,7 +241,7 @@ ErrHandler:
         Dim udtDecaySmall1 As udtFactor
         On Error GoTo ErrHandler
 
-        Dim darrChPeakCh As udtDbPercent
+        Dim udtChRms As udtDbPercent
         Dim dblRms0 As Double
         Dim dblRms1 As Double
 
@@ -255,10 +255,10 @@ ErrHandler:
         Dim srcSamplesMuted() As Short
         ReDim srcSamplesProcessed((UBound(srcSamples)))
         System.Buffer.BlockCopy(srcSamples, 0, srcSamplesProcessed, 0, Buffer.ByteLength(srcSamples))
-        darrChPeakCh = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, 0)
-        dblRms0 = darrChPeakCh.a_Percent
-        darrChPeakCh = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, 0)
-        dblRms1 = darrChPeakCh.a_Percent
+        udtChRms = fnRmsScan(srcSamples, udtLxR.a_LeftOnly, False, 0)
+        dblRms0 = udtChRms.a_Percent
+        udtChRms = fnRmsScan(srcSamples, udtLxR.c_RightOnly, False, 0)
+        dblRms1 = udtChRms.a_Percent
         If dblRms0 <= 0 And dblRms1 <= 0 Then
             Return srcSamplesProcessed
         ElseIf dblRms0 > 0 And dblRms1 <= 0 Then
@@ -364,14 +364,14 @@ ErrHandler:
         ' Equals the sum of both delays; the cross tap reaches back this far.
         intDelayLengthTopFixed = (intSampleDelayL + intSampleDelayR) * 2 \ 2
 
-        Dim intDelayLengthTopL As Integer
-        Dim intDelayLengthTopR As Integer
+        Dim intDelaySameTap As Integer
+        Dim intDelayCrossTap As Integer
         Dim intIndexCnt As Integer
-        Dim intWaveformLength As Integer
-        intDelayLengthTopL = 0
-        intDelayLengthTopR = 0
+        Dim intPassCount As Integer
+        intDelaySameTap = 0
+        intDelayCrossTap = 0
         intIndexCnt = 0
-        intWaveformLength = 3
+        intPassCount = 3
 
         Dim intSamplePos As Integer
         Dim dblStrengthRev As Double
@@ -391,29 +391,29 @@ ErrHandler:
                 dblStrengthRev = 1 - dblStrength
 
                 'left channel
-                intDelayLengthTopL = intSampleDelayL \ 2
-                intDelayLengthTopR = intDelayLengthTopFixed \ 2
-                intIndexCnt = intWaveformLength
+                intDelaySameTap = intSampleDelayL \ 2
+                intDelayCrossTap = intDelayLengthTopFixed \ 2
+                intIndexCnt = intPassCount
                 Do While intIndexCnt >= 1
                     ' The passes use divisors 3, 2 and 1, each rounded down to even. A delay of
                     ' 44100 gives 14700, 22050 and 44100, and the 88200 sum gives 29400, 44100 and
                     ' 88200.
-                    intDelayLengthTopL = (CType(intSampleDelayL / intIndexCnt, Integer) \ 2) * 2
-                    intDelayLengthTopR = (CType(intDelayLengthTopFixed / intIndexCnt, Integer) \ 2) * 2
-                    For intSamplePos = 0 To Math.Min(intDelayLengthTopR - 2, UBound(srcSamplesProcessed) - 1) Step 2
+                    intDelaySameTap = (CType(intSampleDelayL / intIndexCnt, Integer) \ 2) * 2
+                    intDelayCrossTap = (CType(intDelayLengthTopFixed / intIndexCnt, Integer) \ 2) * 2
+                    For intSamplePos = 0 To Math.Min(intDelayCrossTap - 2, UBound(srcSamplesProcessed) - 1) Step 2
                         ' No earlier audio exists before the cross tap, so the head is blended
                         ' toward the first left entry instead.
                         srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowLeft)) + (srcSamplesProcessed(0) * hRevLowLeft), Short)
                     Next
-                    ' Starting at intDelayLengthTopR keeps both taps in range, because it is never
-                    ' below intDelayLengthTopL.
-                    For intSamplePos = intDelayLengthTopR To UBound(srcSamplesProcessed) - 1 Step 2
+                    ' Starting at intDelayCrossTap keeps both taps in range, because it is never
+                    ' below intDelaySameTap.
+                    For intSamplePos = intDelayCrossTap To UBound(srcSamplesProcessed) - 1 Step 2
                         ' Runs in place, so the taps read samples this pass has already rewritten
                         ' and each echo feeds the next. With hRevLowLeft at 0.332334 the weights
                         ' are 0.667666 dry, 0.221334 for the same-channel tap and 0.110667 for the
                         ' right entry one slot later. They sum to 0.999667, so the feedback decays
                         ' and the result stays inside Short range.
-                        srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowLeft)) + (srcSamplesProcessed(intSamplePos - intDelayLengthTopL) * (0.666 * hRevLowLeft)) + (srcSamplesProcessed(intSamplePos - intDelayLengthTopR + 1) * (0.333 * hRevLowLeft)), Short)
+                        srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowLeft)) + (srcSamplesProcessed(intSamplePos - intDelaySameTap) * (0.666 * hRevLowLeft)) + (srcSamplesProcessed(intSamplePos - intDelayCrossTap + 1) * (0.333 * hRevLowLeft)), Short)
                     Next
                     intIndexCnt -= 1
                 Loop
@@ -423,20 +423,20 @@ ErrHandler:
                 Next
 
                 'right channel
-                intDelayLengthTopL = intSampleDelayR \ 2
-                intDelayLengthTopR = intDelayLengthTopFixed \ 2
-                intIndexCnt = intWaveformLength
+                intDelaySameTap = intSampleDelayR \ 2
+                intDelayCrossTap = intDelayLengthTopFixed \ 2
+                intIndexCnt = intPassCount
                 Do While intIndexCnt >= 1
-                    intDelayLengthTopL = (CType(intSampleDelayR / intIndexCnt, Integer) \ 2) * 2
-                    intDelayLengthTopR = (CType(intDelayLengthTopFixed / intIndexCnt, Integer) \ 2) * 2
-                    For intSamplePos = 1 To Math.Min(intDelayLengthTopR - 1, UBound(srcSamplesProcessed)) Step 2
+                    intDelaySameTap = (CType(intSampleDelayR / intIndexCnt, Integer) \ 2) * 2
+                    intDelayCrossTap = (CType(intDelayLengthTopFixed / intIndexCnt, Integer) \ 2) * 2
+                    For intSamplePos = 1 To Math.Min(intDelayCrossTap - 1, UBound(srcSamplesProcessed)) Step 2
                         srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowRight)) + (srcSamplesProcessed(1) * hRevLowRight), Short)
                     Next
-                    For intSamplePos = 1 + intDelayLengthTopR To UBound(srcSamplesProcessed) Step 2
+                    For intSamplePos = 1 + intDelayCrossTap To UBound(srcSamplesProcessed) Step 2
                         ' The cross tap at minus one lands on a left entry that the left block
                         ' above has already reverberated and mixed, so the left pass must run
                         ' first.
-                        srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowRight)) + (srcSamplesProcessed(intSamplePos - intDelayLengthTopL) * (0.666 * hRevLowRight)) + (srcSamplesProcessed(intSamplePos - intDelayLengthTopR - 1) * (0.333 * hRevLowRight)), Short)
+                        srcSamplesProcessed(intSamplePos) = CType((srcSamplesProcessed(intSamplePos) * (1 - hRevLowRight)) + (srcSamplesProcessed(intSamplePos - intDelaySameTap) * (0.666 * hRevLowRight)) + (srcSamplesProcessed(intSamplePos - intDelayCrossTap - 1) * (0.333 * hRevLowRight)), Short)
                     Next
                     intIndexCnt -= 1
                 Loop
@@ -450,12 +450,12 @@ ErrHandler:
                     xR = CType(srcSamplesProcessed(intSamplePos + 1) \ 2, Short)
                     xLx = CType(-(xR \ 3), Short)
                     xRx = CType(-(xL \ 3), Short)
-                    srcSamplesProcessed(intSamplePos) = CType(xL + xLx, Short)
-                    srcSamplesProcessed(intSamplePos + 1) = CType(xR + xRx, Short)
+                    srcSamplesProcessed(intSamplePos) = xL + xLx
+                    srcSamplesProcessed(intSamplePos + 1) = xR + xRx
                 Next
 
-                darrChPeakCh = fnRmsScan(srcSamplesProcessed, udtLxR.a_LeftOnly, False, 0)
-                dblRms2L = darrChPeakCh.a_Percent
+                udtChRms = fnRmsScan(srcSamplesProcessed, udtLxR.a_LeftOnly, False, 0)
+                dblRms2L = udtChRms.a_Percent
                 dblDecaySmall00 = 1
                 If dblRms2L > 0 Then
                     ' Ratio of the pre-reverb RMS to the new RMS: 20 before and 25 after gives
@@ -472,8 +472,8 @@ ErrHandler:
                     End If
                 End If
 
-                darrChPeakCh = fnRmsScan(srcSamplesProcessed, udtLxR.c_RightOnly, False, 0)
-                dblRms2R = darrChPeakCh.a_Percent
+                udtChRms = fnRmsScan(srcSamplesProcessed, udtLxR.c_RightOnly, False, 0)
+                dblRms2R = udtChRms.a_Percent
                 dblDecaySmall01 = 1
                 If dblRms2R > 0 Then
                     dblDecaySmall01 = dblRms1 / dblRms2R
@@ -511,15 +511,15 @@ ErrHandler:
         Dim dblVolRmsFct0 As Double
         Dim dblVolRmsFct1 As Double
         Dim dblStrengthRev As Double
-        Dim dblTemp0 As Double
-        Dim dblTemp1 As Double
+        Dim dblRmsPost0 As Double
+        Dim dblRmsPost1 As Double
         Dim dblRmsOrig0 As Double
         Dim dblRmsOrig1 As Double
         Dim srcSamplesRms() As Short
         Dim srcSamplesProcessed() As Short
         Dim srcSamplesMuted() As Short
-        Dim dblChL0FdDivis As Double
-        Dim dblChL0FdExp2 As Double
+        Dim dblRadians As Double
+        Dim dblRaisedCos As Double
 
         If UBound(srcSamples) < 5 Then GoTo ErrHandler
         If intSampleRate < 1 Then GoTo ErrHandler
@@ -527,20 +527,20 @@ ErrHandler:
         If dblStrength > 1 Then dblStrength = 1
         If fnIsReadyTableFloat() = False Then GoTo ErrHandler
 
-        Dim intIndexR As Integer
+        Dim intPos As Integer
         Dim udtAryPeakL() As udtPeak
         Dim udtAryPeakLpost() As udtPeak
         Dim udtAryPeakR() As udtPeak
         Dim udtAryPeakRpost() As udtPeak
-        Dim srcSamplesBoosted() As Short
-        ReDim srcSamplesBoosted(0)
+        Dim srcSamplesSmoothed() As Short
+        ReDim srcSamplesSmoothed(0)
         ' Everything below works on the smoothed copy. Even the early return at the silent check
         ' hands back smoothed audio, not the input.
-        srcSamplesBoosted = fnSmooth(srcSamples, dblStrength, uChannels, intSampleRate, False)
+        srcSamplesSmoothed = fnSmooth(srcSamples, dblStrength, uChannels, intSampleRate, False)
         'careful with noise pattern next bump pause same coin boost
 
-        udtAryPeakL = fnPeakScan(srcSamplesBoosted, intSampleRate, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
-        udtAryPeakR = fnPeakScan(srcSamplesBoosted, intSampleRate, udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
+        udtAryPeakL = fnPeakScan(srcSamplesSmoothed, intSampleRate, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
+        udtAryPeakR = fnPeakScan(srcSamplesSmoothed, intSampleRate, udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
         If UBound(udtAryPeakL) < 3 Then GoTo ErrHandler
         If UBound(udtAryPeakR) < 3 Then GoTo ErrHandler
 
@@ -551,46 +551,46 @@ ErrHandler:
         ' This uses Or: if either channel of the smoothed signal has no RMS, neither channel is
         ' shaped.
         If dblRmsOrig0 <= 0 Or dblRmsOrig1 <= 0 Then
-            ReDim srcSamplesProcessed(UBound(srcSamplesBoosted))
-            System.Buffer.BlockCopy(srcSamplesBoosted, 0, srcSamplesProcessed, 0, Buffer.ByteLength(srcSamplesBoosted))
+            ReDim srcSamplesProcessed(UBound(srcSamplesSmoothed))
+            System.Buffer.BlockCopy(srcSamplesSmoothed, 0, srcSamplesProcessed, 0, Buffer.ByteLength(srcSamplesSmoothed))
             Return srcSamplesProcessed
         End If
 
-        dblTemp0 = 0
-        dblTemp1 = 0
+        dblRmsPost0 = 0
+        dblRmsPost1 = 0
         Dim dblRevRate As Double
         Dim dblRevCycle As Double
         Dim intIndexCnt As Integer
-        Dim intIndexL As Integer
-        intIndexL = 0
-        Dim dblChL0FdMax As Double
-        Dim dblLeftExpCnt As Integer
+        Dim intSpanFrom As Integer
+        intSpanFrom = 0
+        Dim dblAngleStep As Double
+        Dim intSpanCount As Integer
         Dim dblAngle As Double
-        Dim intIndexLnext As Integer
-        intIndexLnext = 0
-        dblLeftExpCnt = 0
-        Dim dblChL0FdImp0 As Double
-        Dim dblLeftExpRmsAmt As Double
-        Dim dblLeftExpAmt As Double
+        Dim intSpanTo As Integer
+        intSpanTo = 0
+        intSpanCount = 0
+        Dim dblCurveValue As Double
+        Dim dblHalfHeight As Double
+        Dim dblSpanHeight As Double
         Dim dblLeftImpRmsAmt As Double
-        Dim dblLeftImpAmt As Double
+        Dim dblTroughOffset As Double
         Dim intArrayIndex As Integer
-        Dim dblChL0FdExp1(1) As Double
+        Dim dblSpanValues(1) As Double
         intArrayIndex = 0
-        dblLeftExpAmt = 0
+        dblSpanHeight = 0
         dblLeftImpRmsAmt = 0
-        dblLeftExpRmsAmt = 0
-        dblLeftImpAmt = 0
-        dblChL0FdMax = 0
+        dblHalfHeight = 0
+        dblTroughOffset = 0
+        dblAngleStep = 0
         dblAngle = 0
         dblRevRate = (2 * Math.PI)
         dblRevCycle = dblRevRate * 1
-        dblChL0FdExp2 = 0
-        dblChL0FdDivis = 0
-        dblChL0FdImp0 = 0
+        dblRaisedCos = 0
+        dblRadians = 0
+        dblCurveValue = 0
 
-        ReDim srcSamplesProcessed(UBound(srcSamplesBoosted))
-        System.Buffer.BlockCopy(srcSamplesBoosted, 0, srcSamplesProcessed, 0, Buffer.ByteLength(srcSamplesBoosted))
+        ReDim srcSamplesProcessed(UBound(srcSamplesSmoothed))
+        System.Buffer.BlockCopy(srcSamplesSmoothed, 0, srcSamplesProcessed, 0, Buffer.ByteLength(srcSamplesSmoothed))
 
         If dblStrength > 0 Then
             If dblStrength <= 1 Then
@@ -602,82 +602,82 @@ ErrHandler:
                     For intIndexCnt = 1 To UBound(udtAryPeakL) - 1
 
                         If udtAryPeakL(intIndexCnt).e_yStyle = udtBumpStyle.b_PeakPos And udtAryPeakL(intIndexCnt + 1).e_yStyle = udtBumpStyle.d_TroughNeg Then
-                            intIndexL = udtAryPeakL(intIndexCnt).c_xMaxMin
-                            intIndexLnext = udtAryPeakL(intIndexCnt + 1).c_xMaxMin
+                            intSpanFrom = udtAryPeakL(intIndexCnt).c_xMaxMin
+                            intSpanTo = udtAryPeakL(intIndexCnt + 1).c_xMaxMin
                             ' Counts the same-channel entries from one extreme to the next,
                             ' inclusive. Positions 100 and 120 give 11.
-                            dblLeftExpCnt = (intIndexLnext - intIndexL) \ 2 + 1
-                            If dblLeftExpCnt > 1 Then
+                            intSpanCount = (intSpanTo - intSpanFrom) \ 2 + 1
+                            If intSpanCount > 1 Then
                                 ' The sum of both extremes is the peak-to-trough height. Half of
                                 ' it is the cosine amplitude, and subtracting the trough makes the
                                 ' curve run from +peak down to -trough. For example, peak 0.6 and
                                 ' trough 0.4 give 0.6 at angle 0 and -0.4 at half a turn.
-                                dblLeftExpAmt = udtAryPeakL(intIndexCnt).d_yAbsMax + udtAryPeakL(intIndexCnt + 1).d_yAbsMax
-                                dblLeftExpRmsAmt = dblLeftExpAmt / 2
-                                dblLeftImpAmt = -(udtAryPeakL(intIndexCnt + 1).d_yAbsMax)
-                                ReDim dblChL0FdExp1(dblLeftExpCnt - 1)
+                                dblSpanHeight = udtAryPeakL(intIndexCnt).d_yAbsMax + udtAryPeakL(intIndexCnt + 1).d_yAbsMax
+                                dblHalfHeight = dblSpanHeight / 2
+                                dblTroughOffset = -(udtAryPeakL(intIndexCnt + 1).d_yAbsMax)
+                                ReDim dblSpanValues(intSpanCount - 1)
                                 intArrayIndex = -1
-                                For intIndexR = intIndexL To intIndexLnext Step 2
+                                For intPos = intSpanFrom To intSpanTo Step 2
                                     intArrayIndex = intArrayIndex + 1
                                     ' TableFloat is indexed by sample + 32768, so every Short
                                     ' value maps into 0..65535.
-                                    dblChL0FdExp1(intArrayIndex) = TableFloat(srcSamplesBoosted(intIndexR) + 32768)
+                                    dblSpanValues(intArrayIndex) = TableFloat(srcSamplesSmoothed(intPos) + 32768)
                                 Next
                                 ' Angle steps of 1/(2*count) turns cover half a cosine cycle. With
                                 ' 11 points the last angle is 10/22, about 0.45 turns.
-                                dblChL0FdMax = 1 / (dblLeftExpCnt * 2)
+                                dblAngleStep = 1 / (intSpanCount * 2)
                                 dblAngle = 0
-                                For intArrayIndex = 0 To UBound(dblChL0FdExp1)
-                                    dblChL0FdDivis = dblRevCycle * dblAngle
-                                    dblChL0FdExp2 = (Math.Cos(dblChL0FdDivis) + 1) * dblLeftExpRmsAmt
-                                    dblChL0FdImp0 = dblChL0FdExp2 + dblLeftImpAmt
-                                    dblChL0FdExp1(intArrayIndex) = dblChL0FdExp1(intArrayIndex) * dblStrengthRev + dblChL0FdImp0 * dblStrength
-                                    dblAngle = dblAngle + dblChL0FdMax
+                                For intArrayIndex = 0 To UBound(dblSpanValues)
+                                    dblRadians = dblRevCycle * dblAngle
+                                    dblRaisedCos = (Math.Cos(dblRadians) + 1) * dblHalfHeight
+                                    dblCurveValue = dblRaisedCos + dblTroughOffset
+                                    dblSpanValues(intArrayIndex) = dblSpanValues(intArrayIndex) * dblStrengthRev + dblCurveValue * dblStrength
+                                    dblAngle = dblAngle + dblAngleStep
                                 Next
 
                                 intArrayIndex = -1 'converting to sinusoidal #s only
-                                ' Stops one point short, so the sample at intIndexLnext is left to
+                                ' Stops one point short, so the sample at intSpanTo is left to
                                 ' the next span, which starts there.
-                                For intIndexR = intIndexL To intIndexLnext - 2 Step 2
+                                For intPos = intSpanFrom To intSpanTo - 2 Step 2
                                     intArrayIndex = intArrayIndex + 1
                                     ' Maps -1..1 back to Short: 1 gives 32767 and -1 gives -32768.
                                     ' A blended value outside -1..1 makes CType overflow, and the
                                     ' call ends in the error handler, which returns the input.
-                                    dblChL0FdExp1(intArrayIndex) = Math.Round(((dblChL0FdExp1(intArrayIndex) / 2) + 0.5) * 65535) - 32768
-                                    srcSamplesProcessed(intIndexR) = CType(dblChL0FdExp1(intArrayIndex), Short)
+                                    dblSpanValues(intArrayIndex) = Math.Round(((dblSpanValues(intArrayIndex) / 2) + 0.5) * 65535) - 32768
+                                    srcSamplesProcessed(intPos) = CType(dblSpanValues(intArrayIndex), Short)
                                 Next
                             End If
                         ElseIf udtAryPeakL(intIndexCnt).e_yStyle = udtBumpStyle.d_TroughNeg And udtAryPeakL(intIndexCnt + 1).e_yStyle = udtBumpStyle.b_PeakPos Then
-                            intIndexL = udtAryPeakL(intIndexCnt).c_xMaxMin
-                            intIndexLnext = udtAryPeakL(intIndexCnt + 1).c_xMaxMin
-                            dblLeftExpCnt = (intIndexLnext - intIndexL) \ 2 + 1
-                            If dblLeftExpCnt > 1 Then
-                                dblLeftExpAmt = udtAryPeakL(intIndexCnt).d_yAbsMax + udtAryPeakL(intIndexCnt + 1).d_yAbsMax
-                                dblLeftExpRmsAmt = dblLeftExpAmt / 2
-                                dblLeftImpAmt = -(udtAryPeakL(intIndexCnt).d_yAbsMax)
-                                ReDim dblChL0FdExp1(dblLeftExpCnt - 1)
+                            intSpanFrom = udtAryPeakL(intIndexCnt).c_xMaxMin
+                            intSpanTo = udtAryPeakL(intIndexCnt + 1).c_xMaxMin
+                            intSpanCount = (intSpanTo - intSpanFrom) \ 2 + 1
+                            If intSpanCount > 1 Then
+                                dblSpanHeight = udtAryPeakL(intIndexCnt).d_yAbsMax + udtAryPeakL(intIndexCnt + 1).d_yAbsMax
+                                dblHalfHeight = dblSpanHeight / 2
+                                dblTroughOffset = -(udtAryPeakL(intIndexCnt).d_yAbsMax)
+                                ReDim dblSpanValues(intSpanCount - 1)
                                 intArrayIndex = -1
-                                For intIndexR = intIndexL To intIndexLnext Step 2
+                                For intPos = intSpanFrom To intSpanTo Step 2
                                     intArrayIndex = intArrayIndex + 1
-                                    dblChL0FdExp1(intArrayIndex) = TableFloat(srcSamplesBoosted(intIndexR) + 32768)
+                                    dblSpanValues(intArrayIndex) = TableFloat(srcSamplesSmoothed(intPos) + 32768)
                                 Next
-                                dblChL0FdMax = 1 / (dblLeftExpCnt * 2)
+                                dblAngleStep = 1 / (intSpanCount * 2)
                                 ' Starting at half a turn puts the cosine at -1, so the curve
                                 ' rises from -trough toward +peak.
                                 dblAngle = 0.5
-                                For intArrayIndex = 0 To UBound(dblChL0FdExp1)
-                                    dblChL0FdDivis = dblRevCycle * dblAngle
-                                    dblChL0FdExp2 = (Math.Cos(dblChL0FdDivis) + 1) * dblLeftExpRmsAmt
-                                    dblChL0FdImp0 = dblChL0FdExp2 + dblLeftImpAmt
-                                    dblChL0FdExp1(intArrayIndex) = dblChL0FdExp1(intArrayIndex) * dblStrengthRev + dblChL0FdImp0 * dblStrength
-                                    dblAngle = dblAngle + dblChL0FdMax
+                                For intArrayIndex = 0 To UBound(dblSpanValues)
+                                    dblRadians = dblRevCycle * dblAngle
+                                    dblRaisedCos = (Math.Cos(dblRadians) + 1) * dblHalfHeight
+                                    dblCurveValue = dblRaisedCos + dblTroughOffset
+                                    dblSpanValues(intArrayIndex) = dblSpanValues(intArrayIndex) * dblStrengthRev + dblCurveValue * dblStrength
+                                    dblAngle = dblAngle + dblAngleStep
                                 Next
 
                                 intArrayIndex = -1 'converting to sinusoidal #s only
-                                For intIndexR = intIndexL To intIndexLnext - 2 Step 2
+                                For intPos = intSpanFrom To intSpanTo - 2 Step 2
                                     intArrayIndex = intArrayIndex + 1
-                                    dblChL0FdExp1(intArrayIndex) = Math.Round(((dblChL0FdExp1(intArrayIndex) / 2) + 0.5) * 65535) - 32768
-                                    srcSamplesProcessed(intIndexR) = CType(dblChL0FdExp1(intArrayIndex), Short)
+                                    dblSpanValues(intArrayIndex) = Math.Round(((dblSpanValues(intArrayIndex) / 2) + 0.5) * 65535) - 32768
+                                    srcSamplesProcessed(intPos) = CType(dblSpanValues(intArrayIndex), Short)
                                 Next
                             End If
                         End If
@@ -692,65 +692,65 @@ ErrHandler:
                     For intIndexCnt = 1 To UBound(udtAryPeakR) - 1
 
                         If udtAryPeakR(intIndexCnt).e_yStyle = udtBumpStyle.b_PeakPos And udtAryPeakR(intIndexCnt + 1).e_yStyle = udtBumpStyle.d_TroughNeg Then
-                            intIndexL = udtAryPeakR(intIndexCnt).c_xMaxMin
-                            intIndexLnext = udtAryPeakR(intIndexCnt + 1).c_xMaxMin
-                            dblLeftExpCnt = (intIndexLnext - intIndexL) \ 2 + 1
-                            If dblLeftExpCnt > 1 Then
-                                dblLeftExpAmt = udtAryPeakR(intIndexCnt).d_yAbsMax + udtAryPeakR(intIndexCnt + 1).d_yAbsMax
-                                dblLeftExpRmsAmt = dblLeftExpAmt / 2
-                                dblLeftImpAmt = -(udtAryPeakR(intIndexCnt + 1).d_yAbsMax)
-                                ReDim dblChL0FdExp1(dblLeftExpCnt - 1)
+                            intSpanFrom = udtAryPeakR(intIndexCnt).c_xMaxMin
+                            intSpanTo = udtAryPeakR(intIndexCnt + 1).c_xMaxMin
+                            intSpanCount = (intSpanTo - intSpanFrom) \ 2 + 1
+                            If intSpanCount > 1 Then
+                                dblSpanHeight = udtAryPeakR(intIndexCnt).d_yAbsMax + udtAryPeakR(intIndexCnt + 1).d_yAbsMax
+                                dblHalfHeight = dblSpanHeight / 2
+                                dblTroughOffset = -(udtAryPeakR(intIndexCnt + 1).d_yAbsMax)
+                                ReDim dblSpanValues(intSpanCount - 1)
                                 intArrayIndex = -1
-                                For intIndexR = intIndexL To intIndexLnext Step 2
+                                For intPos = intSpanFrom To intSpanTo Step 2
                                     intArrayIndex = intArrayIndex + 1
-                                    dblChL0FdExp1(intArrayIndex) = TableFloat(srcSamplesBoosted(intIndexR) + 32768)
+                                    dblSpanValues(intArrayIndex) = TableFloat(srcSamplesSmoothed(intPos) + 32768)
                                 Next
-                                dblChL0FdMax = 1 / (dblLeftExpCnt * 2)
+                                dblAngleStep = 1 / (intSpanCount * 2)
                                 dblAngle = 0
-                                For intArrayIndex = 0 To UBound(dblChL0FdExp1)
-                                    dblChL0FdDivis = dblRevCycle * dblAngle
-                                    dblChL0FdExp2 = (Math.Cos(dblChL0FdDivis) + 1) * dblLeftExpRmsAmt
-                                    dblChL0FdImp0 = dblChL0FdExp2 + dblLeftImpAmt
-                                    dblChL0FdExp1(intArrayIndex) = dblChL0FdExp1(intArrayIndex) * dblStrengthRev + dblChL0FdImp0 * dblStrength
-                                    dblAngle = dblAngle + dblChL0FdMax
+                                For intArrayIndex = 0 To UBound(dblSpanValues)
+                                    dblRadians = dblRevCycle * dblAngle
+                                    dblRaisedCos = (Math.Cos(dblRadians) + 1) * dblHalfHeight
+                                    dblCurveValue = dblRaisedCos + dblTroughOffset
+                                    dblSpanValues(intArrayIndex) = dblSpanValues(intArrayIndex) * dblStrengthRev + dblCurveValue * dblStrength
+                                    dblAngle = dblAngle + dblAngleStep
                                 Next
 
                                 intArrayIndex = -1 'converting to sinusoidal #s only
-                                For intIndexR = intIndexL To intIndexLnext - 2 Step 2
+                                For intPos = intSpanFrom To intSpanTo - 2 Step 2
                                     intArrayIndex = intArrayIndex + 1
-                                    dblChL0FdExp1(intArrayIndex) = Math.Round(((dblChL0FdExp1(intArrayIndex) / 2) + 0.5) * 65535) - 32768
-                                    srcSamplesProcessed(intIndexR) = CType(dblChL0FdExp1(intArrayIndex), Short)
+                                    dblSpanValues(intArrayIndex) = Math.Round(((dblSpanValues(intArrayIndex) / 2) + 0.5) * 65535) - 32768
+                                    srcSamplesProcessed(intPos) = CType(dblSpanValues(intArrayIndex), Short)
                                 Next
                             End If
                         ElseIf udtAryPeakR(intIndexCnt).e_yStyle = udtBumpStyle.d_TroughNeg And udtAryPeakR(intIndexCnt + 1).e_yStyle = udtBumpStyle.b_PeakPos Then
-                            intIndexL = udtAryPeakR(intIndexCnt).c_xMaxMin
-                            intIndexLnext = udtAryPeakR(intIndexCnt + 1).c_xMaxMin
-                            dblLeftExpCnt = (intIndexLnext - intIndexL) \ 2 + 1
-                            If dblLeftExpCnt > 1 Then
-                                dblLeftExpAmt = udtAryPeakR(intIndexCnt).d_yAbsMax + udtAryPeakR(intIndexCnt + 1).d_yAbsMax
-                                dblLeftExpRmsAmt = dblLeftExpAmt / 2
-                                dblLeftImpAmt = -(udtAryPeakR(intIndexCnt).d_yAbsMax)
-                                ReDim dblChL0FdExp1(dblLeftExpCnt - 1)
+                            intSpanFrom = udtAryPeakR(intIndexCnt).c_xMaxMin
+                            intSpanTo = udtAryPeakR(intIndexCnt + 1).c_xMaxMin
+                            intSpanCount = (intSpanTo - intSpanFrom) \ 2 + 1
+                            If intSpanCount > 1 Then
+                                dblSpanHeight = udtAryPeakR(intIndexCnt).d_yAbsMax + udtAryPeakR(intIndexCnt + 1).d_yAbsMax
+                                dblHalfHeight = dblSpanHeight / 2
+                                dblTroughOffset = -(udtAryPeakR(intIndexCnt).d_yAbsMax)
+                                ReDim dblSpanValues(intSpanCount - 1)
                                 intArrayIndex = -1
-                                For intIndexR = intIndexL To intIndexLnext Step 2
+                                For intPos = intSpanFrom To intSpanTo Step 2
                                     intArrayIndex = intArrayIndex + 1
-                                    dblChL0FdExp1(intArrayIndex) = TableFloat(srcSamplesBoosted(intIndexR) + 32768)
+                                    dblSpanValues(intArrayIndex) = TableFloat(srcSamplesSmoothed(intPos) + 32768)
                                 Next
-                                dblChL0FdMax = 1 / (dblLeftExpCnt * 2)
+                                dblAngleStep = 1 / (intSpanCount * 2)
                                 dblAngle = 0.5
-                                For intArrayIndex = 0 To UBound(dblChL0FdExp1)
-                                    dblChL0FdDivis = dblRevCycle * dblAngle
-                                    dblChL0FdExp2 = (Math.Cos(dblChL0FdDivis) + 1) * dblLeftExpRmsAmt
-                                    dblChL0FdImp0 = dblChL0FdExp2 + dblLeftImpAmt
-                                    dblChL0FdExp1(intArrayIndex) = dblChL0FdExp1(intArrayIndex) * dblStrengthRev + dblChL0FdImp0 * dblStrength
-                                    dblAngle = dblAngle + dblChL0FdMax
+                                For intArrayIndex = 0 To UBound(dblSpanValues)
+                                    dblRadians = dblRevCycle * dblAngle
+                                    dblRaisedCos = (Math.Cos(dblRadians) + 1) * dblHalfHeight
+                                    dblCurveValue = dblRaisedCos + dblTroughOffset
+                                    dblSpanValues(intArrayIndex) = dblSpanValues(intArrayIndex) * dblStrengthRev + dblCurveValue * dblStrength
+                                    dblAngle = dblAngle + dblAngleStep
                                 Next
 
                                 intArrayIndex = -1 'converting to sinusoidal #s only
-                                For intIndexR = intIndexL To intIndexLnext - 2 Step 2
+                                For intPos = intSpanFrom To intSpanTo - 2 Step 2
                                     intArrayIndex = intArrayIndex + 1
-                                    dblChL0FdExp1(intArrayIndex) = Math.Round(((dblChL0FdExp1(intArrayIndex) / 2) + 0.5) * 65535) - 32768
-                                    srcSamplesProcessed(intIndexR) = CType(dblChL0FdExp1(intArrayIndex), Short)
+                                    dblSpanValues(intArrayIndex) = Math.Round(((dblSpanValues(intArrayIndex) / 2) + 0.5) * 65535) - 32768
+                                    srcSamplesProcessed(intPos) = CType(dblSpanValues(intArrayIndex), Short)
                                 Next
                             End If
                         End If
@@ -760,27 +760,27 @@ ErrHandler:
                 ' Rescales the left channel so its RMS matches the smoothed signal's again.
                 ' fnVolumeChange returns a full array, but only the even entries are taken back.
                 udtAryPeakLpost = fnPeakScan(srcSamplesProcessed, intSampleRate, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
-                dblTemp0 = udtAryPeakLpost(0).f_yRms
+                dblRmsPost0 = udtAryPeakLpost(0).f_yRms
                 dblVolRmsFct0 = 1
-                If dblTemp0 > 0 Then
-                    dblVolRmsFct0 = dblRmsOrig0 / dblTemp0
+                If dblRmsPost0 > 0 Then
+                    dblVolRmsFct0 = dblRmsOrig0 / dblRmsPost0
                     If dblVolRmsFct0 <> 1 Then
                         srcSamplesRms = fnVolumeChange(srcSamplesProcessed, udtLxR.a_LeftOnly, dblVolRmsFct0, True, False, False, MaxSensibleRmsDb)
-                        For intIndexR = 0 To UBound(srcSamplesProcessed) - 1 Step 2
-                            srcSamplesProcessed(intIndexR) = srcSamplesRms(intIndexR)
+                        For intPos = 0 To UBound(srcSamplesProcessed) - 1 Step 2
+                            srcSamplesProcessed(intPos) = srcSamplesRms(intPos)
                         Next
                     End If
                 End If
 
                 udtAryPeakRpost = fnPeakScan(srcSamplesProcessed, intSampleRate, udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
-                dblTemp1 = udtAryPeakRpost(0).f_yRms
+                dblRmsPost1 = udtAryPeakRpost(0).f_yRms
                 dblVolRmsFct1 = 1
-                If dblTemp1 > 0 Then
-                    dblVolRmsFct1 = dblRmsOrig1 / dblTemp1
+                If dblRmsPost1 > 0 Then
+                    dblVolRmsFct1 = dblRmsOrig1 / dblRmsPost1
                     If dblVolRmsFct1 <> 1 Then
                         srcSamplesRms = fnVolumeChange(srcSamplesProcessed, udtLxR.c_RightOnly, dblVolRmsFct1, True, False, False, MaxSensibleRmsDb)
-                        For intIndexR = 1 To UBound(srcSamplesProcessed) Step 2
-                            srcSamplesProcessed(intIndexR) = srcSamplesRms(intIndexR)
+                        For intPos = 1 To UBound(srcSamplesProcessed) Step 2
+                            srcSamplesProcessed(intPos) = srcSamplesRms(intPos)
                         Next
                     End If
                 End If
