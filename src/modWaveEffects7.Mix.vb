@@ -23,20 +23,20 @@ Partial Module modWaveEffects7
         Dim NewBuffer() As Short
         Dim i As Integer, n As Integer
         Dim Size As Integer
-        Dim cos As Double, cf As Double, pos As Double
+        Dim twoPi As Double, cf As Double, pos As Double
 
         Size = (UBound(srcSamples) + 1) \ 2
         If Size < 1 Then GoTo L1
         If TableHanner Is Nothing Then ReDim TableHanner(0)
         If UBound(TableHanner) + 1 <> Size Then
             ReDim TableHanner(Size - 1)
-            cos = 2 * PI
+            twoPi = 2 * PI
             cf = 1 / (UBound(TableHanner) + 1)
             pos = 0
             For i = 0 To UBound(TableHanner)
                 ' This is a Hann window with period Size: entry i is (1 - cos(2*pi*i/Size)) / 2.
                 ' For Size 8, entry 2 is 0.5 before the taper below.
-                TableHanner(i) = (1 - System.Math.Cos(cos * pos)) / 2
+                TableHanner(i) = (1 - System.Math.Cos(twoPi * pos)) / 2
                 pos += cf
             Next i
             ' The two outer frames on each side are tapered and both ends forced to 0. At least
@@ -361,37 +361,37 @@ L1:
                         ' The literal 32768 is an Integer, so the index 0 to 65535 is formed
                         ' without Short overflow. The table path rounds each term before adding
                         ' while the direct path rounds the sum, so the two can differ by one.
-                        NewBuffer(i) = CShort(Max(-32768, Min(32767, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
+                        NewBuffer(i) = CShort(Max(smpLowerBound16, Min(smpUpperBound16, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
                         ' Left-only mode writes the mix to the left channel and silences the
                         ' right. Right-only mode does the reverse.
                         NewBuffer(i + 1) = 0
                     Next i
                 Else
                     For i = 0 To UBound(srcSamplesA) - 1 Step 2
-                        NewBuffer(i) = CShort(Max(-32768.0, Min(32767.0, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
+                        NewBuffer(i) = CShort(Max(smpLowerBound16, Min(smpUpperBound16, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
                         NewBuffer(i + 1) = 0
                     Next i
                 End If
             Case udtLxR.b_BothSides
                 If bUseBuffer Then
                     For i = 0 To UBound(srcSamplesA)
-                        NewBuffer(i) = CShort(Max(-32768, Min(32767, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
+                        NewBuffer(i) = CShort(Max(smpLowerBound16, Min(smpUpperBound16, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
                     Next i
                 Else
                     For i = 0 To UBound(srcSamplesA)
-                        NewBuffer(i) = CShort(Max(-32768.0, Min(32767.0, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
+                        NewBuffer(i) = CShort(Max(smpLowerBound16, Min(smpUpperBound16, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
                     Next i
                 End If
             Case udtLxR.c_RightOnly
                 If bUseBuffer Then
                     For i = 1 To UBound(srcSamplesA) Step 2
                         NewBuffer(i - 1) = 0
-                        NewBuffer(i) = CShort(Max(-32768, Min(32767, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
+                        NewBuffer(i) = CShort(Max(smpLowerBound16, Min(smpUpperBound16, CInt(aVolumeBuffer(srcSamplesA(i) + 32768)) + bVolumeBuffer(srcSamplesB(i) + 32768))))
                     Next i
                 Else
                     For i = 1 To UBound(srcSamplesA) Step 2
                         NewBuffer(i - 1) = 0
-                        NewBuffer(i) = CShort(Max(-32768.0, Min(32767.0, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
+                        NewBuffer(i) = CShort(Max(smpLowerBound16, Min(smpUpperBound16, Round(srcSamplesA(i) * dblPercentA + srcSamplesB(i) * dblPercentB))))
                     Next i
                 End If
             Case Else : GoTo L1
@@ -570,7 +570,7 @@ L1:
         Dim step_ As Integer
         Dim crossings_w() As udtCrossingXY
         Dim crossings_p() As udtCrossingXY
-        Dim waveMaxValue As Short, waveMinValue As Short
+        Dim waveMinValue As Short, waveMaxValue As Short
         Dim Max As Double, Min As Double
 
         Select Case uSelectedSide
@@ -597,8 +597,8 @@ L1:
             crossings_p(n).a_IndexAmp.a_Index_From = crossings_w(i).a_IndexAmp.a_Index_From
             crossings_p(ii).a_IndexAmp.b_Index_To = crossings_w(i).a_IndexAmp.b_Index_To
 
-            waveMinValue = 0
             waveMaxValue = 0
+            waveMinValue = 0
             Max = 0
             Min = 0
 
@@ -609,14 +609,14 @@ L1:
                 ' below always meets a non-negative sample.
                 If srcSamples(step_) >= 0 Then
                     crossings_p(n).a_IndexAmp.b_Index_To = step_
-                    ' waveMinValue here holds the highest sample of the leading run.
-                    If srcSamples(crossings_p(n).a_IndexAmp.b_Index_To) > waveMinValue Then
-                        waveMinValue = srcSamples(crossings_p(n).a_IndexAmp.b_Index_To)
+                    ' waveMaxValue here holds the highest sample of the leading run.
+                    If srcSamples(crossings_p(n).a_IndexAmp.b_Index_To) > waveMaxValue Then
+                        waveMaxValue = srcSamples(crossings_p(n).a_IndexAmp.b_Index_To)
                     End If
                 Else
-                    Max = waveMinValue / Short.MaxValue
+                    Max = waveMaxValue / Short.MaxValue
                     crossings_p(n).b_AbsoluteMax = Max
-                    crossings_p(n).a_IndexAmp.c_Amp_Max = waveMinValue
+                    crossings_p(n).a_IndexAmp.c_Amp_Max = waveMaxValue
                     crossings_p(n).a_IndexAmp.d_Amp_Min = 0
                     Exit For
                 End If
@@ -628,16 +628,16 @@ L1:
                 ' negative and the last non-negative run belong to neither entry.
                 If srcSamples(step_) < 0 Then
                     crossings_p(ii).a_IndexAmp.a_Index_From = step_
-                    If srcSamples(crossings_p(ii).a_IndexAmp.a_Index_From) < waveMaxValue Then
-                        waveMaxValue = srcSamples(crossings_p(ii).a_IndexAmp.a_Index_From)
+                    If srcSamples(crossings_p(ii).a_IndexAmp.a_Index_From) < waveMinValue Then
+                        waveMinValue = srcSamples(crossings_p(ii).a_IndexAmp.a_Index_From)
                     End If
                 Else
                     ' Dividing by Short.MinValue makes the ratio positive; for example, -16384
                     ' gives 0.5.
-                    Min = waveMaxValue / Short.MinValue
+                    Min = waveMinValue / Short.MinValue
                     crossings_p(ii).b_AbsoluteMax = Min
                     crossings_p(ii).a_IndexAmp.c_Amp_Max = 0
-                    crossings_p(ii).a_IndexAmp.d_Amp_Min = waveMaxValue
+                    crossings_p(ii).a_IndexAmp.d_Amp_Min = waveMinValue
                     Exit For
                 End If
             Next

@@ -14,64 +14,64 @@ Partial Module modWaveEffects7
     Optional ByVal dblStrength As Double = 0.5, _
     Optional ByVal uChannels As udtLxR = udtLxR.b_BothSides) As Short()
 
-        Dim vL As Double
-        Dim hA As Double
+        Dim dblAmplitude As Double
+        Dim dblPhase As Double
         On Error GoTo L1
-        Dim X As Short()
-        ReDim X(UBound(srcSamples))
-        Buffer.BlockCopy(srcSamples, 0, X, 0, Buffer.ByteLength(srcSamples))
-        Dim dblBoost As Double = 3 / 9 '0.3333333
-        Dim dblBguard As Double = 1 - dblBoost
-        Dim l As Double = 2 * Math.PI
+        Dim dstSamples As Short()
+        ReDim dstSamples(UBound(srcSamples))
+        Buffer.BlockCopy(srcSamples, 0, dstSamples, 0, Buffer.ByteLength(srcSamples))
+        Dim dblLevelMin As Double = 3 / 9 '0.3333333
+        Dim dblLevelMax As Double = 1 - dblLevelMin
+        Dim dblTwoPi As Double = 2 * Math.PI
         If dblStrength > 0 Then
             If dblStrength <= 1 Then
                 Dim dblMul As Double = 1 - dblStrength
                 Select Case uChannels
                     Case udtLxR.a_LeftOnly
-                        Dim uL() As udtCrossingXY = fnCrossingsPeakwise(X, udtChannelSelect.a_Only_Channel_Left)
+                        Dim uCrossings() As udtCrossingXY = fnCrossingsPeakwise(dstSamples, udtChannelSelect.a_Only_Channel_Left)
                         ' A result with a single entry is skipped along with an empty one.
-                        If UBound(uL) > 0 Then
+                        If UBound(uCrossings) > 0 Then
                             Dim i As Integer
-                            Dim VB As Double
-                            Dim VE As Integer
-                            Dim dbl_hA_Step As Double
-                            For i = 0 To UBound(uL)
-                                VB = uL(i).b_AbsoluteMax
+                            Dim dblLevel As Double
+                            Dim intSpan As Integer
+                            Dim dblPhaseStep As Double
+                            For i = 0 To UBound(uCrossings)
+                                dblLevel = uCrossings(i).b_AbsoluteMax
                                 ' Only segments whose b_AbsoluteMax lies strictly between 1/3 and
                                 ' 2/3 are reshaped. Quieter and louder segments keep their source
                                 ' samples.
-                                If VB > dblBoost Then
-                                    If VB < dblBguard Then '7/8 7/9
-                                        VE = uL(i).a_IndexAmp.b_Index_To - (uL(i).a_IndexAmp.a_Index_From) + 1
-                                        If VE > 1 Then
-                                            dbl_hA_Step = 1 / VE
+                                If dblLevel > dblLevelMin Then
+                                    If dblLevel < dblLevelMax Then '7/8 7/9
+                                        intSpan = uCrossings(i).a_IndexAmp.b_Index_To - (uCrossings(i).a_IndexAmp.a_Index_From) + 1
+                                        If intSpan > 1 Then
+                                            dblPhaseStep = 1 / intSpan
                                             ' A positive segment starts the arc at phase 0, so the
                                             ' sine rises and falls above zero. A negative segment
                                             ' starts at 1/2, which is pi, so the arc stays below
-                                            ' zero. The amplitude is VB of full scale trimmed by
-                                            ' 31/32; VB = 0.5 gives 32767 * 0.5 * 31 / 32, about
-                                            ' 15872.
-                                            If uL(i).a_IndexAmp.c_Amp_Max > 0 Then
-                                                hA = 0
-                                                vL = 32767 * (VB * 31 / 32)
-                                            ElseIf uL(i).a_IndexAmp.d_Amp_Min < 0 Then
-                                                hA = 1 / 2
-                                                vL = 32768 * (VB * 31 / 32)
+                                            ' zero. The amplitude is dblLevel of full scale trimmed
+                                            ' by 31/32; dblLevel = 0.5 gives 32767 * 0.5 * 31 / 32,
+                                            ' about 15872.
+                                            If uCrossings(i).a_IndexAmp.c_Amp_Max > 0 Then
+                                                dblPhase = 0
+                                                dblAmplitude = 32767 * (dblLevel * 31 / 32)
+                                            ElseIf uCrossings(i).a_IndexAmp.d_Amp_Min < 0 Then
+                                                dblPhase = 1 / 2
+                                                dblAmplitude = 32768 * (dblLevel * 31 / 32)
                                             End If
                                             Dim j As Integer
                                             ' Stepping by 2 keeps j on the channel of
-                                            ' a_Index_From, because samples interleave L,R. hA
-                                            ' grows by 1/VE per visited sample, so about VE/2
-                                            ' steps sweep half a sine cycle. Example: indices
-                                            ' 100..110 give VE = 11 and six steps with hA = 0,
-                                            ' 1/11 ... 5/11.
-                                            For j = uL(i).a_IndexAmp.a_Index_From To uL(i).a_IndexAmp.b_Index_To Step 2
-                                                X(j) = vL * Math.Sin(l * hA)
+                                            ' a_Index_From, because samples interleave L,R.
+                                            ' dblPhase grows by 1/intSpan per visited sample, so
+                                            ' about intSpan/2 steps sweep half a sine cycle.
+                                            ' Example: indices 100..110 give intSpan = 11 and six
+                                            ' steps with dblPhase = 0, 1/11 ... 5/11.
+                                            For j = uCrossings(i).a_IndexAmp.a_Index_From To uCrossings(i).a_IndexAmp.b_Index_To Step 2
+                                                dstSamples(j) = dblAmplitude * Math.Sin(dblTwoPi * dblPhase)
                                                 ' The arc is blended with the source sample by
                                                 ' dblStrength; assigning to a Short rounds the
                                                 ' value.
-                                                X(j) = X(j) * dblStrength + srcSamples(j) * dblMul
-                                                hA += dbl_hA_Step
+                                                dstSamples(j) = dstSamples(j) * dblStrength + srcSamples(j) * dblMul
+                                                dblPhase += dblPhaseStep
                                             Next
                                         End If
                                     End If
@@ -79,63 +79,64 @@ Partial Module modWaveEffects7
                             Next
                         End If
                     Case udtLxR.b_BothSides
-                        Dim uL() As udtCrossingXY = fnCrossingsPeakwise(X, udtChannelSelect.a_Only_Channel_Left)
-                        If UBound(uL) > 0 Then
+                        Dim uCrossings() As udtCrossingXY = fnCrossingsPeakwise(dstSamples, udtChannelSelect.a_Only_Channel_Left)
+                        If UBound(uCrossings) > 0 Then
                             Dim i As Integer
-                            Dim VB As Double
-                            Dim VE As Integer
-                            Dim dbl_hA_Step As Double
-                            For i = 0 To UBound(uL)
-                                VB = uL(i).b_AbsoluteMax
-                                If VB > dblBoost Then
-                                    If VB < dblBguard Then '7/8 7/9
-                                        VE = uL(i).a_IndexAmp.b_Index_To - (uL(i).a_IndexAmp.a_Index_From) + 1
-                                        If VE > 1 Then
-                                            dbl_hA_Step = 1 / VE
-                                            If uL(i).a_IndexAmp.c_Amp_Max > 0 Then
-                                                hA = 0
-                                                vL = 32767 * (VB * 31 / 32)
-                                            ElseIf uL(i).a_IndexAmp.d_Amp_Min < 0 Then
-                                                hA = 1 / 2
-                                                vL = 32768 * (VB * 31 / 32)
+                            Dim dblLevel As Double
+                            Dim intSpan As Integer
+                            Dim dblPhaseStep As Double
+                            For i = 0 To UBound(uCrossings)
+                                dblLevel = uCrossings(i).b_AbsoluteMax
+                                If dblLevel > dblLevelMin Then
+                                    If dblLevel < dblLevelMax Then '7/8 7/9
+                                        intSpan = uCrossings(i).a_IndexAmp.b_Index_To - (uCrossings(i).a_IndexAmp.a_Index_From) + 1
+                                        If intSpan > 1 Then
+                                            dblPhaseStep = 1 / intSpan
+                                            If uCrossings(i).a_IndexAmp.c_Amp_Max > 0 Then
+                                                dblPhase = 0
+                                                dblAmplitude = 32767 * (dblLevel * 31 / 32)
+                                            ElseIf uCrossings(i).a_IndexAmp.d_Amp_Min < 0 Then
+                                                dblPhase = 1 / 2
+                                                dblAmplitude = 32768 * (dblLevel * 31 / 32)
                                             End If
                                             Dim j As Integer
-                                            For j = uL(i).a_IndexAmp.a_Index_From To uL(i).a_IndexAmp.b_Index_To Step 2
-                                                X(j) = vL * Math.Sin(l * hA)
-                                                X(j) = X(j) * dblStrength + srcSamples(j) * dblMul
-                                                hA += dbl_hA_Step
+                                            For j = uCrossings(i).a_IndexAmp.a_Index_From To uCrossings(i).a_IndexAmp.b_Index_To Step 2
+                                                dstSamples(j) = dblAmplitude * Math.Sin(dblTwoPi * dblPhase)
+                                                dstSamples(j) = dstSamples(j) * dblStrength + srcSamples(j) * dblMul
+                                                dblPhase += dblPhaseStep
                                             Next
                                         End If
                                     End If
                                 End If
                             Next
                         End If
-                        ' The right-channel scan runs on X after the left pass has rewritten it.
-                        uL = fnCrossingsPeakwise(X, udtChannelSelect.b_Only_Channel_Right)
-                        If UBound(uL) > 0 Then
+                        ' The right-channel scan runs on dstSamples after the left pass has
+                        ' rewritten it.
+                        uCrossings = fnCrossingsPeakwise(dstSamples, udtChannelSelect.b_Only_Channel_Right)
+                        If UBound(uCrossings) > 0 Then
                             Dim i As Integer
-                            Dim VB As Double
-                            Dim VE As Integer
-                            Dim dbl_hA_Step As Double
-                            For i = 0 To UBound(uL)
-                                VB = uL(i).b_AbsoluteMax
-                                If VB > dblBoost Then
-                                    If VB < dblBguard Then '7/8 7/9
-                                        VE = uL(i).a_IndexAmp.b_Index_To - (uL(i).a_IndexAmp.a_Index_From) + 1
-                                        If VE > 1 Then
-                                            dbl_hA_Step = 1 / VE
-                                            If uL(i).a_IndexAmp.c_Amp_Max > 0 Then
-                                                hA = 0
-                                                vL = 32767 * (VB * 31 / 32)
-                                            ElseIf uL(i).a_IndexAmp.d_Amp_Min < 0 Then
-                                                hA = 1 / 2
-                                                vL = 32768 * (VB * 31 / 32)
+                            Dim dblLevel As Double
+                            Dim intSpan As Integer
+                            Dim dblPhaseStep As Double
+                            For i = 0 To UBound(uCrossings)
+                                dblLevel = uCrossings(i).b_AbsoluteMax
+                                If dblLevel > dblLevelMin Then
+                                    If dblLevel < dblLevelMax Then '7/8 7/9
+                                        intSpan = uCrossings(i).a_IndexAmp.b_Index_To - (uCrossings(i).a_IndexAmp.a_Index_From) + 1
+                                        If intSpan > 1 Then
+                                            dblPhaseStep = 1 / intSpan
+                                            If uCrossings(i).a_IndexAmp.c_Amp_Max > 0 Then
+                                                dblPhase = 0
+                                                dblAmplitude = 32767 * (dblLevel * 31 / 32)
+                                            ElseIf uCrossings(i).a_IndexAmp.d_Amp_Min < 0 Then
+                                                dblPhase = 1 / 2
+                                                dblAmplitude = 32768 * (dblLevel * 31 / 32)
                                             End If
                                             Dim j As Integer
-                                            For j = uL(i).a_IndexAmp.a_Index_From To uL(i).a_IndexAmp.b_Index_To Step 2
-                                                X(j) = vL * Math.Sin(l * hA)
-                                                X(j) = X(j) * dblStrength + srcSamples(j) * dblMul
-                                                hA += dbl_hA_Step
+                                            For j = uCrossings(i).a_IndexAmp.a_Index_From To uCrossings(i).a_IndexAmp.b_Index_To Step 2
+                                                dstSamples(j) = dblAmplitude * Math.Sin(dblTwoPi * dblPhase)
+                                                dstSamples(j) = dstSamples(j) * dblStrength + srcSamples(j) * dblMul
+                                                dblPhase += dblPhaseStep
                                             Next
                                         End If
                                     End If
@@ -144,31 +145,31 @@ Partial Module modWaveEffects7
                         End If
 
                     Case udtLxR.c_RightOnly
-                        Dim uL() As udtCrossingXY = fnCrossingsPeakwise(X, udtChannelSelect.b_Only_Channel_Right)
-                        If UBound(uL) > 0 Then
+                        Dim uCrossings() As udtCrossingXY = fnCrossingsPeakwise(dstSamples, udtChannelSelect.b_Only_Channel_Right)
+                        If UBound(uCrossings) > 0 Then
                             Dim i As Integer
-                            Dim VB As Double
-                            Dim VE As Integer
-                            Dim dbl_hA_Step As Double
-                            For i = 0 To UBound(uL)
-                                VB = uL(i).b_AbsoluteMax
-                                If VB > dblBoost Then
-                                    If VB < dblBguard Then '7/8 7/9
-                                        VE = uL(i).a_IndexAmp.b_Index_To - (uL(i).a_IndexAmp.a_Index_From) + 1
-                                        If VE > 1 Then
-                                            dbl_hA_Step = 1 / VE
-                                            If uL(i).a_IndexAmp.c_Amp_Max > 0 Then
-                                                hA = 0
-                                                vL = 32767 * (VB * 31 / 32)
-                                            ElseIf uL(i).a_IndexAmp.d_Amp_Min < 0 Then
-                                                hA = 1 / 2
-                                                vL = 32768 * (VB * 31 / 32)
+                            Dim dblLevel As Double
+                            Dim intSpan As Integer
+                            Dim dblPhaseStep As Double
+                            For i = 0 To UBound(uCrossings)
+                                dblLevel = uCrossings(i).b_AbsoluteMax
+                                If dblLevel > dblLevelMin Then
+                                    If dblLevel < dblLevelMax Then '7/8 7/9
+                                        intSpan = uCrossings(i).a_IndexAmp.b_Index_To - (uCrossings(i).a_IndexAmp.a_Index_From) + 1
+                                        If intSpan > 1 Then
+                                            dblPhaseStep = 1 / intSpan
+                                            If uCrossings(i).a_IndexAmp.c_Amp_Max > 0 Then
+                                                dblPhase = 0
+                                                dblAmplitude = 32767 * (dblLevel * 31 / 32)
+                                            ElseIf uCrossings(i).a_IndexAmp.d_Amp_Min < 0 Then
+                                                dblPhase = 1 / 2
+                                                dblAmplitude = 32768 * (dblLevel * 31 / 32)
                                             End If
                                             Dim j As Integer
-                                            For j = uL(i).a_IndexAmp.a_Index_From To uL(i).a_IndexAmp.b_Index_To Step 2
-                                                X(j) = vL * Math.Sin(l * hA)
-                                                X(j) = X(j) * dblStrength + srcSamples(j) * dblMul
-                                                hA += dbl_hA_Step
+                                            For j = uCrossings(i).a_IndexAmp.a_Index_From To uCrossings(i).a_IndexAmp.b_Index_To Step 2
+                                                dstSamples(j) = dblAmplitude * Math.Sin(dblTwoPi * dblPhase)
+                                                dstSamples(j) = dstSamples(j) * dblStrength + srcSamples(j) * dblMul
+                                                dblPhase += dblPhaseStep
                                             Next
                                         End If
                                     End If
@@ -181,7 +182,7 @@ Partial Module modWaveEffects7
                 End Select
             End If
         End If
-        Return X
+        Return dstSamples
 L1:
         ' A source with fewer than two samples yields {0} instead of a copy.
         On Error Resume Next
@@ -217,16 +218,16 @@ L1:
         End If
         Dim packSize As Integer = 2
         Dim i As Integer = 0 'if i look at just to the left 0, it equals both channels to my left., 2= allows me to look in between channels
-        Dim dblToLeft As Double = 0
-        Dim dblToRight As Double = 0
+        Dim dblDryWeight As Double = 0
+        Dim dblWetWeight As Double = 0
         Dim ihl As Short = 0
         Dim ihr As Short = 0
         If dblStrength > 0.5 Then
             ' The wet weight is the square root of the distance from 0.5. Strength 0.75 gives
             ' 0.707 wet and 0.293 dry; the two weights always sum to 1.
-            dblToRight = (dblStrength - 0.5) / 0.5
-            dblToRight = Math.Sqrt(dblToRight)
-            dblToLeft = 1 - dblToRight
+            dblWetWeight = (dblStrength - 0.5) / 0.5
+            dblWetWeight = Math.Sqrt(dblWetWeight)
+            dblDryWeight = 1 - dblWetWeight
             Dim ihl1 As Short = 0
             Dim ihl2 As Short = 0
             ' The geometric mean of both BPMs is clamped to 30..480, then folded by octaves into
@@ -245,24 +246,23 @@ L1:
             Do While dblAverageBPMs > 240
                 dblAverageBPMs = dblAverageBPMs / 2
             Loop
-            Dim dblBeatDuration As Double = dblAverageBPMs / 60 '1 beat period
+            Dim dblBeatsPerSec As Double = dblAverageBPMs / 60
             If intSampleRate < 1 Then
                 intSampleRate = 1
             End If
-            ' dblBeatDuration holds beats per second. At 44100 Hz and 120 BPM this gives 22050
-            ' frames, which is 44100 interleaved elements.
-            Dim intBeatDuration As Integer = CInt(Math.Round(intSampleRate / dblBeatDuration, 0)) * packSize '1 Beat in samples
+            ' At 44100 Hz and 120 BPM this gives 22050 frames, which is 44100 interleaved elements.
+            Dim intBeatDuration As Integer = CInt(Math.Round(intSampleRate / dblBeatsPerSec, 0)) * packSize '1 Beat in samples
             'a beat of delay
-            Dim intHalfBeat As Integer = intBeatDuration * packSize \ packSize
+            Dim intLag As Integer = intBeatDuration * packSize \ packSize
 
-            If intHalfBeat < UBound(srcSamples) Then
-                For i = intHalfBeat To UBound(fnStereoWidthDelay) - 1 Step 2
+            If intLag < UBound(srcSamples) Then
+                For i = intLag To UBound(fnStereoWidthDelay) - 1 Step 2
                     ' ihl reads the right sample of the lagged frame and ihr the left sample of
                     ' the frame after it, each halved. Their quarter-sum is added to the left
                     ' channel and subtracted from the right, a third at a time, on top of 2/3 of
                     ' the current samples.
-                    ihl = (srcSamples(i - intHalfBeat + 1) / 2) 'get the average
-                    ihr = (srcSamples(i + 1 - intHalfBeat + 1) / 2) 'get the average
+                    ihl = (srcSamples(i - intLag + 1) / 2) 'get the average
+                    ihr = (srcSamples(i + 1 - intLag + 1) / 2) 'get the average
                     ihl1 = (ihl \ 2) + (ihr \ 2)
                     ihl2 = -ihl1
                     ihl = 2 * (srcSamples(i) \ 3)
@@ -276,9 +276,9 @@ L1:
             Dim dblBeatFrequency As Double = dblAverageBPMs / 60
             ' 6.28318 approximates 2*pi. The components at f, f/1.49 and f*1.49 are weighted
             ' 2:1:1, and dividing by 4 keeps the sum within -1..1.
-            Dim dblBeatFrequencyDerivative1 As Double = 6.28318 * dblBeatFrequency
-            Dim dblBeatFrequencyDerivative2 As Double = (dblBeatFrequencyDerivative1 / 1.49)
-            Dim dblBeatFrequencyDerivative3 As Double = (dblBeatFrequencyDerivative1 * 1.49)
+            Dim dblAngularFreq1 As Double = 6.28318 * dblBeatFrequency
+            Dim dblAngularFreq2 As Double = (dblAngularFreq1 / 1.49)
+            Dim dblAngularFreq3 As Double = (dblAngularFreq1 * 1.49)
             Dim dblMusicWave As Double = 0
             Dim dblWeightPrimary As Double = 0
             Dim dblWeightSecondary As Double = 0
@@ -290,7 +290,7 @@ L1:
             ' This scans one second of modulation time (rate * 2 steps of 1 / (rate * 2)) to find
             ' the extremes used for normalising below.
             For i = 0 To (intSampleRate * packSize) - 1
-                dblMusicWave = (2 * Math.Cos(dblBeatFrequencyDerivative1 * dblCurrentTime) + Math.Cos(dblBeatFrequencyDerivative2 * dblCurrentTime) + Math.Cos(dblBeatFrequencyDerivative3 * dblCurrentTime)) / 4
+                dblMusicWave = (2 * Math.Cos(dblAngularFreq1 * dblCurrentTime) + Math.Cos(dblAngularFreq2 * dblCurrentTime) + Math.Cos(dblAngularFreq3 * dblCurrentTime)) / 4
                 dblCurrentTime = dblCurrentTime + dblTimeDelta
                 If dblMusicWave > dblMusicWaveMaximum Then
                     dblMusicWaveMaximum = dblMusicWave
@@ -310,7 +310,7 @@ L1:
                 dstDelay(i) = ihl + ihe 'set first pass
                 dstDelay(i + 1) = ihr + ihn
 
-                dblMusicWave = (2 * Math.Cos(dblBeatFrequencyDerivative1 * dblCurrentTime) + Math.Cos(dblBeatFrequencyDerivative2 * dblCurrentTime) + Math.Cos(dblBeatFrequencyDerivative3 * dblCurrentTime)) / 4
+                dblMusicWave = (2 * Math.Cos(dblAngularFreq1 * dblCurrentTime) + Math.Cos(dblAngularFreq2 * dblCurrentTime) + Math.Cos(dblAngularFreq3 * dblCurrentTime)) / 4
                 ' At t = 0 the wave equals 1 and the scanned minimum is at most 0, so the divisor
                 ' is never below 1. Times past the scanned second can land slightly outside 0..1.
                 ' The 0.0618034 scale makes dblWeightPrimary range 0.938..1 and dblWeightSecondary
@@ -331,22 +331,22 @@ L1:
 
                 dstDelay(i) = ihl + ihe 'set first pass
                 dstDelay(i + 1) = ihr + ihn
-                dstDelay(i) = dblToLeft * srcSamples(i) + dblToRight * dstDelay(i)
-                dstDelay(i + 1) = dblToLeft * srcSamples(i + 1) + dblToRight * dstDelay(i + 1)
+                dstDelay(i) = dblDryWeight * srcSamples(i) + dblWetWeight * dstDelay(i)
+                dstDelay(i + 1) = dblDryWeight * srcSamples(i + 1) + dblWetWeight * dstDelay(i + 1)
             Next
         Else 'fill in the blanks on the area.
             ' Strength 0 gives full wet. The wet signal is L\3 + R\3, which is 2/3 of the channel
             ' average: L = R = 3000 yields 2000 on both sides.
-            dblToRight = 1 - (dblStrength / 0.5)
-            dblToRight = Math.Sqrt(dblToRight)
-            dblToLeft = 1 - dblToRight
+            dblWetWeight = 1 - (dblStrength / 0.5)
+            dblWetWeight = Math.Sqrt(dblWetWeight)
+            dblDryWeight = 1 - dblWetWeight
             For i = 0 To UBound(fnStereoWidthDelay) - 1 Step 2
                 ihl = srcSamples(i) \ 3
                 ihr = srcSamples(i + 1) \ 3
                 dstDelay(i) = ihl + ihr
                 dstDelay(i + 1) = dstDelay(i)
-                dstDelay(i) = dblToLeft * srcSamples(i) + dblToRight * dstDelay(i)
-                dstDelay(i + 1) = dblToLeft * srcSamples(i + 1) + dblToRight * dstDelay(i + 1)
+                dstDelay(i) = dblDryWeight * srcSamples(i) + dblWetWeight * dstDelay(i)
+                dstDelay(i + 1) = dblDryWeight * srcSamples(i + 1) + dblWetWeight * dstDelay(i + 1)
             Next
         End If
         If bMatchRms Then
@@ -414,11 +414,11 @@ L0:
 
             'We preserve an inverted copy of the current settings so that the we can take advantage 
             'of the manipulation of the decibel settings.
-            Dim z() As Short
-            ' z holds the dry signal after the silent-channel fill; every later blend and the
+            Dim bDry() As Short
+            ' bDry holds the dry signal after the silent-channel fill; every later blend and the
             ' target RMS read from it.
-            ReDim z(UBound(bS))
-            Buffer.BlockCopy(bS, 0, z, 0, Buffer.ByteLength(bS))
+            ReDim bDry(UBound(bS))
+            Buffer.BlockCopy(bS, 0, bDry, 0, Buffer.ByteLength(bS))
 
 
             Dim dblStrFactor As Double
@@ -435,8 +435,8 @@ L0:
 
             'calculate and match RMS between two channels by manipulating channels.
 
-            Dim dblRightRmsPre As Double
-            Dim dblRightRmsPost As Double
+            Dim dblRmsPre As Double
+            Dim dblRmsPost As Double
             Dim dblMul As Double
             Dim dblStrength As Double
             Dim L As Integer
@@ -445,7 +445,7 @@ L0:
 
             If dblWidth < 0.5 Then
                 'get the left side.  we decrease the voice cancellation accentuation and increase the stereo similarities
-                dblRightRmsPre = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
+                dblRmsPre = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
 
                 ' Width 0.25 mixes half mono with half dry. Example: L = 1000, R = -1000 has mono
                 ' 0 and becomes 500 and -500.
@@ -455,30 +455,30 @@ L0:
                 For L = 0 To UBound(bS) - 1 Step 2
                     'get the mono first of this
                     ihl = bS(L) \ 2 + bS(L + 1) \ 2 'the mono
-                    bS(L) = CShort(ihl * dblStrFactor + z(L) * dblStrength)
-                    bS(L + 1) = CShort(ihl * dblStrFactor + z(L + 1) * dblStrength) 'assign to the cancellation and delay source equation
+                    bS(L) = CShort(ihl * dblStrFactor + bDry(L) * dblStrength)
+                    bS(L + 1) = CShort(ihl * dblStrFactor + bDry(L + 1) * dblStrength) 'assign to the cancellation and delay source equation
                 Next
-                dblRightRmsPost = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
+                dblRmsPost = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
                 'match rms
-                If dblRightRmsPost > 0 Then 'prevent division by 0.
-                    dblMul = dblRightRmsPre / dblRightRmsPost
+                If dblRmsPost > 0 Then 'prevent division by 0.
+                    dblMul = dblRmsPre / dblRmsPost
                     If dblMul <> 1 Then
                         'if there's no change to the levels, then there's no need to reassign.
-                        Dim dbl() As Short
-                        ReDim dbl(0)
+                        Dim bMatched() As Short
+                        ReDim bMatched(0)
                         Dim uF As udtFactor
                         uF.a_Channels = udtLxR.b_BothSides
                         uF.c_Factor.a_Percent = dblMul
-                        dbl = fnProcessDynamics(bS, uF, intSampleRate)
+                        bMatched = fnProcessDynamics(bS, uF, intSampleRate)
                         For L = 0 To UBound(bS) - 1 Step 2
-                            bS(L) = dbl(L)
-                            bS(L + 1) = dbl(L + 1)
+                            bS(L) = bMatched(L)
+                            bS(L + 1) = bMatched(L + 1)
                         Next
                     End If
                 End If
             Else
-                ' bS still equals z at this point, so both branches measure the dry level.
-                dblRightRmsPre = fnRmsScan(z, udtLxR.b_BothSides, False, 0).a_Percent
+                ' bS still equals bDry at this point, so both branches measure the dry level.
+                dblRmsPre = fnRmsScan(bDry, udtLxR.b_BothSides, False, 0).a_Percent
                 'Right
                 dblStrFactor = (dblWidth - 0.5) / 0.5
                 dblStrength = 1 - dblStrFactor
@@ -488,51 +488,51 @@ L0:
                     ' This builds a side signal in opposite polarity on each channel, which
                     ' removes content common to both. Example: L = 1000, R = 400 gives 300 and
                     ' -300.
-                    bS(L) = z(L) \ 2 - z(L + 1) \ 2
-                    bS(L + 1) = z(L + 1) \ 2 - z(L) \ 2
+                    bS(L) = bDry(L) \ 2 - bDry(L + 1) \ 2
+                    bS(L + 1) = bDry(L + 1) \ 2 - bDry(L) \ 2
                 Next
-                dblRightRmsPost = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
+                dblRmsPost = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
 
-                If dblRightRmsPost > 0 Then
-                    dblMul = dblRightRmsPre / dblRightRmsPost
+                If dblRmsPost > 0 Then
+                    dblMul = dblRmsPre / dblRmsPost
                     ' Whichever part is louder is attenuated toward the other: the side half is
                     ' scaled by dblMul below 1, or the dry half is divided by dblMul above 1.
                     ' Nothing is boosted, so the sum of two halves stays in Short range.
                     If dblMul = 1 Then
                         For L = 0 To UBound(bS)
-                            bS(L) = bS(L) \ 2 + z(L) \ 2
+                            bS(L) = bS(L) \ 2 + bDry(L) \ 2
                         Next
                     ElseIf dblMul < 1 Then
                         For L = 0 To UBound(bS)
-                            bS(L) = (bS(L) \ 2) * dblMul + z(L) \ 2
+                            bS(L) = (bS(L) \ 2) * dblMul + bDry(L) \ 2
                         Next
                     Else
                         For L = 0 To UBound(bS)
-                            bS(L) = bS(L) \ 2 + (z(L) \ 2) / dblMul
+                            bS(L) = bS(L) \ 2 + (bDry(L) \ 2) / dblMul
                         Next
                     End If
                 End If
 
                 For L = 0 To UBound(bS)
-                    bS(L) = bS(L) * dblStrFactor + z(L) * dblStrength
+                    bS(L) = bS(L) * dblStrFactor + bDry(L) * dblStrength
                 Next
 
 
                 'match RMS
-                dblRightRmsPost = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
+                dblRmsPost = fnRmsScan(bS, udtLxR.b_BothSides, False, 0).a_Percent
 
-                If dblRightRmsPost > 0 Then 'prevent division by 0.
-                    dblMul = dblRightRmsPre / dblRightRmsPost
+                If dblRmsPost > 0 Then 'prevent division by 0.
+                    dblMul = dblRmsPre / dblRmsPost
                     If dblMul <> 1 Then
                         'if there's no change to the levels, then there's no need to reassign.
-                        Dim dbl() As Short
-                        ReDim dbl(0)
+                        Dim bMatched() As Short
+                        ReDim bMatched(0)
                         Dim uF As udtFactor
                         uF.a_Channels = udtLxR.b_BothSides
                         uF.c_Factor.a_Percent = dblMul
-                        dbl = fnProcessDynamics(bS, uF, intSampleRate)
+                        bMatched = fnProcessDynamics(bS, uF, intSampleRate)
                         For L = 0 To UBound(bS)
-                            bS(L) = dbl(L)
+                            bS(L) = bMatched(L)
                         Next
                     End If
                 End If
@@ -589,16 +589,16 @@ L0:
         ReDim bS(UBound(bMono))
         Dim packSize As Integer = 2
         Dim i As Integer = 0 'if i look at just to the left 0, it equals both channels to my left., 2= allows me to look in between channels
-        Dim dblToLeft As Double = 0
-        Dim dblToRight As Double = 0
+        Dim dblDryWeight As Double = 0
+        Dim dblWetWeight As Double = 0
         Dim ihl As Short = 0
         Dim ihr As Short = 0
         Dim ihl1 As Short = 0
         Dim ihl2 As Short = 0
         If dblStrength > 0.5 Then
-            dblToRight = (dblStrength - 0.5) / 0.5
-            dblToRight = Math.Sqrt(dblToRight)
-            dblToLeft = 1 - dblToRight
+            dblWetWeight = (dblStrength - 0.5) / 0.5
+            dblWetWeight = Math.Sqrt(dblWetWeight)
+            dblDryWeight = 1 - dblWetWeight
 
             ' Each pass sets a sample to about 3/4 of itself minus 1/4 of the other channel. L = R
             ' = 1200 gives 600 after one pass and 300 after two. L = 1200, R = -1200 stays 1200,
@@ -643,14 +643,14 @@ L0:
                 ' round(0.044) = 0, then 22050 \ 4 = 5512. Doubling makes 11024, an even offset,
                 ' so the lag moves by whole L/R pairs.
                 Dim dblHeartBeats As Double = Math.Round(11 / 500 / dblSecPerBeat, 0)
-                Dim intHalfBeat As Integer = Math.Round(intSampleRate * (dblHeartBeats * dblSecPerBeat), 0) '1 quarter beat
-                intHalfBeat = intHalfBeat + (dblSamplesPerBeat \ 4)
-                intHalfBeat *= 2
+                Dim intLag As Integer = Math.Round(intSampleRate * (dblHeartBeats * dblSecPerBeat), 0) '1 quarter beat
+                intLag = intLag + (dblSamplesPerBeat \ 4)
+                intLag *= 2
                 Dim ihLagL As Short = 0
                 Dim ihLagR As Short = 0
-                If UBound(bS) > intHalfBeat Then
+                If UBound(bS) > intLag Then
                     'one full 2/4  4/4 4/8 4/16 beat channels are being forced to the side to make stereo.
-                    For i = 0 To intHalfBeat - 1 Step 2
+                    For i = 0 To intLag - 1 Step 2
                         ihl = (bMono(i) \ 2) 'get the average
                         ihr = (bMono(i + 1) \ 2) 'get the average
                         ihLagL = bMono(0) \ 2
@@ -660,11 +660,11 @@ L0:
                     Next
                     ' Each output is half the current sample plus half the sample one lag earlier,
                     ' with the lagged right sample inverted.
-                    For i = intHalfBeat To UBound(bS) - 1 Step 2
+                    For i = intLag To UBound(bS) - 1 Step 2
                         ihl = (bMono(i) \ 2) 'get the average
                         ihr = (bMono(i + 1) \ 2) 'get the average
-                        ihLagL = bMono(i - intHalfBeat) \ 2
-                        ihLagR = -(bMono(i + 1 - intHalfBeat) \ 2)
+                        ihLagL = bMono(i - intLag) \ 2
+                        ihLagR = -(bMono(i + 1 - intLag) \ 2)
                         bS(i) = ihl + ihLagL
                         bS(i + 1) = ihr + ihLagR
                     Next
@@ -683,10 +683,10 @@ L0:
                     'get back inside the boundary to prevent clipping
                     For i = 1 To UBound(bS) Step 2
                         dblTchange = -CDbl(bS(i))
-                        If dblTchange > 32767 Then
-                            dblTchange = 32767
-                        ElseIf dblTchange < -32768 Then
-                            dblTchange = -32768
+                        If dblTchange > smpUpperBound16 Then
+                            dblTchange = smpUpperBound16
+                        ElseIf dblTchange < smpLowerBound16 Then
+                            dblTchange = smpLowerBound16
                         End If
                         bS(i) = dblTchange
                     Next
@@ -694,9 +694,9 @@ L0:
 
             End If
         Else 'fill in the blanks on the area.
-            dblToRight = 1 - (dblStrength / 0.5)
-            dblToRight = Math.Sqrt(dblToRight)
-            dblToLeft = 1 - dblToRight
+            dblWetWeight = 1 - (dblStrength / 0.5)
+            dblWetWeight = Math.Sqrt(dblWetWeight)
+            dblDryWeight = 1 - dblWetWeight
 
             If Not fnIsReadyTableHalf() Or Not fnIsReadyTableThird() Then
                 For i = 0 To UBound(bS) - 1 Step 2
@@ -719,11 +719,11 @@ L0:
         End If
         ' With the weights summing to 0.999, the rounded blend stays within about 32735 in
         ' magnitude and cannot overflow a Short.
-        dblToLeft *= 0.999
-        dblToRight *= 0.999
+        dblDryWeight *= 0.999
+        dblWetWeight *= 0.999
         For i = 0 To UBound(bS) - 1 Step 2
-            bS(i) = Math.Round(dblToLeft * bMono(i) + dblToRight * bS(i), 0)
-            bS(i + 1) = Math.Round(dblToLeft * bMono(i + 1) + dblToRight * bS(i + 1), 0)
+            bS(i) = Math.Round(dblDryWeight * bMono(i) + dblWetWeight * bS(i), 0)
+            bS(i + 1) = Math.Round(dblDryWeight * bMono(i + 1) + dblWetWeight * bS(i + 1), 0)
 
         Next
 
