@@ -175,32 +175,32 @@ Err_Clean:
         If (UBound(SourceData) >= 1) And (ItemsInArray >= 1) Then
             Dim MaxMin As dataHiLo : MaxMin.a_yValueHi = 0.0R : MaxMin.c_yValueLo = 0.0R
             If RetainYmaxMin = True Then : MaxMin = fnNum_MaxMinGet(SourceData) : End If
-            Dim TempArray1(0) As Double
-            Dim TempArray2(0) As Double
-            Dim TempArray3(0) As Double
+            Dim Expanded(0) As Double
+            Dim ExpandedCopy(0) As Double
+            Dim Shrunk(0) As Double
             ' Shrinking runs directly only when the target is under a third of the source length
             ' minus one, so each output value is built from several source samples. Otherwise the
             ' data is interpolated up (n items become 2n - 1) until that holds. Example: 10 items
             ' to 6 gives a limit of 10 \ 3 - 1 = 2, so the data goes to 19 items (limit 5), then
             ' to 37 (limit 11), then shrinks from 37 to 6.
             If ItemsInArray < (UBound(SourceData) + 1) \ 3 - 1 Then
-                TempArray3 = fnNum_ArrayShrink(SourceData, ItemsInArray, UseHiLoPoints, False)
+                Shrunk = fnNum_ArrayShrink(SourceData, ItemsInArray, UseHiLoPoints, False)
             Else
-                TempArray1 = fnNum_Interpolate(SourceData, False)
-                While ItemsInArray > (UBound(TempArray1) + 1) \ 3 - 1
-                    TempArray2 = fnNum_ArrayClone(TempArray1)
-                    TempArray1 = fnNum_Interpolate(TempArray2, False)
+                Expanded = fnNum_Interpolate(SourceData, False)
+                While ItemsInArray > (UBound(Expanded) + 1) \ 3 - 1
+                    ExpandedCopy = fnNum_ArrayClone(Expanded)
+                    Expanded = fnNum_Interpolate(ExpandedCopy, False)
                 End While
-                TempArray3 = fnNum_ArrayShrink(TempArray1, ItemsInArray, UseHiLoPoints, False)
+                Shrunk = fnNum_ArrayShrink(Expanded, ItemsInArray, UseHiLoPoints, False)
             End If
-            If ItemsInArray <> UBound(TempArray3) + 1 Then
+            If ItemsInArray <> UBound(Shrunk) + 1 Then
             End If
             ' MaxMin was read from the original source, so the result is rescaled to the source's
             ' own peaks, not the interpolated ones.
             If RetainYmaxMin = True Then
-                fnNum_ArrayResizeX = fnNum_ArrayResizeY(TempArray3, MaxMin.a_yValueHi, MaxMin.c_yValueLo) 'Preserve maximum Y data value
+                fnNum_ArrayResizeX = fnNum_ArrayResizeY(Shrunk, MaxMin.a_yValueHi, MaxMin.c_yValueLo) 'Preserve maximum Y data value
             Else
-                fnNum_ArrayResizeX = TempArray3
+                fnNum_ArrayResizeX = Shrunk
             End If
             Exit Function
         End If
@@ -421,111 +421,111 @@ Err_Clean:
             Dim y2 As Double = 0.0R
             Dim y3 As Double = 0.0R
             Dim y4 As Double = 0.0R
-            Dim TempArray1(0) As Double
+            Dim Expanded(0) As Double
             NewItemCount = UBound(SourceData) + 1I
             i = 0I
-            Dim TempArray2(0) As Double
+            Dim Padded(0) As Double
             ' Inputs of one to three items are padded to four first. One value is repeated four
             ' times, and two values are each doubled. Three values keep their ends and replace the
             ' middle value with two weighted points.
             Select Case UBound(SourceData)
                 Case 0
-                    ReDim TempArray2(3)
-                    TempArray2(0) = SourceData(0)
-                    TempArray2(1) = TempArray2(0)
-                    TempArray2(2) = TempArray2(0)
-                    TempArray2(3) = TempArray2(0)
-                    NewItemCount = UBound(TempArray2) + 1I
+                    ReDim Padded(3)
+                    Padded(0) = SourceData(0)
+                    Padded(1) = Padded(0)
+                    Padded(2) = Padded(0)
+                    Padded(3) = Padded(0)
+                    NewItemCount = UBound(Padded) + 1I
                     ' Source values go to the even indices of a 2n - 1 array, leaving the odd
                     ' indices for the new points. Four items give 7 slots, filled at 0, 2, 4 and
                     ' 6.
                     i = (NewItemCount - 1I) * 2I + 1I
-                    ReDim TempArray1(i - 1.0R)
+                    ReDim Expanded(i - 1.0R)
                     X1 = -2
-                    For X2 = 0 To UBound(TempArray2)
+                    For X2 = 0 To UBound(Padded)
                         X1 += 2
-                        TempArray1(X1) = TempArray2(X2)
+                        Expanded(X1) = Padded(X2)
                     Next X2
                 Case 1
-                    ReDim TempArray2(3)
-                    TempArray2(0) = SourceData(0)
-                    TempArray2(1) = TempArray2(0)
-                    TempArray2(2) = SourceData(1)
-                    TempArray2(3) = TempArray2(2)
-                    NewItemCount = UBound(TempArray2) + 1I
+                    ReDim Padded(3)
+                    Padded(0) = SourceData(0)
+                    Padded(1) = Padded(0)
+                    Padded(2) = SourceData(1)
+                    Padded(3) = Padded(2)
+                    NewItemCount = UBound(Padded) + 1I
                     i = (NewItemCount - 1I) * 2I + 1I
-                    ReDim TempArray1(i - 1.0R)
+                    ReDim Expanded(i - 1.0R)
                     X1 = -2
-                    For X2 = 0 To UBound(TempArray2)
+                    For X2 = 0 To UBound(Padded)
                         X1 += 2
-                        TempArray1(X1) = TempArray2(X2)
+                        Expanded(X1) = Padded(X2)
                     Next X2
                 Case 2
-                    ReDim TempArray2(3)
-                    TempArray2(0) = SourceData(0)
-                    TempArray2(1) = (SourceData(0) + 2.0R * SourceData(1)) / 3.0R
-                    TempArray2(2) = (2.0R * SourceData(1) + SourceData(2)) / 3.0R
-                    TempArray2(3) = SourceData(2)
-                    NewItemCount = UBound(TempArray2) + 1I
+                    ReDim Padded(3)
+                    Padded(0) = SourceData(0)
+                    Padded(1) = (SourceData(0) + 2.0R * SourceData(1)) / 3.0R
+                    Padded(2) = (2.0R * SourceData(1) + SourceData(2)) / 3.0R
+                    Padded(3) = SourceData(2)
+                    NewItemCount = UBound(Padded) + 1I
                     i = (NewItemCount - 1I) * 2I + 1I
-                    ReDim TempArray1(i - 1.0R)
+                    ReDim Expanded(i - 1.0R)
                     X1 = -2
-                    For X2 = 0 To UBound(TempArray2)
+                    For X2 = 0 To UBound(Padded)
                         X1 += 2
-                        TempArray1(X1) = TempArray2(X2)
+                        Expanded(X1) = Padded(X2)
                     Next X2
                 Case 3
-                    ReDim TempArray2(3)
-                    TempArray2(0) = SourceData(0)
-                    TempArray2(1) = SourceData(1)
-                    TempArray2(2) = SourceData(2)
-                    TempArray2(3) = SourceData(3)
-                    NewItemCount = UBound(TempArray2) + 1I
+                    ReDim Padded(3)
+                    Padded(0) = SourceData(0)
+                    Padded(1) = SourceData(1)
+                    Padded(2) = SourceData(2)
+                    Padded(3) = SourceData(3)
+                    NewItemCount = UBound(Padded) + 1I
                     i = (NewItemCount - 1I) * 2I + 1I
-                    ReDim TempArray1(i - 1.0R)
+                    ReDim Expanded(i - 1.0R)
                     X1 = -2
-                    For X2 = 0 To UBound(TempArray2)
+                    For X2 = 0 To UBound(Padded)
                         X1 += 2
-                        TempArray1(X1) = TempArray2(X2)
+                        Expanded(X1) = Padded(X2)
                     Next X2
                 Case Else
                     i = (NewItemCount - 1I) * 2I + 1I
-                    ReDim TempArray1(i - 1.0R)
+                    ReDim Expanded(i - 1.0R)
                     X1 = -2
                     For X2 = 0 To UBound(SourceData)
                         X1 += 2
-                        TempArray1(X1) = SourceData(X2)
+                        Expanded(X1) = SourceData(X2)
                     Next X2
             End Select
             Dim PlusTotal As Double = 0.0R
             Dim TimesTotal As Double = 0.0R
             Dim MinusTotal As Double = 0.0R
-            If UBound(TempArray1) >= 3 Then
+            If UBound(Expanded) >= 3 Then
                 'Find each of 0, 2 special cases before rest
-                TempArray1(1) = (TempArray1(0) + TempArray1(2)) / 2.0R  'P[0]
-                TempArray1(UBound(TempArray1) - 1.0R) = (TempArray1(UBound(TempArray1) - 2.0R) + TempArray1(UBound(TempArray1))) / 2.0R 'P[last - 2]
+                Expanded(1) = (Expanded(0) + Expanded(2)) / 2.0R  'P[0]
+                Expanded(UBound(Expanded) - 1.0R) = (Expanded(UBound(Expanded) - 2.0R) + Expanded(UBound(Expanded))) / 2.0R 'P[last - 2]
                 ' This is always true after padding, since the smallest result has seven slots.
-                If UBound(TempArray1) >= 6 Then
+                If UBound(Expanded) >= 6 Then
                     ' Inner gaps use the four-point formula, whose weights sum to 8, so
                     ' straight-line data is reproduced exactly: 0, 2, 4, 6 around a gap give (10 +
                     ' 20 - 0 - 6) / 8 = 3. Next to a sharp change the result can overshoot its
                     ' neighbours.
-                    For i = 3 To UBound(TempArray1) - 3 Step 2.0R
-                        y1 = TempArray1(i - 3.0R)
-                        y2 = TempArray1(i - 1.0R)
-                        y3 = TempArray1(i + 1.0R)
-                        y4 = TempArray1(i + 3.0R)
+                    For i = 3 To UBound(Expanded) - 3 Step 2.0R
+                        y1 = Expanded(i - 3.0R)
+                        y2 = Expanded(i - 1.0R)
+                        y3 = Expanded(i + 1.0R)
+                        y4 = Expanded(i + 3.0R)
                         'P2[i] = (-1 * P1[i - 3] + 5 * P1[i - 1] + 5 * P1[i + 1] - P1[i + 3]) / 8
-                        TempArray1(i) = (5.0R * y2 + 5.0R * y3 - y1 - y4) / 8.0R
+                        Expanded(i) = (5.0R * y2 + 5.0R * y3 - y1 - y4) / 8.0R
                     Next i
-                    Dim TempArray3(0) As Double
+                    Dim Smoothed(0) As Double
                     ' The new array is smoothed once before it is returned, so even the original
                     ' sample positions can change.
-                    TempArray3 = fnNum_ArraySmoothY(TempArray1)
+                    Smoothed = fnNum_ArraySmoothY(Expanded)
                     If RetainYmaxMin = True Then
-                        fnNum_Interpolate = fnNum_ArrayResizeY(TempArray3, MaxMin.a_yValueHi, MaxMin.c_yValueLo) 'Preserve maximum Y data value
+                        fnNum_Interpolate = fnNum_ArrayResizeY(Smoothed, MaxMin.a_yValueHi, MaxMin.c_yValueLo) 'Preserve maximum Y data value
                     Else
-                        fnNum_Interpolate = TempArray3
+                        fnNum_Interpolate = Smoothed
                     End If
                     Exit Function
                 End If
@@ -570,7 +570,7 @@ Err_Clean:
                             Dim AxisOffset As Double = yMinimum - Range.c_yValueLo
                             If (Not Ratio = 1.0R) Or (Not AxisOffset = 0.0R) Then
                                 Dim X As Integer = 0
-                                Dim TempArray1(UBound(SourceData)) As Double
+                                Dim Rescaled(UBound(SourceData)) As Double
 
                                 ' All three branches compute yMinimum + Ratio * (x - low); the
                                 ' split only skips the multiply or the add where it has no effect.
@@ -578,18 +578,18 @@ Err_Clean:
                                 ' -2, so 4 maps to -2 + 2 + 0.25 * 2 = 0.5.
                                 If Not Ratio = 1.0R And Not AxisOffset = 0.0R Then
                                     For X = 0 To UBound(SourceData)
-                                        TempArray1(X) = AxisOffset + (Range.c_yValueLo + Ratio * (SourceData(X) - Range.c_yValueLo))
+                                        Rescaled(X) = AxisOffset + (Range.c_yValueLo + Ratio * (SourceData(X) - Range.c_yValueLo))
                                     Next X
                                 ElseIf Not Ratio = 1.0R Then
                                     For X = 0 To UBound(SourceData)
-                                        TempArray1(X) = Range.c_yValueLo + Ratio * (SourceData(X) - Range.c_yValueLo)
+                                        Rescaled(X) = Range.c_yValueLo + Ratio * (SourceData(X) - Range.c_yValueLo)
                                     Next X
                                 Else
                                     For X = 0 To UBound(SourceData)
-                                        TempArray1(X) = AxisOffset + SourceData(X)
+                                        Rescaled(X) = AxisOffset + SourceData(X)
                                     Next X
                                 End If
-                                fnNum_ArrayResizeY = TempArray1
+                                fnNum_ArrayResizeY = Rescaled
                                 Exit Function
                             End If
                         End If
@@ -626,21 +626,21 @@ Err_Clean:
         If Not IsNothing(SourceData) Then
             If (UBound(SourceData) >= 1) Then
                 ' Sorting works on a byte copy, so the caller's array keeps its order.
-                Dim TempArray1(UBound(SourceData)) As Double
-                BlockCopy(SourceData, 0, TempArray1, 0, ByteLength(SourceData))
+                Dim Sorted(UBound(SourceData)) As Double
+                BlockCopy(SourceData, 0, Sorted, 0, ByteLength(SourceData))
                 Select Case SortingMethod
                     Case sortingStyle.a_Ascending
-                        fnNum_SortAscending(TempArray1)
+                        fnNum_SortAscending(Sorted)
                     Case sortingStyle.b_Descending
-                        fnNum_SortDescending(TempArray1)
+                        fnNum_SortDescending(Sorted)
                     Case sortingStyle.c_MostCommon
-                        fnNum_SortMostCommon(TempArray1)
+                        fnNum_SortMostCommon(Sorted)
                     Case sortingStyle.d_LeastCommon
-                        fnNum_SortLeastCommon(TempArray1)
+                        fnNum_SortLeastCommon(Sorted)
                     Case Else
-                        fnNum_SortJumble(TempArray1)
+                        fnNum_SortJumble(Sorted)
                 End Select
-                fnNum_ArraySort = TempArray1
+                fnNum_ArraySort = Sorted
                 Exit Function
             End If
         End If
