@@ -18,8 +18,8 @@ Partial Module modWaveEffects7
         Dim iCycleWidthMinSamples As Integer
         Dim iCycleIndexes() As Integer
         Dim iSample1 As Short, iSample2 As Short, iSample3 As Short
-        Dim dNow As Double, dCyclesCount As Double
-        Dim iHighestValue As Short, iLowestValue As Short, iCycleHalfWidth As Integer, iCycleTo As Integer
+        Dim dNonzeroCount As Double, dSpanSamples As Double
+        Dim iHighestValue As Short, iLowestValue As Short, iCycleFrom As Integer, iCycleTo As Integer
         Dim iThresholdAbsAmplitude As Short
         Dim blnRippled As Boolean
         Dim iCycleMed As Integer
@@ -103,11 +103,11 @@ Partial Module modWaveEffects7
                             With udtWork(iPeakItemsCount)
                                 If .c_xMaxMin >= 0 + iAdj Then
                                     '^ Complete validated peaks with max min index and value
-                                    dCyclesCount = ((.b_xTo - .a_xFrom + 2) / 2)
+                                    dSpanSamples = ((.b_xTo - .a_xFrom + 2) / 2)
                                     ' Span in same-channel samples: a_xFrom 10 to b_xTo 20 covers
                                     ' 10, 12, ..., 20, six samples. The sum in f_yRms is divided
                                     ' by that count and square-rooted.
-                                    If (dCyclesCount > 0) Then .f_yRms = Math.Sqrt(.f_yRms / dCyclesCount) Else .f_yRms = 0
+                                    If (dSpanSamples > 0) Then .f_yRms = Math.Sqrt(.f_yRms / dSpanSamples) Else .f_yRms = 0
                                     .d_yAbsMax = TableFloat(srcSamples(.c_xMaxMin) + 32768)
                                 End If
                                 If K < iSamplesFrame Then '^ schedule a new peak
@@ -149,9 +149,9 @@ Partial Module modWaveEffects7
                                     End If
                                     If .c_xMaxMin >= 0 Then
                                         '^ Complete validated peaks with max min index and value
-                                        dCyclesCount = ((.b_xTo - .a_xFrom + 2) / 2)
-                                        If dCyclesCount > 0 Then
-                                            .f_yRms = Math.Sqrt(.f_yRms / dCyclesCount)
+                                        dSpanSamples = ((.b_xTo - .a_xFrom + 2) / 2)
+                                        If dSpanSamples > 0 Then
+                                            .f_yRms = Math.Sqrt(.f_yRms / dSpanSamples)
                                         Else
                                             .f_yRms = 0 '^ means wav is corrupted (beyond header limits?). Will be better be filtered later on
                                         End If
@@ -172,7 +172,7 @@ Partial Module modWaveEffects7
 
                         ReDim Preserve iCycleIndexes(iCycleIndex)
 
-                        iCycleHalfWidth = 0
+                        iCycleFrom = 0
                         iCycleTo = 0
                         blnRippled = False
                         iCycleMed = 0
@@ -183,12 +183,12 @@ Partial Module modWaveEffects7
                             ' K-2 and K+2 stay within a_xFrom..b_xTo. The first zero pair found
                             ' either moves the start past a leading zero run or moves the end
                             ' before a trailing one, never both for one entry.
-                            iCycleHalfWidth = udtWork(iCycleIndexes(iCycleIndex)).a_xFrom + 2 '^ skip trough
+                            iCycleFrom = udtWork(iCycleIndexes(iCycleIndex)).a_xFrom + 2 '^ skip trough
                             iCycleTo = udtWork(iCycleIndexes(iCycleIndex)).b_xTo - 2 '^ skip trough
-                            If iCycleHalfWidth <= iCycleTo Then
+                            If iCycleFrom <= iCycleTo Then
 
                                 blnRippled = False
-                                For K = iCycleHalfWidth To iCycleTo Step 2 '^ only against adjacent channel
+                                For K = iCycleFrom To iCycleTo Step 2 '^ only against adjacent channel
                                     iSample1 = srcSamples(K - 2)
                                     iSample2 = srcSamples(K)
                                     iSample3 = srcSamples(K + 2)
@@ -206,7 +206,7 @@ Partial Module modWaveEffects7
                                 If blnRippled Then
 
                                     '^ to reset the new cycle width
-                                    iCycleHalfWidth = udtWork(iCycleIndexes(iCycleIndex)).a_xFrom
+                                    iCycleFrom = udtWork(iCycleIndexes(iCycleIndex)).a_xFrom
                                     iCycleTo = udtWork(iCycleIndexes(iCycleIndex)).b_xTo
 
                                     '^ reset some values (exept some from setup) but do not schedule a peak
@@ -217,10 +217,10 @@ Partial Module modWaveEffects7
                                         .h_isFractal = False
                                         .k_isPip = False
                                         .l_volFactorMax = 1 '^ FYI upped for differential
-                                        dNow = 0
+                                        dNonzeroCount = 0
                                         iHighestValue = -1
                                         iLowestValue = 0
-                                        For K = iCycleHalfWidth To iCycleTo Step 2 '^ only against adjacent channel
+                                        For K = iCycleFrom To iCycleTo Step 2 '^ only against adjacent channel
                                             iSample1 = srcSamples(K)
                                             If iSample1 = 0 Then Continue For
                                             If iSample1 > iHighestValue Then '^ update volatile peak point
@@ -229,12 +229,12 @@ Partial Module modWaveEffects7
                                                 iLowestValue = iSample1 : .c_xMaxMin = K
                                             End If
                                             .f_yRms += TableRms(iSample1 + 32768)
-                                            dNow = dNow + 1
+                                            dNonzeroCount = dNonzeroCount + 1
                                         Next
                                         ' Unlike the first pass, zero samples are left out of the
                                         ' count.
-                                        If dNow > 0 Then
-                                            .f_yRms = Math.Sqrt(.f_yRms / dNow)
+                                        If dNonzeroCount > 0 Then
+                                            .f_yRms = Math.Sqrt(.f_yRms / dNonzeroCount)
                                             .d_yAbsMax = TableFloat(srcSamples(.c_xMaxMin) + 32768)
                                             If .f_yRms > 0 Then iCycleMed += 1
                                         End If
@@ -296,14 +296,14 @@ PROC_SCANCORRUPTEDFILE:
         '^ first / second half round boundary (iRow))
 
         Dim i As Integer, iVectors As Integer, iPeaksFrom As Integer, iPeaksTo As Integer
-        Dim dNow As Double, dThen As Double, dAfter As Double, dNowRms As Double
+        Dim dNow As Double, dThen As Double, dAfter As Double, dTempoCandidate As Double
         Dim iMsSteps As Integer, iSamplesSteps As Integer, iFractalLevel As Short
         Dim K As Integer, iPeakItemsCount As Integer, iPeaksCount As Integer, blnCount As Boolean
         Dim iKeeps As Integer
         Dim iIndexesLast() As Integer, iIndexes() As Integer
-        Dim dWidth As Double, dRateMs As Double, dRateMsNormalized As Double, dRateMsNext As Double
-        Dim dDistance As Double, dDistanceNext As Double, dFactorNew As Double
-        Dim dRatio As Double
+        Dim dWidth As Double, dDuration As Double, dRateMsNormalized As Double, dMultiplier As Double
+        Dim dBestFactor As Double, dBestDistance As Double, dFactorNew As Double
+        Dim dDistance As Double
 
         ' Fewer than four items, or a zero rate or channel count, goes straight to the middle-item
         ' fallback.
@@ -363,14 +363,14 @@ PROC_SCANCORRUPTEDFILE:
                         ' Tripling and dividing by 60 therefore estimates the whole length in
                         ' minutes. Example: 2,646,000 positions apart at 44100 Hz stereo is 30 s,
                         ' giving 1.5 minutes and iMsSteps 40.
-                        dRateMs = (3 * (uPeakItems(iPeaksFrom).c_xMaxMin - uPeakItems(iVectors).c_xMaxMin)) / (60 * iRateHz * iChannels)
-                        iMsSteps = 27 * dRateMs '^   0.6 seconds 360BPM
-                        iSamplesSteps = 540 * dRateMs '^ 12.0 seconds   5.0BPM
+                        dDuration = (3 * (uPeakItems(iPeaksFrom).c_xMaxMin - uPeakItems(iVectors).c_xMaxMin)) / (60 * iRateHz * iChannels)
+                        iMsSteps = 27 * dDuration '^   0.6 seconds 360BPM
+                        iSamplesSteps = 540 * dDuration '^ 12.0 seconds   5.0BPM
                         iKeeps = 0
                         dNow = 0
                         dThen = 0
                         dAfter = 0
-                        dRatio = 0
+                        dDistance = 0
                         iPeakItemsCount = 0
                         iPeaksTo = 0
                         iFractalLevel = 0
@@ -398,21 +398,21 @@ PROC_SCANCORRUPTEDFILE:
                                     ' channels to give seconds. 60 over that gives a per-minute
                                     ' figure. Example: 88200 positions apart at 44100 Hz stereo
                                     ' gives 0.5 s and 120.
-                                    dRateMs = ((uPeakItems(iIndexes(iPeaksFrom)).c_xMaxMin - uPeakItems(iIndexes(iPeaksTo)).c_xMaxMin) / 2) / (iRateHz * iChannels)
-                                    If dRateMs > 0 Then
-                                        dNowRms = 60 / dRateMs
+                                    dDuration = ((uPeakItems(iIndexes(iPeaksFrom)).c_xMaxMin - uPeakItems(iIndexes(iPeaksTo)).c_xMaxMin) / 2) / (iRateHz * iChannels)
+                                    If dDuration > 0 Then
+                                        dTempoCandidate = 60 / dDuration
                                     Else
-                                        dNowRms = 240
+                                        dTempoCandidate = 240
                                     End If
                                 Else
-                                    dRateMs = 0
-                                    dNowRms = 240 '^ BPM max tolerated by the DMS clockmeter
+                                    dDuration = 0
+                                    dTempoCandidate = 240 '^ BPM max tolerated by the DMS clockmeter
                                 End If
 
                                 ' Only figures above 0 and up to 360 replace dNow, so a level
                                 ' outside that range keeps the figure from an earlier level.
-                                If dNowRms > 0 And dNowRms <= 360 Then
-                                    dNow = dNowRms
+                                If dTempoCandidate > 0 And dTempoCandidate <= 360 Then
+                                    dNow = dTempoCandidate
                                 End If
 
                             End If
@@ -434,44 +434,44 @@ PROC_SCANCORRUPTEDFILE:
                                 Else
 
                                     '^ now dNow is a rms so to get bpm we assume that two beats are minimum rms (also as fractal level 1)
-                                    dDistance = dNow
-                                    dRatio = 1 '^ set factor to 1 in case there's no interval that fits so far
-                                    dDistanceNext = dRatio
+                                    dBestFactor = dNow
+                                    dDistance = 1 '^ set factor to 1 in case there's no interval that fits so far
+                                    dBestDistance = dDistance
                                     dFactorNew = 0
-                                    dRateMsNext = 1
+                                    dMultiplier = 1
                                     ' Tries multipliers 2, 3 and so on, and keeps the product
                                     ' closest to a whole number. It stops once a product passes
                                     ' 480, but that last product is still compared. Ties keep the
-                                    ' smaller multiplier because the test is strict. dDistanceNext
+                                    ' smaller multiplier because the test is strict. dBestDistance
                                     ' starts at 1 and no fraction exceeds 0.5, so multiplier 2
                                     ' always replaces the unmultiplied value. Example: 121.5 gives
                                     ' 243 at 2, 364.5 at 3 and 486 at 4; 486 is also whole but not
                                     ' closer, so 243 is kept.
                                     Do While dFactorNew <= 480
-                                        dRateMsNext += 1
-                                        dFactorNew = dNow * dRateMsNext
+                                        dMultiplier += 1
+                                        dFactorNew = dNow * dMultiplier
                                         If dFactorNew > 0 Then
-                                            dRatio = System.Math.Abs(dFactorNew - System.Math.Round(dFactorNew, 0)) '^ nearest to integer
-                                            If dRatio < dDistanceNext Then
+                                            dDistance = System.Math.Abs(dFactorNew - System.Math.Round(dFactorNew, 0)) '^ nearest to integer
+                                            If dDistance < dBestDistance Then
                                                 '^ capture last multiplied factor and distance (the ratio must be the lowest)
-                                                dDistanceNext = dRatio
-                                                dDistance = dFactorNew
+                                                dBestDistance = dDistance
+                                                dBestFactor = dFactorNew
                                             End If
                                         End If
                                     Loop
 
-                                    dNow = dDistance
-                                    dNowRms = 0
+                                    dNow = dBestFactor
+                                    dTempoCandidate = 0
                                     ' Halving lowers anything above 240 and doubling raises
                                     ' anything under 70, so dNow ends between 70 and 240. Example:
                                     ' 243 halves once to 121.5.
                                     Do While dNow > 240 '^ this number fits 120 240 480, 435, 140, 148, 160, 312, 194... bench test showing 480 never so far
-                                        dNowRms = dNow / 2
-                                        If dNowRms >= 35 Then dNow = dNowRms '^ this number need to be checked somewhere using some clock bpm meter
+                                        dTempoCandidate = dNow / 2
+                                        If dTempoCandidate >= 35 Then dNow = dTempoCandidate '^ this number need to be checked somewhere using some clock bpm meter
                                     Loop
                                     Do While dNow < 70
-                                        dNowRms = dNow * 2
-                                        If dNowRms <= 240 Then dNow = dNowRms
+                                        dTempoCandidate = dNow * 2
+                                        If dTempoCandidate <= 240 Then dNow = dTempoCandidate
                                     Loop
 
                                     dNow = System.Math.Round(dNow, 1)
@@ -501,8 +501,8 @@ PROC_CORRUPTEDPARSINGSCHEDULEONE:
                         ' iSamplesSteps then becomes a target pip count of 4 per minute plus 1.
                         ' Example: 15,876,000 positions at 44100 Hz stereo are 3 minutes, so the
                         ' target is 13.
-                        dRateMs = ((uPeakItems(UBound(uPeakItems)).b_xTo - uPeakItems(1).a_xFrom) / iChannels) / iRateHz / 60 '^ minutes here
-                        iSamplesSteps = CInt(4 * dRateMs) + 1
+                        dDuration = ((uPeakItems(UBound(uPeakItems)).b_xTo - uPeakItems(1).a_xFrom) / iChannels) / iRateHz / 60 '^ minutes here
+                        iSamplesSteps = CInt(4 * dDuration) + 1
                         ' Above roughly 1.5 times the target (20 for 13), each pip survives with
                         ' probability target over count, e.g. 13/40. Below roughly two thirds of
                         ' it (9 for 13), every iVectors-th item gains a pip with probability one
@@ -568,7 +568,7 @@ PROC_ERR:
 
         Dim dRmsPrev As Double, dRmsMid As Double, dRmsNext As Double
         Dim i As Integer, iVector As Integer
-        Dim uResult() As Integer
+        Dim iResult() As Integer
 
         If UBound(uPeakItems) >= 3 Then
             If UBound(iIndexes) >= 2 Then
@@ -576,7 +576,7 @@ PROC_ERR:
                     If iIndexes(UBound(iIndexes)) <= uPeakItems(UBound(uPeakItems)).c_xMaxMin Then
 
                         iVector = -1
-                        ReDim uResult(UBound(iIndexes))
+                        ReDim iResult(UBound(iIndexes))
                         ' Positions 0, 1 and the last are never returned, because the loop starts
                         ' at 2 and needs a following neighbour. Only strict local maxima of
                         ' g_yRmsAverage are kept. Flat tops yield nothing, and two kept positions
@@ -594,13 +594,13 @@ PROC_ERR:
                                 '<< skip points before a first peak and after a last peak
                                 If (dRmsPrev < dRmsMid And dRmsMid > dRmsNext) Then
                                     iVector += 1
-                                    uResult(iVector) = iIndexes(i)
+                                    iResult(iVector) = iIndexes(i)
                                 End If
                             End If
                         Next
                         If iVector >= 0 Then
-                            ReDim Preserve uResult(iVector)
-                            fnFractalIndexes = uResult
+                            ReDim Preserve iResult(iVector)
+                            fnFractalIndexes = iResult
                             Exit Function
                         End If
 
@@ -614,9 +614,9 @@ PROC_ERR:
         On Error Resume Next
 
         ' A single -1 tells the caller no further level exists.
-        ReDim uResult(0)
-        uResult(0) = -1
-        fnFractalIndexes = uResult
+        ReDim iResult(0)
+        iResult(0) = -1
+        fnFractalIndexes = iResult
 
     End Function
 
@@ -625,7 +625,7 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
         Dim iWaveLengthSamples As Integer = 0
-        Dim i As Integer, iStepping As Integer
+        Dim i As Integer, iFirstRise As Integer
         Dim iCyclesCount As Integer = 0
         Dim iCyclesIndex As Integer = 0
         Dim iStartIndex As Integer
@@ -633,19 +633,19 @@ PROC_ERR:
 
         iStartIndex = 0
         iEndIndex = 0
-        iStepping = 0
+        iFirstRise = 0
 
         If uChannels = udtChannelSelect.b_Only_Channel_Right Then iStartIndex = 1
 
         If UBound(srcSamples) >= 2 + iStartIndex Then
             ' Finds the first rise from a negative to a positive sample on the chosen stride;
-            ' iStepping is the position after it. It stays 0 when there is none, and the function
+            ' iFirstRise is the position after it. It stays 0 when there is none, and the function
             ' then returns 0.
             For i = 0 + iStartIndex To UBound(srcSamples) - (3 - iStartIndex) Step 2
-                If srcSamples(i) < 0 And srcSamples(i + 2) > 0 Then iStepping = i + 2 : Exit For
+                If srcSamples(i) < 0 And srcSamples(i + 2) > 0 Then iFirstRise = i + 2 : Exit For
             Next
-            If iStepping > 0 + iStartIndex Then
-                For i = iStepping To UBound(srcSamples) - (3 - iStartIndex) Step 2 '^ mono or stereo? deep seek for 2 or 1 channels to consider
+            If iFirstRise > 0 + iStartIndex Then
+                For i = iFirstRise To UBound(srcSamples) - (3 - iStartIndex) Step 2 '^ mono or stereo? deep seek for 2 or 1 channels to consider
                     If srcSamples(i) < 0 And srcSamples(i + 2) > 0 Then
                         iCyclesCount += 1 '^ first attempt is in stepping
                         iEndIndex = i '^ see last occurrecnce for that cycle
@@ -656,7 +656,7 @@ PROC_ERR:
                 ' Averages array positions per rising crossing, rounded to an even number.
                 ' Example: first rise ends at 100, later rises at 298 and 498: (498 - 100 + 1) / 2
                 ' / 2 = 99.75, rounded 100, times 2 = 200.
-                fnWaveLength = Math.Round((iEndIndex - iStepping + 1) / iCyclesCount / 2, 0) * 2
+                fnWaveLength = Math.Round((iEndIndex - iFirstRise + 1) / iCyclesCount / 2, 0) * 2
             End If
         End If
 

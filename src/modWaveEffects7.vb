@@ -165,9 +165,9 @@ Partial Module modWaveEffects7
         End If
 ErrHand:
         On Error Resume Next
-        Dim xShort((0)) As udtSampleDescription
-        xShort(0) = udtSampleDescription.c_ZeroFlatlining
-        Return xShort
+        Dim uaFallback((0)) As udtSampleDescription
+        uaFallback(0) = udtSampleDescription.c_ZeroFlatlining
+        Return uaFallback
     End Function
 
     ''' <summary>
@@ -198,15 +198,14 @@ ErrHand:
             Dim peakStyleCounterCycles As Double = 0.0
             Dim peakStyleCounterTotal As Double = 0.0
             Dim thisPeakStyle As udtBumpStyle = udtBumpStyle.f_Unknown
-            Dim dblSampleRms As Double = 0
-            Dim dblThisPeakRms As Double = 0
-            Dim dblExactPeakRms As Double = 0
-            Dim isAnyAboveZero As Integer = 0
-            Dim xLoudyPrevious As Integer = 0
-            Dim dblLoudyPrevious As Double = 0
-            Dim dblExactLoudyPrevious As Double = 0
-            Dim isAnyAbove = 0
-            Dim isContinueX As Integer = 0
+            Dim dblSamplePower As Double = 0
+            Dim dblPeakPowerSum As Double = 0
+            Dim dblPeakPowerMax As Double = 0
+            Dim intNonzeroCount As Integer = 0
+            Dim xLoudest As Integer = 0
+            Dim dblLoudest As Double = 0
+            Dim dblPowerTotal As Double = 0
+            Dim intNonzeroTotal = 0
             For x As Integer = (0 + xOffset) To (UBound(srcSamples) - 3 + xOffset) Step 2
                 ' A boundary is any change of label between neighbouring samples of the channel.
                 ' This pass only counts them, to size the array.
@@ -311,14 +310,14 @@ ErrHand:
                     End If
                 End If
                 If Not fnIsReadyTableRms() Then GoTo ErrHand
-                dblLoudyPrevious = 0.0
-                dblExactLoudyPrevious = 0.0
-                isAnyAbove = 0
-                xLoudyPrevious = uaPeaks(1).a_xFrom
+                dblLoudest = 0.0
+                dblPowerTotal = 0.0
+                intNonzeroTotal = 0
+                xLoudest = uaPeaks(1).a_xFrom
                 For xPk = 1 To UBound(uaPeaks)
-                    isAnyAboveZero = 0
-                    dblThisPeakRms = 0
-                    dblExactPeakRms = 0
+                    intNonzeroCount = 0
+                    dblPeakPowerSum = 0
+                    dblPeakPowerMax = 0
                     iMax = uaPeaks(xPk).a_xFrom
                     For xIndex As Integer = (uaPeaks(xPk).a_xFrom) To uaPeaks(xPk).b_xTo Step 2
                         ' Zero samples are skipped, so a segment's RMS and peak come from its
@@ -327,30 +326,30 @@ ErrHand:
                         Else
                             ' Offsetting by 32768 maps the full Short range -32768..32767 onto
                             ' table indices 0..65535.
-                            dblSampleRms = TableRms(32768 + srcSamples(xIndex))
-                            isAnyAboveZero = isAnyAboveZero + 1
-                            dblThisPeakRms = dblThisPeakRms + dblSampleRms
-                            If dblSampleRms > dblExactPeakRms Then
-                                dblExactPeakRms = dblSampleRms
+                            dblSamplePower = TableRms(32768 + srcSamples(xIndex))
+                            intNonzeroCount = intNonzeroCount + 1
+                            dblPeakPowerSum = dblPeakPowerSum + dblSamplePower
+                            If dblSamplePower > dblPeakPowerMax Then
+                                dblPeakPowerMax = dblSamplePower
                                 iMax = xIndex
                             End If
                         End If
                     Next xIndex
-                    If isAnyAboveZero > 0 Then
+                    If intNonzeroCount > 0 Then
                         ' Table values are averaged and then square-rooted, and the largest single
                         ' value is square-rooted for d_yAbsMax. Both results are therefore on the
                         ' same scale.
-                        uaPeaks(xPk).f_yRms = Math.Sqrt(dblThisPeakRms / isAnyAboveZero)
+                        uaPeaks(xPk).f_yRms = Math.Sqrt(dblPeakPowerSum / intNonzeroCount)
                         uaPeaks(xPk).c_xMaxMin = iMax
-                        uaPeaks(xPk).d_yAbsMax = Math.Sqrt(dblExactPeakRms)
+                        uaPeaks(xPk).d_yAbsMax = Math.Sqrt(dblPeakPowerMax)
                         ' Power sums and counts are pooled across segments. The summary RMS in
                         ' slot 0 is then taken over every nonzero sample, not averaged from
                         ' segment RMS values.
-                        dblExactLoudyPrevious = dblExactLoudyPrevious + dblThisPeakRms
-                        isAnyAbove = isAnyAbove + isAnyAboveZero
-                        If uaPeaks(xPk).d_yAbsMax > dblLoudyPrevious Then
-                            dblLoudyPrevious = uaPeaks(xPk).d_yAbsMax
-                            xLoudyPrevious = uaPeaks(xPk).c_xMaxMin
+                        dblPowerTotal = dblPowerTotal + dblPeakPowerSum
+                        intNonzeroTotal = intNonzeroTotal + intNonzeroCount
+                        If uaPeaks(xPk).d_yAbsMax > dblLoudest Then
+                            dblLoudest = uaPeaks(xPk).d_yAbsMax
+                            xLoudest = uaPeaks(xPk).c_xMaxMin
                         End If
                     Else
                         ' An all-zero segment gets zero loudness, and its maximum points at its
@@ -361,19 +360,18 @@ ErrHand:
                     End If
                 Next xPk
                 fnPeakRmsAverage(uaPeaks)
-                isContinueX = udtContinueFractals.c_SaveComposite
-                fnFractals(uaPeaks, iRateHz, isContinueX)
+                fnFractals(uaPeaks, iRateHz, udtContinueFractals.c_SaveComposite)
                 ' Slot 0 is written after fnPeakRmsAverage and fnFractals, so these fields hold
                 ' this scan's whole-channel totals.
                 With uaPeaks(0)
                     .a_xFrom = (0 + xOffset)
                     .b_xTo = UBound(srcSamples) - 1 + xOffset
-                    .c_xMaxMin = xLoudyPrevious
-                    .d_yAbsMax = dblLoudyPrevious
+                    .c_xMaxMin = xLoudest
+                    .d_yAbsMax = dblLoudest
                     .e_yStyle = thisPeakStyle
                     .f_yRms = 0
-                    If isAnyAbove > 0 Then
-                        .f_yRms = Math.Sqrt(dblExactLoudyPrevious / isAnyAbove)
+                    If intNonzeroTotal > 0 Then
+                        .f_yRms = Math.Sqrt(dblPowerTotal / intNonzeroTotal)
                     End If
                     ' A channel with no nonzero sample is labelled silence whatever the vote said.
                     If .f_yRms <= 0 Then .e_yStyle = udtBumpStyle.c_SilenceZero
