@@ -25,14 +25,14 @@ Partial Module modWaveEffects7
         Dim iChStart As Integer 'loop variables
         Dim iChIncBy As Integer '1-mono, 2-stereo
         Dim iUboundLoop As Integer
-        Dim iSampleL As Integer
+        Dim iSample As Integer
         Dim iCrossL As Integer
         Dim iCrossR As Integer
         Dim dblSource As Double
-        Dim dblMixL As Double
-        Dim dblMixL0 As Double
-        Dim dblAmpL0 As Double
-        Dim dblAmpL As Double
+        Dim dblMixPlain As Double
+        Dim dblMixShaped As Double
+        Dim dblExponent As Double
+        Dim dblExponentInverse As Double
         Dim dblLogVar As Double
         Dim dblExpoPart1 As Double
         Dim dblExpoPart2 As Double
@@ -57,7 +57,7 @@ Partial Module modWaveEffects7
         If dblStrength > 1.0 Then dblStrength = 1.0
 
         'variables set
-        iSampleL = 0
+        iSample = 0
 
         ' For interleaved stereo, both sides walks every index, left only the even ones up to
         ' UBound - 1, and right only the odd ones from 1. With 8 samples left gets 0, 2, 4, 6 and
@@ -84,10 +84,10 @@ Partial Module modWaveEffects7
         dblLogVar = Math.Log10(iRateHz / 3.618034)
         dblExpoPart1 = 0
         dblExpoPart2 = 0
-        dblAmpL0 = 7
-        dblAmpL = 1 / dblAmpL0
-        dblMixL0 = 0.0
-        dblMixL = 1 - dblMixL0
+        dblExponent = 7
+        dblExponentInverse = 1 / dblExponent
+        dblMixShaped = 0.0
+        dblMixPlain = 1 - dblMixShaped
 
         Dim iAmpDir1 As Integer
         Dim iAmpDir2 As Integer
@@ -117,13 +117,13 @@ Partial Module modWaveEffects7
                     ' / 4.09, about 0.49.
                     dblExpoPart2 = dblExpoPart1 / dblLogVar
                     If dblExpoPart2 > 1 Then dblExpoPart2 = 1
-                    dblMixL0 = 0.0
+                    dblMixShaped = 0.0
                     If dblExpoPart2 > 0.01 Then
-                        dblMixL0 = dblExpoPart2
+                        dblMixShaped = dblExpoPart2
                         ' Loud waves get less of the shaped mix: a peak of 1 gives 0, and a peak
                         ' of 0.5 keeps 0.5 ^ 0.2, about 0.87, of it.
-                        dblMixL0 = dblMixL0 * (1 - udtMax(iCrossL).c_Max_yValue) ^ 0.2
-                        dblMixL = 1 - dblMixL0
+                        dblMixShaped = dblMixShaped * (1 - udtMax(iCrossL).c_Max_yValue) ^ 0.2
+                        dblMixPlain = 1 - dblMixShaped
                     End If
 
                     ' The sign of the region's first sample selects the branch; a region starting
@@ -132,11 +132,11 @@ Partial Module modWaveEffects7
                         'positive wave
                         dblAmpMax = udtMax(iCrossL).c_Max_yValue
                         iAmpDir1 = 1
-                        For iSampleL = udtMax(iCrossL).a_Cross_xFrom To udtMax(iCrossL).b_Cross_xTo Step 2
+                        For iSample = udtMax(iCrossL).a_Cross_xFrom To udtMax(iCrossL).b_Cross_xTo Step 2
                             ' TableFloat is indexed by sample + 32768, mapping -32768..32767 to
                             ' 0..65535. Step 2 keeps the loop on one channel of interleaved
                             ' stereo, as the region bounds are.
-                            dblSource = TableFloat(Rest(iSampleL) + 32768) / dblAmpMax
+                            dblSource = TableFloat(Rest(iSample) + 32768) / dblAmpMax
 
                             If dblSource > 0 Then
                                 ' Once the ratio reaches exactly 1 the direction flips, and later
@@ -145,55 +145,55 @@ Partial Module modWaveEffects7
 
                                 If iAmpDir1 > 0 Then
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponentInverse * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponentInverse
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((smpUpperBound16 * dblSource), 0)
                                     If dblSource > smpUpperBound16 Then dblSource = smpUpperBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 Else
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL0 * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL0
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponent * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponent
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((smpUpperBound16 * dblSource), 0)
                                     If dblSource > smpUpperBound16 Then dblSource = smpUpperBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 End If
 
                             End If
-                        Next iSampleL
+                        Next iSample
 
                     ElseIf Rest(udtMax(iCrossL).a_Cross_xFrom) < 0 Then
                         ' negative wave
                         dblAmpMax = -udtMax(iCrossL).c_Max_yValue
                         iAmpDir1 = -1
-                        For iSampleL = udtMax(iCrossL).a_Cross_xFrom To udtMax(iCrossL).b_Cross_xTo Step 2
-                            dblSource = TableFloat(Rest(iSampleL) + 32768) / dblAmpMax
+                        For iSample = udtMax(iCrossL).a_Cross_xFrom To udtMax(iCrossL).b_Cross_xTo Step 2
+                            dblSource = TableFloat(Rest(iSample) + 32768) / dblAmpMax
 
                             If dblSource > 0 Then
                                 If dblSource = 1 Then iAmpDir1 = 1
 
                                 If iAmpDir1 < 0 Then
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL0 * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL0
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponent * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponent
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((32768 * dblSource), 0)
                                     If dblSource < smpLowerBound16 Then dblSource = smpLowerBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 Else
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponentInverse * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponentInverse
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((32768 * dblSource), 0)
                                     If dblSource < smpLowerBound16 Then dblSource = smpLowerBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 End If
 
                             End If
-                        Next iSampleL
+                        Next iSample
 
                     End If
                 Next iCrossL
@@ -212,74 +212,74 @@ Partial Module modWaveEffects7
                     dblExpoPart1 = Math.Log10((CDbl(udtMax(iCrossR).b_Cross_xTo) - CDbl(udtMax(iCrossR).a_Cross_xFrom) + 1) / 2)
                     dblExpoPart2 = dblExpoPart1 / dblLogVar
                     If dblExpoPart2 > 1 Then dblExpoPart2 = 1
-                    dblMixL0 = 0.0
+                    dblMixShaped = 0.0
                     If dblExpoPart2 > 0.01 Then
-                        dblMixL0 = dblExpoPart2
-                        dblMixL0 = dblMixL0 * (1 - udtMax(iCrossR).c_Max_yValue) ^ 0.2
-                        dblMixL = 1 - dblMixL0
+                        dblMixShaped = dblExpoPart2
+                        dblMixShaped = dblMixShaped * (1 - udtMax(iCrossR).c_Max_yValue) ^ 0.2
+                        dblMixPlain = 1 - dblMixShaped
                     End If
 
                     If Rest(udtMax(iCrossR).a_Cross_xFrom) > 0 Then
                         'positive wave
                         dblAmpMax = udtMax(iCrossR).c_Max_yValue
                         iAmpDir1 = 1
-                        For iSampleL = udtMax(iCrossR).a_Cross_xFrom To udtMax(iCrossR).b_Cross_xTo Step 2
-                            dblSource = TableFloat(Rest(iSampleL) + 32768) / dblAmpMax
+                        For iSample = udtMax(iCrossR).a_Cross_xFrom To udtMax(iCrossR).b_Cross_xTo Step 2
+                            dblSource = TableFloat(Rest(iSample) + 32768) / dblAmpMax
 
                             If dblSource > 0 Then
                                 If dblSource = 1 Then iAmpDir1 = -1
 
                                 If iAmpDir1 > 0 Then
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponentInverse * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponentInverse
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((smpUpperBound16 * dblSource), 0)
                                     If dblSource > smpUpperBound16 Then dblSource = smpUpperBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 Else
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL0 * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL0
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponent * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponent
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((smpUpperBound16 * dblSource), 0)
                                     If dblSource > smpUpperBound16 Then dblSource = smpUpperBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 End If
 
                             End If
-                        Next iSampleL
+                        Next iSample
 
                     ElseIf Rest(udtMax(iCrossR).a_Cross_xFrom) < 0 Then
                         ' negative wave
                         dblAmpMax = -udtMax(iCrossR).c_Max_yValue
                         iAmpDir1 = -1
-                        For iSampleL = udtMax(iCrossR).a_Cross_xFrom To udtMax(iCrossR).b_Cross_xTo Step 2
-                            dblSource = TableFloat(Rest(iSampleL) + 32768) / dblAmpMax
+                        For iSample = udtMax(iCrossR).a_Cross_xFrom To udtMax(iCrossR).b_Cross_xTo Step 2
+                            dblSource = TableFloat(Rest(iSample) + 32768) / dblAmpMax
 
                             If dblSource > 0 Then
                                 If dblSource = 1 Then iAmpDir1 = 1
 
                                 If iAmpDir1 < 0 Then
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL0 * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL0
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponent * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponent
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((32768 * dblSource), 0)
                                     If dblSource < smpLowerBound16 Then dblSource = smpLowerBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 Else
                                     dblSource = (dblSource * 0.618) + (Math.Atan(dblSource) * 0.382)
-                                    dblSource = (dblMixL * dblSource) + (dblMixL0 * ((dblSource ^ dblAmpL * Math.Sin(dblSource) * Math.Cos(dblSource))))
-                                    dblSource = dblSource ^ dblAmpL
+                                    dblSource = (dblMixPlain * dblSource) + (dblMixShaped * ((dblSource ^ dblExponentInverse * Math.Sin(dblSource) * Math.Cos(dblSource))))
+                                    dblSource = dblSource ^ dblExponentInverse
                                     dblSource = dblSource * dblAmpMax
                                     dblSource = Math.Round((32768 * dblSource), 0)
                                     If dblSource < smpLowerBound16 Then dblSource = smpLowerBound16
-                                    Rest(iSampleL) = CShort(dblSource)
+                                    Rest(iSample) = CShort(dblSource)
                                 End If
 
                             End If
-                        Next iSampleL
+                        Next iSample
 
                     End If
                 Next iCrossR
@@ -288,13 +288,13 @@ Partial Module modWaveEffects7
 
         ' Only the difference between shaped and source is smoothed and then added back to the
         ' source. Entries of the unselected channel stay 0.
-        Dim NormalsSamp(UBound(Rest)) As Short
+        Dim DiffSamples(UBound(Rest)) As Short
 
         'run while loops for pos and neg waves
         dblAmpCurr = 0
-        For iSampleL = iChStart To iUboundLoop Step iChIncBy
+        For iSample = iChStart To iUboundLoop Step iChIncBy
 
-            dblAmpCurr = CDbl(Rest(iSampleL)) - CDbl(srcSamples(iSampleL))
+            dblAmpCurr = CDbl(Rest(iSample)) - CDbl(srcSamples(iSample))
             'restrictions for overflow
             If dblAmpCurr > (smpUpperBound16) Then
                 dblAmpCurr = (smpUpperBound16)
@@ -302,16 +302,16 @@ Partial Module modWaveEffects7
                 dblAmpCurr = smpLowerBound16
             End If
 
-            NormalsSamp(iSampleL) = CShort(dblAmpCurr)
-        Next iSampleL
+            DiffSamples(iSample) = CShort(dblAmpCurr)
+        Next iSample
 
-        fnVolSmooth(NormalsSamp, uChannels)
+        fnVolSmooth(DiffSamples, uChannels)
 
         'run while loops for pos and neg waves
         dblAmpSum = 0
-        For iSampleL = iChStart To iUboundLoop Step iChIncBy
+        For iSample = iChStart To iUboundLoop Step iChIncBy
 
-            dblAmpSum = CDbl(srcSamples(iSampleL)) + CDbl(NormalsSamp(iSampleL))
+            dblAmpSum = CDbl(srcSamples(iSample)) + CDbl(DiffSamples(iSample))
             'restrictions for overflow
             If dblAmpSum > (smpUpperBound16) Then
                 dblAmpSum = (smpUpperBound16)
@@ -319,8 +319,8 @@ Partial Module modWaveEffects7
                 dblAmpSum = smpLowerBound16
             End If
 
-            Rest(iSampleL) = CShort(dblAmpSum)
-        Next iSampleL
+            Rest(iSample) = CShort(dblAmpSum)
+        Next iSample
 
 
         If dblStrength >= 1.0 Then Return Rest
@@ -342,12 +342,12 @@ Partial Module modWaveEffects7
         If UBound(Rest) + 1 > 131070 And fnIsReadyTableMix(dblMixA, dblMixB) Then
 
             'Rest mixing by tables method (the fastest one possible)
-            For iSampleL = iChStart To iUboundLoop Step iChIncBy
+            For iSample = iChStart To iUboundLoop Step iChIncBy
 
                 ' With integer overflow checks on, the VB default, an overflowing Short sum raises
                 ' an error and ends in L1.
-                Rest(iSampleL) = CShort(TableMixA(srcSamples(iSampleL) + 32768) + TableMixB(Rest(iSampleL) + 32768))
-            Next iSampleL
+                Rest(iSample) = TableMixA(srcSamples(iSample) + 32768) + TableMixB(Rest(iSample) + 32768)
+            Next iSample
 
         Else
             'Rest mix
@@ -356,10 +356,10 @@ Partial Module modWaveEffects7
             dblSampleB = 0
             dblSampleR = 0
 
-            For iSampleL = iChStart To iUboundLoop Step iChIncBy
+            For iSample = iChStart To iUboundLoop Step iChIncBy
 
-                dblSampleA = srcSamples(iSampleL) * dblMixA
-                dblSampleB = Rest(iSampleL) * dblMixB
+                dblSampleA = srcSamples(iSample) * dblMixA
+                dblSampleB = Rest(iSample) * dblMixB
 
                 'Rest mixing by averaging method
                 dblSampleR = Math.Round((dblSampleA + dblSampleB), 0)
@@ -367,8 +367,8 @@ Partial Module modWaveEffects7
                 If dblSampleR > (smpUpperBound16 * 1) Then dblSampleR = (smpUpperBound16 * 1)
                 If dblSampleR < (smpLowerBound16 * 1) Then dblSampleR = (smpLowerBound16 * 1)
 
-                Rest(iSampleL) = CShort(dblSampleR)
-            Next iSampleL
+                Rest(iSample) = CShort(dblSampleR)
+            Next iSample
         End If
 
         'all came fine
@@ -401,7 +401,7 @@ L1:
         Dim iChStart As Integer 'loop variables
         Dim iChIncBy As Integer '1-mono, 2-stereo
         Dim iUboundLoop As Integer
-        Dim iSampleL As Integer
+        Dim iSample As Integer
 
         Dim dblSourceSampleA As Double
         Dim dblSourceSampleB As Double
@@ -418,7 +418,7 @@ L1:
             If dblStrength <= 0.0 Then Return Rest
 
             'variables set
-            iSampleL = 0
+            iSample = 0
 
             iChStart = 0
             iUboundLoop = UBound(srcSamples)
@@ -437,11 +437,11 @@ L1:
 
             ' The first two and last two indices are left unmapped; in stereo that is the first
             ' and last sample of the channel.
-            For iSampleL = iChStart + 2 To iUboundLoop - 2 Step iChIncBy
+            For iSample = iChStart + 2 To iUboundLoop - 2 Step iChIncBy
 
-                Rest(iSampleL) = TableCrunchtone(Rest(iSampleL) + 32768)
+                Rest(iSample) = TableCrunchtone(Rest(iSample) + 32768)
 
-            Next iSampleL
+            Next iSample
 
             fnVolSmooth(Rest, uChannels)
         Else
@@ -463,24 +463,24 @@ L1:
         If UBound(Rest) + 1 > 131070 And fnIsReadyTableMix(dblMixA, dblMixB) Then
 
             'Rest mixing by tables method (the fastest one possible)
-            For iSampleL = iChStart To iUboundLoop Step iChIncBy
-                Rest(iSampleL) = CShort(TableMixA(srcSamples(iSampleL) + 32768) + TableMixB(Rest(iSampleL) + 32768))
+            For iSample = iChStart To iUboundLoop Step iChIncBy
+                Rest(iSample) = TableMixA(srcSamples(iSample) + 32768) + TableMixB(Rest(iSample) + 32768)
 
-            Next iSampleL
+            Next iSample
 
         Else
             dblSourceSampleA = 0
             dblSourceSampleB = 0
 
-            For iSampleL = iChStart To iUboundLoop Step iChIncBy
+            For iSample = iChStart To iUboundLoop Step iChIncBy
                 'Rest mix
 
-                dblSourceSampleA = Math.Round((srcSamples(iSampleL) * dblMixA), 0)
-                dblSourceSampleB = Math.Round((Rest(iSampleL) * dblMixB), 0)
+                dblSourceSampleA = Math.Round((srcSamples(iSample) * dblMixA), 0)
+                dblSourceSampleB = Math.Round((Rest(iSample) * dblMixB), 0)
 
-                Rest(iSampleL) = CShort(dblSourceSampleA) + CShort(dblSourceSampleB)
+                Rest(iSample) = CShort(dblSourceSampleA) + CShort(dblSourceSampleB)
 
-            Next iSampleL
+            Next iSample
         End If
 
         'all came fine
@@ -519,9 +519,9 @@ SafeQuit:
         Dim RmsCoeff() As Integer
         Dim lngCount As Integer
         Dim CoeffsProcessed() As Double
-        Dim X2 As Double
-        Dim X1 As Double
-        Dim X0 As Double
+        Dim dblShareHigh As Double
+        Dim dblShareLow As Double
+        Dim dblBpmMax As Double
         Dim BeatLengthRms As Double
         Dim Tick As Integer
         Dim tmpCounter As Integer
@@ -531,12 +531,12 @@ SafeQuit:
         Dim dblAverageMedianDec As Double
         Dim dblAverageMode As Double
 
-        Dim dblBpmL As Double
+        Dim dblBpmFound As Double
         Dim dblBpmAverage As Double
         Dim dblBpmMin As Double
         Dim dblBpmR As Double
 
-        Dim dblBpmLRange As Double
+        Dim dblBpmL As Double
 
         Dim dblBpmResult As Double
 
@@ -550,7 +550,7 @@ SafeQuit:
 
         ReDim RmsItems(0)
 
-        dblBpmL = 0
+        dblBpmFound = 0
         ReDim CoeffsProcessed(0)
 
         'let's define beginning and end backup variables of the arrays to be compared
@@ -571,14 +571,14 @@ SafeQuit:
         dblAverageMean = 0
 
         dblBpmAverage = 0
-        dblBpmLRange = 0
+        dblBpmL = 0
         dblBpmR = 0
         dblBpmResult = 0
 
         Tick = 0
-        X1 = 0
-        X2 = 0
-        X0 = 0
+        dblShareLow = 0
+        dblShareHigh = 0
+        dblBpmMax = 0
         dblBpmMin = 0
 
         'separate division of routine for left and right channels
@@ -610,14 +610,14 @@ SafeQuit:
                 If UBound(RmsCoeff) > 1 Then
 
                     'lower proportion of the middle point
-                    X1 = 0.5
+                    dblShareLow = 0.5
                     'upper proportion of the middle point
-                    X2 = (1 - X1)
+                    dblShareHigh = (1 - dblShareLow)
 
                     'upper BPM boundary
-                    X0 = 160
+                    dblBpmMax = 160
                     'lower BPM boundary
-                    dblBpmMin = 240 - X0
+                    dblBpmMin = 240 - dblBpmMax
 
                     'find average positions of these coefficients
 
@@ -643,23 +643,23 @@ SafeQuit:
 
                                 'define if the point is inside the proper node
 
-                                If dblGap1 > dblGap2 * X1 And dblGap1 < dblGap2 * X2 Then
+                                If dblGap1 > dblGap2 * dblShareLow And dblGap1 < dblGap2 * dblShareHigh Then
                                     ' dblGap2 spans two beats, so half of it is one beat; a span
                                     ' of 1.0 second gives 60 / 0.5 = 120 BPM.
-                                    dblBpmL = 60 / (dblGap2 / 2)
-                                    If dblBpmL > 0 Then
+                                    dblBpmFound = 60 / (dblGap2 / 2)
+                                    If dblBpmFound > 0 Then
 
                                         'set low and high BPM boundaries
 
-                                        Do While dblBpmL > X0
-                                            dblBpmL = dblBpmL / 2
+                                        Do While dblBpmFound > dblBpmMax
+                                            dblBpmFound = dblBpmFound / 2
                                         Loop
-                                        Do While dblBpmL < dblBpmMin
-                                            dblBpmL = dblBpmL * 2
+                                        Do While dblBpmFound < dblBpmMin
+                                            dblBpmFound = dblBpmFound * 2
                                         Loop
 
                                         lngCount = lngCount + 1
-                                        CoeffsProcessed(lngCount) = Math.Round(dblBpmL, 0)
+                                        CoeffsProcessed(lngCount) = Math.Round(dblBpmFound, 0)
 
                                     End If
                                 End If
@@ -667,11 +667,11 @@ SafeQuit:
                         Next tmpCounter
 
                         'correct the boundaries dynamically, changing the strictness of evaluation
-                        X1 = X1 * 0.975
-                        X2 = 1 - X1
+                        dblShareLow = dblShareLow * 0.975
+                        dblShareHigh = 1 - dblShareLow
 
                         'correct border thresholds as well
-                        X0 = X0 / 0.896
+                        dblBpmMax = dblBpmMax / 0.896
                         dblBpmMin = dblBpmMin * 0.896
 
                         Tick = Tick + 1
@@ -701,7 +701,7 @@ SafeQuit:
 
 
             If iChannel = 1 Then
-                dblBpmLRange = dblBpmAverage
+                dblBpmL = dblBpmAverage
             Else
                 dblBpmR = dblBpmAverage
             End If
@@ -712,27 +712,27 @@ SafeQuit:
         dblBpmResult = 0
         ' If only one channel produced a tempo it is used alone; if neither did, the result stays
         ' 0.
-        If dblBpmLRange <= 0 Or dblBpmR <= 0 Then
+        If dblBpmL <= 0 Or dblBpmR <= 0 Then
 
-            If dblBpmLRange <= 0 And dblBpmR > 0 Then dblBpmResult = dblBpmR
-            If dblBpmLRange > 0 And dblBpmR <= 0 Then dblBpmResult = dblBpmLRange
+            If dblBpmL <= 0 And dblBpmR > 0 Then dblBpmResult = dblBpmR
+            If dblBpmL > 0 And dblBpmR <= 0 Then dblBpmResult = dblBpmL
 
         Else
 
-            If dblBpmLRange * 0.975 < dblBpmR And dblBpmLRange / 0.975 > dblBpmR Then
-                dblBpmResult = (dblBpmLRange + dblBpmR) / 2
-            ElseIf dblBpmLRange < dblBpmR Then
+            If dblBpmL * 0.975 < dblBpmR And dblBpmL / 0.975 > dblBpmR Then
+                dblBpmResult = (dblBpmL + dblBpmR) / 2
+            ElseIf dblBpmL < dblBpmR Then
                 ' If the higher channel is about 1.5 times the lower one, the lower is scaled by
                 ' 1.5 and averaged with it; otherwise the lower channel's tempo is taken. Left 100
                 ' and right 148 give (150 + 148) / 2 = 149.
-                If (1.5 * dblBpmLRange) * 0.975 < dblBpmR And (1.5 * dblBpmLRange) / 0.975 > dblBpmR Then
-                    dblBpmResult = ((1.5 * dblBpmLRange) + dblBpmR) / 2
+                If (1.5 * dblBpmL) * 0.975 < dblBpmR And (1.5 * dblBpmL) / 0.975 > dblBpmR Then
+                    dblBpmResult = ((1.5 * dblBpmL) + dblBpmR) / 2
                 Else
-                    dblBpmResult = dblBpmLRange
+                    dblBpmResult = dblBpmL
                 End If
             Else
-                If dblBpmLRange * 0.975 < (1.5 * dblBpmR) And dblBpmLRange / 0.975 > (1.5 * dblBpmR) Then
-                    dblBpmResult = (dblBpmLRange + (1.5 * dblBpmR)) / 2
+                If dblBpmL * 0.975 < (1.5 * dblBpmR) And dblBpmL / 0.975 > (1.5 * dblBpmR) Then
+                    dblBpmResult = (dblBpmL + (1.5 * dblBpmR)) / 2
                 Else
                     dblBpmResult = dblBpmR
                 End If
@@ -812,7 +812,7 @@ InputProblem:
                                 ' Rnd(1) lies in [0, 1), so Rnd16 ends in -127..128 after
                                 ' rounding. The sequence follows the shared VB generator, which is
                                 ' not seeded here.
-                                Rnd16 = CShort(CSng(Rnd(1) * smpRange8 - smpHalf8))
+                                Rnd16 = CShort(Rnd(1) * smpRange8 - smpHalf8)
 
                                 intUpper = smpUpperA - Rnd16
                                 intLower = smpLowerA + Rnd16
@@ -821,7 +821,7 @@ InputProblem:
                                 ' and 31743.
                                 If Rest(i2) < intUpper Then
                                     If Rest(i2) > intLower Then
-                                        Rest(i2) = CShort((Rest(i2) + Rnd16))
+                                        Rest(i2) = Rest(i2) + Rnd16
                                     End If
                                 End If
                                 sngNormalized = 1 - dblStrength0
@@ -846,13 +846,13 @@ InputProblem:
                         dblStrength0 = dblStrength * (1 - (Math.Pow(Cross(i).c_Max_yValue, 0.5)))
                         If dblStrength0 > 0 Then
                             For i2 = Cross(i).a_Cross_xFrom To Cross(i).b_Cross_xTo Step 2
-                                Rnd16 = CShort(CSng(Rnd(1) * smpRange8 - smpHalf8))
+                                Rnd16 = CShort(Rnd(1) * smpRange8 - smpHalf8)
 
                                 intUpper = smpUpperA - Rnd16
                                 intLower = smpLowerA + Rnd16
                                 If Rest(i2) < intUpper Then
                                     If Rest(i2) > intLower Then
-                                        Rest(i2) = CShort((Rest(i2) + Rnd16))
+                                        Rest(i2) = Rest(i2) + Rnd16
                                     End If
                                 End If
                                 sngNormalized = 1 - dblStrength0
@@ -970,11 +970,11 @@ InputProblem:
         'defines the positions where D.C. wave crosses zero
         'for both positive and negative wave and it's maximal values
 
-        Dim X() As udtCrossMax
+        Dim Cross() As udtCrossMax
         Dim Safe() As udtCrossMax
         Dim i As Integer
         Dim i0 As Integer
-        Dim i1 As Integer
+        Dim iChStart As Integer
         Dim intMaxPos As Short
         Dim intMaxNeg As Short
         Dim dblMaxPos As Double
@@ -988,36 +988,36 @@ InputProblem:
 
         ' There is at most one region per per-channel sample, plus a spare, even if the sign
         ' changes at every step.
-        ReDim X(UBound(srcSamples) \ 2 + 1)
+        ReDim Cross(UBound(srcSamples) \ 2 + 1)
 
         i = 0
-        i1 = 0
+        iChStart = 0
         'set up channel treatment limits
         'default is left channel selection of 16-bit array
         iLoopEnd = UBound(srcSamples) - 1
         If uChannels = udtChannelSelect.b_Only_Channel_Right Then
-            i1 = 1
+            iChStart = 1
             iLoopEnd = UBound(srcSamples)
         End If
 
         i0 = 0
-        X(0).a_Cross_xFrom = i1
-        For i0 = i1 To iLoopEnd - 2 Step 2
+        Cross(0).a_Cross_xFrom = iChStart
+        For i0 = iChStart To iLoopEnd - 2 Step 2
             ' Math.Sign gives 0 its own sign, so a run of zero samples forms a region of its own.
             If Math.Sign(srcSamples(i0)) <> Math.Sign(srcSamples(i0 + 2)) Then
-                X(i).b_Cross_xTo = i0
+                Cross(i).b_Cross_xTo = i0
                 i = i + 1
                 ' Region bounds are inclusive and fall on the channel's own index parity.
-                X(i).a_Cross_xFrom = i0 + 2
+                Cross(i).a_Cross_xFrom = i0 + 2
             End If
         Next i0
-        X(i).b_Cross_xTo = iLoopEnd
+        Cross(i).b_Cross_xTo = iLoopEnd
         If i = 0 Then
-            ReDim Preserve X(0)
-            X(0).c_Max_yValue = 0
+            ReDim Preserve Cross(0)
+            Cross(0).c_Max_yValue = 0
         Else
 
-            ReDim Preserve X(0 To i)
+            ReDim Preserve Cross(0 To i)
 
             'now find a maximum amplitude (positive and negative
             'respectively) of each wave
@@ -1026,15 +1026,15 @@ InputProblem:
             intMaxNeg = 0
             dblMaxPos = 0
             dblMaxNeg = 0
-            For ix = 0 To UBound(X)
+            For ix = 0 To UBound(Cross)
                 intMaxPos = 0
                 intMaxNeg = 0
                 dblMaxPos = 0
                 dblMaxNeg = 0
                 'do it only if we have a wave range
-                If X(ix).b_Cross_xTo > X(ix).a_Cross_xFrom Then
+                If Cross(ix).b_Cross_xTo > Cross(ix).a_Cross_xFrom Then
 
-                    For i0 = X(ix).a_Cross_xFrom To X(ix).b_Cross_xTo Step 2
+                    For i0 = Cross(ix).a_Cross_xFrom To Cross(ix).b_Cross_xTo Step 2
 
                         If srcSamples(i0) > intMaxPos Then
                             intMaxPos = srcSamples(i0)
@@ -1047,12 +1047,12 @@ InputProblem:
                 ' Dividing the negative peak by -32768 gives a positive fraction. The region keeps
                 ' the larger of the two, in 0..1; a peak of -16384 gives 0.5.
                 dblMaxNeg = intMaxNeg / smpLowerBound16
-                X(ix).c_Max_yValue = dblMaxNeg
-                If dblMaxPos > dblMaxNeg Then X(ix).c_Max_yValue = dblMaxPos
+                Cross(ix).c_Max_yValue = dblMaxNeg
+                If dblMaxPos > dblMaxNeg Then Cross(ix).c_Max_yValue = dblMaxPos
             Next ix
         End If
 
-        Return X
+        Return Cross
 
 L1:
         On Error Resume Next
