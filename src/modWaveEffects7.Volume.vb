@@ -27,11 +27,11 @@ Partial Module modWaveEffects7
 
         Dim dstSamples(UBound(srcSamples)) As Short
 
-        Dim lngSamplesCount As Integer
+        Dim lngSample As Integer
         Dim lngPairsCount As Integer
         Dim i As Integer
-        Dim r As Integer
-        Dim q As Integer
+        Dim lngRightOnly As Integer
+        Dim lngLeftOnly As Integer
         Dim lngSilence As Integer
 
         Dim dblPcntLo As Double
@@ -41,68 +41,68 @@ Partial Module modWaveEffects7
         Dim dblPcntSilence As Double
         Dim dblPcntUnconsidered As Double
 
-        Dim lngPcntMulti As Integer
+        Dim lngOpposite As Integer
 
-        Dim sngDifferenceMeanAmplitude As Double
+        Dim dblDifferenceSum As Double
         Dim lngCounter As Integer
         Dim sngMeanDiff As Double
 
         Dim sngL As Double
         Dim sngR As Double
         Dim sngM As Double
-        Dim intControl As Integer
+        Dim lngMatching As Integer
 
 
         'identify identic counterparts
-        lngSamplesCount = 0
+        lngSample = 0
         lngPairsCount = 0
-        intControl = 0
+        lngMatching = 0
         lngCounter = 0
-        sngDifferenceMeanAmplitude = 0
+        dblDifferenceSum = 0
         sngL = 0
         sngR = 0
-        r = 0
-        q = 0
+        lngRightOnly = 0
+        lngLeftOnly = 0
         lngSilence = 0
-        lngPcntMulti = 0
+        lngOpposite = 0
         i = 0
         ' Stepping by two over UBound-1 visits every left/right pair, and a trailing unpaired
         ' sample is not classified.
-        For lngSamplesCount = 0 To UBound(srcSamples) - 1 Step 2
+        For lngSample = 0 To UBound(srcSamples) - 1 Step 2
 
-            sngL = srcSamples(lngSamplesCount)
-            sngR = srcSamples(lngSamplesCount + 1)
+            sngL = srcSamples(lngSample)
+            sngR = srcSamples(lngSample + 1)
 
             ' Pairs where either channel is zero go to the silence, left-only or right-only counts
             ' and never into the difference mean. Silent or one-sided passages therefore cannot
             ' disqualify dual mono.
             If sngL <> 0 And sngR <> 0 Then 'no null channels
                 ' Exact opposites count as matching so they do not raise the difference mean. They
-                ' are also counted in lngPcntMulti to choose phase-aware averaging later.
+                ' are also counted in lngOpposite to choose phase-aware averaging later.
                 If sngL + sngR = 0 Then 'identically opposite phases and area normalized
-                    lngPcntMulti += 1 'reject
-                    intControl += 1
+                    lngOpposite += 1 'reject
+                    lngMatching += 1
                 ElseIf sngL - sngR = 0 Then 'identic
-                    intControl += 1
+                    lngMatching += 1
                 Else 'unconsidered
                     i += 1
-                    sngDifferenceMeanAmplitude += Math.Abs(sngL - sngR)
+                    dblDifferenceSum += Math.Abs(sngL - sngR)
                     lngCounter += 1
                 End If
             ElseIf sngL = 0 And sngR <> 0 Then 'right only
-                r += 1
-                intControl += 1
+                lngRightOnly += 1
+                lngMatching += 1
             ElseIf sngL <> 0 And sngR = 0 Then 'left only
-                q += 1
-                intControl += 1
+                lngLeftOnly += 1
+                lngMatching += 1
             Else 'complete silence
                 lngSilence += 1
-                intControl += 1
+                lngMatching += 1
             End If
 
             lngPairsCount += 1
 
-        Next lngSamplesCount
+        Next lngSample
 
         If lngPairsCount <= 0 Then
             BlockCopy(srcSamples, 0, dstSamples, 0, ByteLength(srcSamples))
@@ -111,10 +111,10 @@ Partial Module modWaveEffects7
         End If
 
         dblPcntSilence = lngSilence / lngPairsCount
-        dblPcntRo = r / lngPairsCount
-        dblPcntLo = q / lngPairsCount
-        dblPcntIdent = intControl / lngPairsCount
-        dblPcntLoRo = lngPcntMulti / lngPairsCount
+        dblPcntRo = lngRightOnly / lngPairsCount
+        dblPcntLo = lngLeftOnly / lngPairsCount
+        dblPcntIdent = lngMatching / lngPairsCount
+        dblPcntLoRo = lngOpposite / lngPairsCount
         dblPcntUnconsidered = i / lngPairsCount
 
         'limit the impact of non meaningful samples
@@ -124,7 +124,7 @@ Partial Module modWaveEffects7
         ' most pairs are opposite.
         If lngCounter > 0 Then
             'calculate semi average difference without allowing octaves
-            sngMeanDiff = (sngDifferenceMeanAmplitude / lngCounter) / 2
+            sngMeanDiff = (dblDifferenceSum / lngCounter) / 2
             If sngMeanDiff >= 0 Then
                 sngMeanDiff /= 32767
             Else
@@ -195,13 +195,13 @@ Partial Module modWaveEffects7
                     ' range is reachable both ways. The clamps keep CShort from overflowing if a
                     ' table value falls outside -1..1.
                     sngM = Math.Round(sngM * 32767, 0)
-                    If sngM > 32767 Then
-                        sngM = 32767
+                    If sngM > smpUpperBound16 Then
+                        sngM = smpUpperBound16
                     End If
                 Else
                     sngM = Math.Round(sngM * 32768, 0)
-                    If sngM < -32768 Then
-                        sngM = -32768
+                    If sngM < smpLowerBound16 Then
+                        sngM = smpLowerBound16
                     End If
                 End If
                 dstSamples(i) = CShort(sngM)
@@ -232,13 +232,13 @@ Partial Module modWaveEffects7
                     'from table float to table short
                     If sngM >= 0 Then
                         sngM = Math.Round(sngM * 32767, 0)
-                        If sngM > 32767 Then
-                            sngM = 32767
+                        If sngM > smpUpperBound16 Then
+                            sngM = smpUpperBound16
                         End If
                     Else
                         sngM = Math.Round(sngM * 32768, 0)
-                        If sngM < -32768 Then
-                            sngM = -32768
+                        If sngM < smpLowerBound16 Then
+                            sngM = smpLowerBound16
                         End If
                     End If
                     dstSamples(i) = CShort(sngM)
@@ -255,13 +255,13 @@ Partial Module modWaveEffects7
                     'from table float to table short
                     If sngM >= 0 Then
                         sngM = Math.Round(sngM * 32767, 0)
-                        If sngM > 32767 Then
-                            sngM = 32767
+                        If sngM > smpUpperBound16 Then
+                            sngM = smpUpperBound16
                         End If
                     Else
                         sngM = Math.Round(sngM * 32768, 0)
-                        If sngM < -32768 Then
-                            sngM = -32768
+                        If sngM < smpLowerBound16 Then
+                            sngM = smpLowerBound16
                         End If
                     End If
                     dstSamples(i) = CShort(sngM)
@@ -301,7 +301,7 @@ L1:
         ' All work is done on this copy, and srcSamples itself is never passed to the helpers.
         BlockCopy(srcSamples, 0, dstSamples, 0, ByteLength(srcSamples))
 
-        Dim dblRmsSamples As Double
+        Dim dblRmsRatio As Double
         Dim dblOriginalRms As Double
 
         ' Modes are checked in order: factor, then limiter, then RMS target. booIsFactor defaults
@@ -333,27 +333,27 @@ L1:
             ' Silent input, with an RMS of 0, returns the unchanged copy and avoids dividing by
             ' zero.
             If dblOriginalRms > 0 Then
-                dblRmsSamples = dblValue / dblOriginalRms
-                If dblRmsSamples > 1 Then
+                dblRmsRatio = dblValue / dblOriginalRms
+                If dblRmsRatio > 1 Then
                     ' The target is capped at the level fnMathDbToPcent gives for dblLoudestRmsDb,
                     ' and the ratio is recomputed from the capped target.
                     If dblValue > fnMathDbToPcent(dblLoudestRmsDb) Then dblValue = fnMathDbToPcent(dblLoudestRmsDb) 'do not allow for clipping
-                    dblRmsSamples = dblValue / dblOriginalRms
-                    If dblRmsSamples > 1 Then
+                    dblRmsRatio = dblValue / dblOriginalRms
+                    If dblRmsRatio > 1 Then
                         ' The increase overshoots by about 6 percent, the RMS is then measured
                         ' again, and the correction only ever lowers the level toward the target.
                         ' Example: RMS 0.1 with target 0.2 gives ratio 2, which is applied as
                         ' 2.1236. A measured 0.21 then leads to a decrease by about 0.952.
-                        fnVolIncrease(dstSamples, uChannels, dblRmsSamples * 1.0618034, dblLoudestRmsDb)
+                        fnVolIncrease(dstSamples, uChannels, dblRmsRatio * 1.0618034, dblLoudestRmsDb)
                         dblOriginalRms = fnVolRmsGet(dstSamples, uChannels) 'verify real RMS
-                        dblRmsSamples = dblValue / dblOriginalRms
-                        If dblRmsSamples < 1 Then
-                            fnVolDecrease(dstSamples, uChannels, dblRmsSamples, dblLoudestRmsDb)
+                        dblRmsRatio = dblValue / dblOriginalRms
+                        If dblRmsRatio < 1 Then
+                            fnVolDecrease(dstSamples, uChannels, dblRmsRatio, dblLoudestRmsDb)
                         End If
                     End If
-                ElseIf dblRmsSamples < 1 Then
+                ElseIf dblRmsRatio < 1 Then
                     'ensure minimum security limits and zero crossing
-                    fnVolDecrease(dstSamples, uChannels, dblRmsSamples, dblLoudestRmsDb)
+                    fnVolDecrease(dstSamples, uChannels, dblRmsRatio, dblLoudestRmsDb)
                 End If
             End If
 
@@ -388,7 +388,7 @@ L0:
 
         If Not fnIsReadyTableFactor() Then GoTo L2
         ' The product is held in an Integer so it can exceed the Short range before clamping.
-        Dim bytTemp As Integer
+        Dim intProduct As Integer
         Dim lngArray As Integer
 
         lngArray = UBound(srcSamples) + 1
@@ -407,7 +407,7 @@ L0:
         Dim i As Integer
         Dim j As Integer
         Dim m As Integer
-        Dim random_attenuate_by As Double
+        Dim dblSegmentFactor As Double
         Dim randomFactor As Double
         Dim randomAttenuation As Double
         Dim k As Integer
@@ -533,14 +533,14 @@ L0:
                                     ' value is used, reduced at random by up to about 0.78
                                     ' percent, since Rnd is in 0..1 and randomAttenuation is about
                                     ' 0.0078.
-                                    random_attenuate_by = TableFactor(shtNeg + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtNeg + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     ' The next segment starts at the first sample past this
                                     ' crossing, so segments never overlap.
@@ -556,14 +556,14 @@ L0:
                                             shtPos = dstSamples(m)
                                         End If
                                     Next m
-                                    random_attenuate_by = TableFactor(shtPos + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtPos + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     j = k + 2
                                 End If
@@ -598,14 +598,14 @@ L0:
                                             shtNeg = dstSamples(m)
                                         End If
                                     Next m
-                                    random_attenuate_by = TableFactor(shtNeg + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtNeg + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     j = k + 2
                                 End If
@@ -618,14 +618,14 @@ L0:
                                             shtPos = dstSamples(m)
                                         End If
                                     Next m
-                                    random_attenuate_by = TableFactor(shtPos + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtPos + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     j = k + 2
                                 End If
@@ -659,14 +659,14 @@ L0:
                                             shtNeg = dstSamples(m)
                                         End If
                                     Next m
-                                    random_attenuate_by = TableFactor(shtNeg + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtNeg + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     j = k + 2
                                 End If
@@ -679,14 +679,14 @@ L0:
                                             shtPos = dstSamples(m)
                                         End If
                                     Next m
-                                    random_attenuate_by = TableFactor(shtPos + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtPos + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     j = k + 2
                                 End If
@@ -720,14 +720,14 @@ L0:
                                             shtNeg = dstSamples(m)
                                         End If
                                     Next m
-                                    random_attenuate_by = TableFactor(shtNeg + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtNeg + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     j = k + 2
                                 End If
@@ -740,14 +740,14 @@ L0:
                                             shtPos = dstSamples(m)
                                         End If
                                     Next m
-                                    random_attenuate_by = TableFactor(shtPos + 32768)
-                                    If dblFactor < random_attenuate_by Then
-                                        random_attenuate_by = dblFactor
+                                    dblSegmentFactor = TableFactor(shtPos + 32768)
+                                    If dblFactor < dblSegmentFactor Then
+                                        dblSegmentFactor = dblFactor
                                     Else
-                                        random_attenuate_by *= (randomFactor + (randomAttenuation * Rnd()))
+                                        dblSegmentFactor *= (randomFactor + (randomAttenuation * Rnd()))
                                     End If
                                     For m = j To k Step 2
-                                        dstSamples(m) = CShort(random_attenuate_by * dstSamples(m))
+                                        dstSamples(m) = CShort(dblSegmentFactor * dstSamples(m))
                                     Next m
                                     j = k + 2
                                 End If
@@ -772,40 +772,40 @@ L0:
                 Select Case uChannels
                     Case udtLxR.a_LeftOnly  'left only (x2 channels)
                         For i = 0 To UBound(dstSamples) - 1 Step 2
-                            bytTemp = dstSamples(i)
+                            intProduct = dstSamples(i)
                             ' CInt rounds to nearest with ties to even before the clamp. Example:
                             ' factor 2 on 20000 gives 40000, which is pinned to 32439.
-                            bytTemp = CInt(bytTemp * dblFactor)
-                            If bytTemp > shtPos Then
+                            intProduct = CInt(intProduct * dblFactor)
+                            If intProduct > shtPos Then
                                 dstSamples(i) = shtPos
-                            ElseIf bytTemp < shtNeg Then
+                            ElseIf intProduct < shtNeg Then
                                 dstSamples(i) = shtNeg
                             Else
-                                dstSamples(i) = CShort(bytTemp)
+                                dstSamples(i) = CShort(intProduct)
                             End If
                         Next i
                     Case udtLxR.b_BothSides  'both
                         For i = 0 To UBound(dstSamples)
-                            bytTemp = dstSamples(i)
-                            bytTemp = CInt(bytTemp * dblFactor)
-                            If bytTemp > shtPos Then
+                            intProduct = dstSamples(i)
+                            intProduct = CInt(intProduct * dblFactor)
+                            If intProduct > shtPos Then
                                 dstSamples(i) = shtPos
-                            ElseIf bytTemp < shtNeg Then
+                            ElseIf intProduct < shtNeg Then
                                 dstSamples(i) = shtNeg
                             Else
-                                dstSamples(i) = CShort(bytTemp)
+                                dstSamples(i) = CShort(intProduct)
                             End If
                         Next i
                     Case udtLxR.c_RightOnly  'right only (x2 channels)
                         For i = 1 To UBound(dstSamples) Step 2
-                            bytTemp = dstSamples(i)
-                            bytTemp = CInt(bytTemp * dblFactor)
-                            If bytTemp > shtPos Then
+                            intProduct = dstSamples(i)
+                            intProduct = CInt(intProduct * dblFactor)
+                            If intProduct > shtPos Then
                                 dstSamples(i) = shtPos
-                            ElseIf bytTemp < shtNeg Then
+                            ElseIf intProduct < shtNeg Then
                                 dstSamples(i) = shtNeg
                             Else
-                                dstSamples(i) = CShort(bytTemp)
+                                dstSamples(i) = CShort(intProduct)
                             End If
                         Next i
                 End Select
