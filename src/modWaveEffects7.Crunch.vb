@@ -1086,7 +1086,7 @@ L1:
         ' A missing array returns before the outputs are reset, so the caller's values stay as
         ' passed.
         If srcSamples Is Nothing Then Exit Sub
-        If Not fnIsReadyTableRms() Then GoTo InputProblem
+        If Not fnIsReadyTableSquare() Then GoTo InputProblem
 
         dblMaxAmplitude = 0
         dblRms = 0
@@ -1109,7 +1109,7 @@ L1:
 
         iSample = 0
         For iSample = iChStart To iUboundLoop Step iChIncBy
-            dblSquare = TableRms(srcSamples(iSample) + 32768)
+            dblSquare = TableSquare(srcSamples(iSample) + 32768)
             ' Only positive table values count, so entries of 0 are left out of both the sum and
             ' the count and do not lower the RMS.
             If dblSquare > 0 Then

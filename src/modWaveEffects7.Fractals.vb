@@ -43,7 +43,7 @@ Partial Module modWaveEffects7
                     iCycleIndex = -1
 
                     If Not fnIsReadyTableFloat() Then GoTo PROC_SCANCORRUPTEDFILE
-                    If Not fnIsReadyTableRms() Then GoTo PROC_SCANCORRUPTEDFILE
+                    If Not fnIsReadyTableSquare() Then GoTo PROC_SCANCORRUPTEDFILE
 
                     '^ handle whether to skip or take every second value. A monophony file has no distinction at all
                     iAdj = 0
@@ -133,7 +133,7 @@ Partial Module modWaveEffects7
                                 ' here, and the one at K on the next step or, at the last frame,
                                 ' below.
                                 .b_xTo = K - 2
-                                .f_yRms += TableRms(iSample1 + 32768)
+                                .f_yRms += TableSquare(iSample1 + 32768)
                                 ' c_xMaxMin follows whichever extreme changed last. Starting at -1
                                 ' and 0 lets the first sample of either sign take it over.
                                 If iSample1 > iHighestValue Then iHighestValue = iSample1 : .c_xMaxMin = .b_xTo ' update index of max/min
@@ -143,7 +143,7 @@ Partial Module modWaveEffects7
                                     '^ update last item
                                     If Math.Sign(iSample1) = Math.Sign(iSample2) Then
                                         .b_xTo = K
-                                        .f_yRms += TableRms(iSample2 + 32768)
+                                        .f_yRms += TableSquare(iSample2 + 32768)
                                         If iSample2 > iHighestValue Then iHighestValue = iSample2 : .c_xMaxMin = .b_xTo
                                         If iSample2 < iLowestValue Then iLowestValue = iSample2 : .c_xMaxMin = .b_xTo
                                     End If
@@ -228,7 +228,7 @@ Partial Module modWaveEffects7
                                             ElseIf iSample1 < iLowestValue Then
                                                 iLowestValue = iSample1 : .c_xMaxMin = K
                                             End If
-                                            .f_yRms += TableRms(iSample1 + 32768)
+                                            .f_yRms += TableSquare(iSample1 + 32768)
                                             dNonzeroCount = dNonzeroCount + 1
                                         Next
                                         ' Unlike the first pass, zero samples are left out of the

@@ -193,15 +193,15 @@ Err_Handler:
     End Function
 
     'TableFloat squared, 0 at silence
-    Private Function fnIsReadyTableRms() As Boolean
+    Private Function fnIsReadyTableSquare() As Boolean
         On Error GoTo Err_Handler
-        If TableRms Is Nothing Then
+        If TableSquare Is Nothing Then
             If Not fnIsReadyTableFloat() Then Return False
             Dim dblTable(65535) As Double
             For i As Integer = 0 To 65535
                 dblTable(i) = TableFloat(i) * TableFloat(i)
             Next i
-            TableRms = dblTable
+            TableSquare = dblTable
         End If
         Return True
 Err_Handler:

@@ -5,7 +5,7 @@ Partial Module modWaveEffects7
     ''' Loudness ceiling in dB for the whole-channel gain limit, converted by fnMathDbToPcent.
     ''' </summary>
     Public MaxSensibleRmsDb As Double
-    Private TableRms() As Double
+    Private TableSquare() As Double
 
     ''' <summary>
     ''' Labels each sample of one channel of an interleaved stereo buffer. The result has the same
@@ -309,7 +309,7 @@ ErrHand:
                         thisPeakStyle = udtBumpStyle.f_Unknown
                     End If
                 End If
-                If Not fnIsReadyTableRms() Then GoTo ErrHand
+                If Not fnIsReadyTableSquare() Then GoTo ErrHand
                 dblLoudest = 0.0
                 dblPowerTotal = 0.0
                 intNonzeroTotal = 0
@@ -326,7 +326,7 @@ ErrHand:
                         Else
                             ' Offsetting by 32768 maps the full Short range -32768..32767 onto
                             ' table indices 0..65535.
-                            dblSamplePower = TableRms(32768 + srcSamples(xIndex))
+                            dblSamplePower = TableSquare(32768 + srcSamples(xIndex))
                             intNonzeroCount = intNonzeroCount + 1
                             dblPeakPowerSum = dblPeakPowerSum + dblSamplePower
                             If dblSamplePower > dblPeakPowerMax Then
