@@ -123,9 +123,9 @@ PROC_ERR:
         Dim arrSamples() As Short
         Dim arrSamplesEnveloped() As Short
         '
-        Dim BuffTypeTemp As String = IO.Path.GetTempFileName
+        Dim strTempFilePath As String = IO.Path.GetTempFileName
         '
-        fnWrap_FileSegment = objBufferIn.fnBuff_FileToFile(FileSource, BuffTypeTemp, PercentCentre, LengthSeconds)
+        fnWrap_FileSegment = objBufferIn.fnBuff_FileToFile(FileSource, strTempFilePath, PercentCentre, LengthSeconds)
         '
         Dim sngBitDepth As Short
         Dim sngChannels As Short
@@ -134,14 +134,14 @@ PROC_ERR:
         Dim strPlayTime As String = ""
         ' The sample rate for the output comes from the temp segment; this call's return value of
         ' 0 replaces the one stored above.
-        fnWrap_FileSegment = fnWrap_FileInfo(BuffTypeTemp, sngBitDepth, sngChannels, intSampleRate, intSamplesPerChannel, strPlayTime)
+        fnWrap_FileSegment = fnWrap_FileInfo(strTempFilePath, sngBitDepth, sngChannels, intSampleRate, intSamplesPerChannel, strPlayTime)
         '
-        arrSamplesEnveloped = objBufferVolMax.fnBuff_BufferGet(0, BuffTypeTemp, True)
+        arrSamplesEnveloped = objBufferVolMax.fnBuff_BufferGet(0, strTempFilePath, True)
         '
-        If IO.File.Exists(BuffTypeTemp) Then
+        If IO.File.Exists(strTempFilePath) Then
             ' The temp file is deleted as soon as its samples are in memory, before the fades and
             ' the write.
-            IO.File.Delete(BuffTypeTemp)
+            IO.File.Delete(strTempFilePath)
         End If
         '
         ' Fade in and out:
@@ -563,7 +563,7 @@ PROC_ERR:
         Dim arrHighestAmplitudeLeft() As Double
         Dim arrHighestAmplitudeRight() As Double
         Dim arrSamples(0) As Short
-        Dim intPipCtrLeft As Integer = 0
+        Dim intBlockIndex As Integer = 0
         Dim intPipCtrRight As Integer = 0
         '
         ' Initial invokation to obtain total seconds and such:
@@ -634,7 +634,7 @@ PROC_ERR:
                     ProgressBarLeft.Value = ProgressBarLeft.Minimum
                     ' Starting at -1 puts the first filled block at index 0. The right-channel
                     ' arrays use this same index.
-                    intPipCtrLeft = -1
+                    intBlockIndex = -1
                     intProgressLastCalced = ProgressBarLeft.Value
                     '
                     Dim dblBuffPosPercent As Double = 0.0
@@ -643,37 +643,37 @@ PROC_ERR:
                         ' Returns a stereo signal:
                         arrSamples = objBufferVolRms.fnBuff_BufferGet(dblBuffPosPercent, FileSource, False)
                         If dblBuffPosPercent > 0.0 Then ' means data is filled into the buffer.
-                            intPipCtrLeft += 1
+                            intBlockIndex += 1
                             '
-                            Call fnVolMaxAmpRmsGet(arrSamples, udtLxR.a_LeftOnly, HighestAmpsLeft(intPipCtrLeft), RmsValuesLeft(intPipCtrLeft))
+                            Call fnVolMaxAmpRmsGet(arrSamples, udtLxR.a_LeftOnly, HighestAmpsLeft(intBlockIndex), RmsValuesLeft(intBlockIndex))
                             ' Only blocks with a non-zero RMS feed the sum and the count, so
                             ' silent stretches do not pull the overall level down.
-                            If RmsValuesLeft(intPipCtrLeft) > 0.0 Then
-                                RmsSquareSumLeft += RmsValuesLeft(intPipCtrLeft) ^ 2
+                            If RmsValuesLeft(intBlockIndex) > 0.0 Then
+                                RmsSquareSumLeft += RmsValuesLeft(intBlockIndex) ^ 2
                                 intCountNonZeroLeft += 1
                             End If
-                            sngHighestAmplitudeLeft = HighestAmpsLeft(intPipCtrLeft)
+                            sngHighestAmplitudeLeft = HighestAmpsLeft(intBlockIndex)
                             If sngHighestAmplitudeLeft > sngLoudestAmplitudeLeft Then sngLoudestAmplitudeLeft = sngHighestAmplitudeLeft
                             '
                             If udtAudioInfo.c_Channels > 1 Then
                                 ' Right (if exists) Channel:
-                                Call fnVolMaxAmpRmsGet(arrSamples, udtLxR.c_RightOnly, HighestAmpsRight(intPipCtrLeft), RmsValuesRight(intPipCtrLeft))
-                                If RmsValuesRight(intPipCtrLeft) > 0.0 Then
-                                    RmsSquareSumRight += RmsValuesRight(intPipCtrLeft) ^ 2
+                                Call fnVolMaxAmpRmsGet(arrSamples, udtLxR.c_RightOnly, HighestAmpsRight(intBlockIndex), RmsValuesRight(intBlockIndex))
+                                If RmsValuesRight(intBlockIndex) > 0.0 Then
+                                    RmsSquareSumRight += RmsValuesRight(intBlockIndex) ^ 2
                                     intCountNonZeroRight += 1
                                 End If
-                                sngHighestAmplitudeRight = HighestAmpsRight(intPipCtrLeft)
+                                sngHighestAmplitudeRight = HighestAmpsRight(intBlockIndex)
                                 If sngHighestAmplitudeRight > sngLoudestAmplitudeRight Then sngLoudestAmplitudeRight = sngHighestAmplitudeRight
                                 '
                             Else
                                 ' mono file
                                 '
-                                RmsValuesRight(intPipCtrLeft) = RmsValuesLeft(intPipCtrLeft)
+                                RmsValuesRight(intBlockIndex) = RmsValuesLeft(intBlockIndex)
                                 ' For a mono file the running totals are copied every block, so
                                 ' the right-channel results end up equal to the left.
                                 RmsSquareSumRight = RmsSquareSumLeft
                                 intCountNonZeroRight = intCountNonZeroLeft
-                                HighestAmpsRight(intPipCtrLeft) = HighestAmpsLeft(intPipCtrLeft)
+                                HighestAmpsRight(intBlockIndex) = HighestAmpsLeft(intBlockIndex)
                                 sngLoudestAmplitudeRight = sngLoudestAmplitudeLeft
                             End If
                         End If
@@ -697,7 +697,7 @@ PROC_ERR:
                     End While
                     '
                     ' End of file. Extract the required values:
-                    If intPipCtrLeft >= 0 Then '
+                    If intBlockIndex >= 0 Then '
                         ' This is a quadratic mean over the non-silent blocks only. Blocks of 0.3,
                         ' 0.4 and 0 give sqrt((0.09 + 0.16) / 2) ≈ 0.354.
                         If intCountNonZeroLeft > 0 Then
@@ -727,18 +727,16 @@ PROC_ERR:
                             udtAudioInfo.n_MaxAmplitudeBoth = udtAudioInfo.m_MaxAmplitudeRight
                         End If
                         ' Shorten the arrays to their actual used space instead of the less accurate, original guess:
-                        ReDim Preserve RmsValuesLeft(intPipCtrLeft)
-                        ' ReDim Preserve to intPipCtrLeft leaves exactly one element per block
+                        ReDim Preserve RmsValuesLeft(intBlockIndex)
+                        ' ReDim Preserve to intBlockIndex leaves exactly one element per block
                         ' read, which fnVolBpmGet and fnNoiseThreshold then receive.
-                        ReDim Preserve RmsValuesRight(intPipCtrLeft)
-                        ReDim Preserve HighestAmpsLeft(intPipCtrLeft)
-                        ReDim Preserve HighestAmpsRight(intPipCtrLeft)
+                        ReDim Preserve RmsValuesRight(intBlockIndex)
+                        ReDim Preserve HighestAmpsLeft(intBlockIndex)
+                        ReDim Preserve HighestAmpsRight(intBlockIndex)
                         ' Obtain the BPM and noise thresholds:
-                        Dim dblTotalSecondsLeft As Double = udtAudioInfo.g_Seconds
-                        Dim dblTotalSecondsRight As Double = udtAudioInfo.g_Seconds
                         ' A single BPM value is computed from both channels and stored in all
                         ' three BPM fields.
-                        udtAudioInfo.q_AverageBpmBoth = fnVolBpmGet(RmsValuesLeft, RmsValuesRight, dblTotalSecondsLeft, dblTotalSecondsRight)
+                        udtAudioInfo.q_AverageBpmBoth = fnVolBpmGet(RmsValuesLeft, RmsValuesRight, udtAudioInfo.g_Seconds, udtAudioInfo.g_Seconds)
                         udtAudioInfo.o_AverageBpmLeft = udtAudioInfo.q_AverageBpmBoth
                         udtAudioInfo.p_AverageBpmRight = udtAudioInfo.q_AverageBpmBoth
 
@@ -758,23 +756,19 @@ PROC_ERR:
                         ' Multiplies the rounded length in seconds by the golden ratio until it
                         ' reaches 81. For 30 s this gives 48.5, then 78.5, then 127.05, so 127
                         ' entries. A file that rounds to 81 s or more keeps one entry per second.
-                        Dim intLen As Double = intBeatsCountA
-                        While intLen < 81
-                            intLen *= 1.618034
+                        Dim dblLen As Double = intBeatsCountA
+                        While dblLen < 81
+                            dblLen *= 1.618034
                         End While
-                        intBeatsCountB = CInt(Math.Round(intLen, 0))
+                        intBeatsCountB = CInt(Math.Round(dblLen, 0))
                         '
                         intMaxSensibleNumberOfBars = CInt(Math.Floor(udtAudioInfo.g_Seconds / 15)) + 1
-                        Dim dblPipLocateSecsLeft() As Double
-                        Dim dblPipLocateSecsRight() As Double
                         '
-                        dblPipLocateSecsLeft = fnNum_ArrayResizeX(RmsValuesLeft, intBeatsCountB, True, True)
                         ' The pip locations come from the RMS curve resampled to that same entry
                         ' count, not from the raw per-block values.
-                        PipLocateSecsLeft = fnNum_FractalIndexes(dblPipLocateSecsLeft)
+                        PipLocateSecsLeft = fnNum_FractalIndexes(fnNum_ArrayResizeX(RmsValuesLeft, intBeatsCountB, True, True))
                         '
-                        dblPipLocateSecsRight = fnNum_ArrayResizeX(RmsValuesRight, intBeatsCountB, True, True)
-                        PipLocateSecsRight = fnNum_FractalIndexes(dblPipLocateSecsRight)
+                        PipLocateSecsRight = fnNum_FractalIndexes(fnNum_ArrayResizeX(RmsValuesRight, intBeatsCountB, True, True))
 
                         '
                         arrVolRmsLeft = fnNum_ArrayResizeX(RmsValuesLeft, intBeatsCountB, True, True)
@@ -1824,7 +1818,7 @@ PROC_ERR:
         Dim objBufferIn As New clsWaveFileBuffer7
         Dim objBufferOut As New clsWaveFileBuffer7
         '
-        Dim svhVolRmsPrevious As Double = 0.0
+        Dim sngVolRms As Double = 0.0
         '
         ' Make sure we never attemt to overwrite:
         If IO.File.Exists(FileDestination) Then
@@ -1838,7 +1832,7 @@ PROC_ERR:
         Dim intSampleRate As Integer
         Dim intSamplesPerChannel As Integer
         Dim strPlayTime As String = ""
-        svhVolRmsPrevious = fnWrap_FileInfo(FileSource, sngBitDepth, sngChannels, intSampleRate, intSamplesPerChannel, strPlayTime)
+        sngVolRms = fnWrap_FileInfo(FileSource, sngBitDepth, sngChannels, intSampleRate, intSamplesPerChannel, strPlayTime)
         '
         If Channel = 0 Then
             ' Channel 0 passes 0 and a negative Channel -1: handed on as udtLxR, these are both
@@ -1874,14 +1868,14 @@ PROC_ERR:
             If dblBuffPosPercent > 0 Then
                 ' The pre-reverb RMS is reused below as the level for fnVolumeChange. A silent
                 ' buffer is copied unchanged.
-                svhVolRmsPrevious = fnVolRmsGet(arrSamples, udtChannelSelected)
-                If svhVolRmsPrevious > 0 Then
+                sngVolRms = fnVolRmsGet(arrSamples, udtChannelSelected)
+                If sngVolRms > 0 Then
                     '
                     arrSamplesReverberated = fnReverbX(arrSamples, intSampleRate, BPMsTempoLeft, BPMsTempoRight,
                                     udtChannelSelected, WetStrength, BpmAutoDetect)
                     '
                     arrSamplesBoosted = fnVolDither(arrSamplesReverberated, udtChannelSelected, WetStrength * 0.03444185813726136#) ' 0.03444185813726136# 0.382^3.382
-                    arrSamplesBoosted = fnVolumeChange(arrSamplesBoosted, udtChannelSelected, svhVolRmsPrevious,
+                    arrSamplesBoosted = fnVolumeChange(arrSamplesBoosted, udtChannelSelected, sngVolRms,
                                     False, False, True, MaxSensibleRmsDb)
                     '
                     intReturned = objBufferOut.fnBuff_BufferPut_Mix(arrSamplesBoosted, FileDestination,
@@ -1953,7 +1947,7 @@ PROC_ERR:
         Dim objBufferIn As New clsWaveFileBuffer7
         Dim objBufferOut As New clsWaveFileBuffer7
         '
-        Dim sngVolMaxAmplitude As Double = 0.0
+        Dim sngVolRms As Double = 0.0
         '
         ' Make sure we never attemt to overwrite:
         If IO.File.Exists(FileDestination) Then
@@ -1965,7 +1959,7 @@ PROC_ERR:
         Dim intSampleRate As Integer
         Dim intSamplesPerChannel As Integer
         Dim strPlayTime As String = ""
-        sngVolMaxAmplitude = fnWrap_FileInfo(FileSource, sngBitDepth, sngChannels, intSampleRate, intSamplesPerChannel, strPlayTime)
+        sngVolRms = fnWrap_FileInfo(FileSource, sngBitDepth, sngChannels, intSampleRate, intSamplesPerChannel, strPlayTime)
         '
         If BuffDurationSecs < 0.01 Then BuffDurationSecs = 0.01
         Call objBufferIn.fnBuff_BufferSeconds_Set(BuffDurationSecs)
@@ -1992,11 +1986,11 @@ PROC_ERR:
             '
             arrSamples = objBufferIn.fnBuff_BufferGet_Mix(dblBuffPosPercent, FileSource)
             If dblBuffPosPercent > 0 Then
-                sngVolMaxAmplitude = fnVolRmsGet(arrSamples, udtChannelSelect)
-                If sngVolMaxAmplitude > 0 Then
+                sngVolRms = fnVolRmsGet(arrSamples, udtChannelSelect)
+                If sngVolRms > 0 Then
                     '
                     arrSamplesOutputX = fnStereoWidthModified(arrSamples, intSampleRate, BPMsTempoLeft, BPMsTempoRight, WidthFactor, BpmAutoDetect)
-                    arrSamplesOutput = fnVolumeChange(arrSamplesOutputX, udtChannelSelect, sngVolMaxAmplitude, False, False, True, MaxSensibleRmsDb)
+                    arrSamplesOutput = fnVolumeChange(arrSamplesOutputX, udtChannelSelect, sngVolRms, False, False, True, MaxSensibleRmsDb)
                     '
                     intReturned = objBufferOut.fnBuff_BufferPut_Mix(arrSamplesOutput, FileDestination, BitDepth, Channels, intSampleRate)
                 Else
@@ -2564,33 +2558,33 @@ PROC_EXIT:
         '
         Dim dblBuffDurationSecs As Double
         '
-        Dim dblMix1 As Double = 0.0
+        Dim dblMixTotal As Double = 0.0
         Dim dblMix1f As Double = 0.0
         Dim dblMix2f As Double = 0.0
         '
         If MixPercentA >= 0 And MixPercentB >= 0 Then
             ' The weights are normalised to sum to 1 using the magnitudes of the two inputs. 0.5
             ' and 0.5 give 0.5 and 0.5; 3 and 1 give 0.75 and 0.25.
-            dblMix1 = MixPercentA + MixPercentB
-            dblMix1f = MixPercentA / dblMix1
-            dblMix2f = MixPercentB / dblMix1
+            dblMixTotal = MixPercentA + MixPercentB
+            dblMix1f = MixPercentA / dblMixTotal
+            dblMix2f = MixPercentB / dblMixTotal
         ElseIf MixPercentA < 0 And MixPercentB < 0 Then
             MixPercentA = -MixPercentA
             MixPercentB = -MixPercentB
-            dblMix1 = MixPercentA + MixPercentB
-            dblMix1f = MixPercentA / dblMix1
-            dblMix2f = MixPercentB / dblMix1
+            dblMixTotal = MixPercentA + MixPercentB
+            dblMix1f = MixPercentA / dblMixTotal
+            dblMix2f = MixPercentB / dblMixTotal
         ElseIf MixPercentA >= 0 And MixPercentB < 0 Then
             ' With mixed signs the magnitudes are still used: 0.6 and -0.2 give 0.75 and 0.25. If
             ' both inputs are 0, the division is 0/0, which yields NaN in Double arithmetic rather
             ' than an error.
-            dblMix1 = MixPercentA - MixPercentB
-            dblMix1f = MixPercentA / dblMix1
-            dblMix2f = -MixPercentB / dblMix1
+            dblMixTotal = MixPercentA - MixPercentB
+            dblMix1f = MixPercentA / dblMixTotal
+            dblMix2f = -MixPercentB / dblMixTotal
         Else
-            dblMix1 = MixPercentB - MixPercentA
-            dblMix1f = -MixPercentA / dblMix1
-            dblMix2f = MixPercentB / dblMix1
+            dblMixTotal = MixPercentB - MixPercentA
+            dblMix1f = -MixPercentA / dblMixTotal
+            dblMix2f = MixPercentB / dblMixTotal
         End If
         '
         ParentForm.Cursor = Cursors.WaitCursor
@@ -2644,16 +2638,16 @@ PROC_EXIT:
                 While dblBuffPosPercent < 1
                     '
                     Dim arrSamples() As Short
-                    Dim arrSamplesTarget() As Short
+                    Dim arrSamplesB() As Short
                     Dim arrSamplesMix() As Short
                     Dim intReturned As Integer
                     '
                     arrSamples = objBufferInA.fnBuff_BufferGet(dblBuffPosPercent, FileSourceA, False)
-                    arrSamplesTarget = objBufferInB.fnBuff_BufferGet(dblBuffPosPercent, FileSourceB, False)
+                    arrSamplesB = objBufferInB.fnBuff_BufferGet(dblBuffPosPercent, FileSourceB, False)
                     '
                     If dblBuffPosPercent > 0 Then
                         '
-                        arrSamplesMix = fnMixSamples(arrSamples, arrSamplesTarget, udtLxR.b_BothSides, dblMix1f, dblMix2f)
+                        arrSamplesMix = fnMixSamples(arrSamples, arrSamplesB, udtLxR.b_BothSides, dblMix1f, dblMix2f)
                         '
                         intReturned = objBufferOut.fnBuff_BufferPut(arrSamplesMix, FileDestination, BitDepth, Channels, intSampleRate)
                         '
