@@ -4,18 +4,18 @@ Public Function fnSoundPlay(ByVal FilePath As String) As Boolean
     On Error GoTo Err_Handler
     
     'Check to be sure this is a wave file...
-    Dim DefaultExtension As String = Trim(Right(FilePath, 4))
-    If LCase(DefaultExtension) <> ".wav" Then GoTo Err_Handler
+    Dim FileExtension As String = Trim(Right(FilePath, 4))
+    If LCase(FileExtension) <> ".wav" Then GoTo Err_Handler
 
     'Make sure the letters are all lower case...
     Dim NewFilePath As String = LCase(FilePath)
 
     'This proxy is to "last resort play" if the default .WAV file player has been disabled...
     Dim DefaultPlayerName As String = "explorer.exe"
-    Dim DefaultPlayerPath As String = DefaultPlayerName & " """ & NewFilePath & """"
+    Dim PlayerCommandLine As String = DefaultPlayerName & " """ & NewFilePath & """"
 
     ' --- Let windows handle playing this file...
-    Call Shell(DefaultPlayerPath, AppWinStyle.MaximizedFocus)
+    Call Shell(PlayerCommandLine, AppWinStyle.MaximizedFocus)
 
     ' --- Return true when everything worked...
     fnSoundPlay = True
